@@ -1,0 +1,419 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.IO
+
+Friend Module AccessBackup
+
+    Private ObjFileTime As New BackupSettings
+    Private ObjCONV As New FileCollector
+
+    Private ObjDB2 As New DbCommandRunner
+    Private ObjDAVUnit As New PathBuilder
+
+    Public Function UploadAccessBackups(ByVal FuncNo As Integer, ByRef TotalSendByteCnt As Long, ByRef TotalCopyCnt As Long, ByRef TotalSendPacketCnt As Integer, ByRef ErrorCnt As Integer, ByRef LocalBackUp_Body As Object, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing, Optional ByRef LabelWebPath As System.Windows.Forms.Label = Nothing, Optional ByRef add As Boolean = True) As Integer
+        If StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive.Trim = "" Then
+            Exit Function
+        End If
+        Dim rtn As Integer = 0
+        Dim iCount As Integer
+        Dim WebPath As String = ""
+        iCount = 0
+
+        'クラス変数の初期化
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.ClientInfo.BackupItems(FuncNo), "", "", "", False)
+        'パスコードの設定
+        Call WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.LogFileName
+        AppGlobals.WebClient.ShowProgress = add
+
+        Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access フォルダ作成中。。。")
+
+        Call ObjFileTime.DisplayLabel(LabelWebPath, "")
+
+        WebPath = ObjDAVUnit.EncodePath("/" & StartupModule.Ini.ClientInfo.BackupItems(FuncNo).FolderName.Trim() & "/^~!ac", "/")
+        rtn = AppGlobals.WebClient.CheckPathExists(WebPath, Nothing, True, False)
+
+        If rtn < 0 Then
+            StartupModule.Log.Write(3, "Accessバックアップ  転送先フォルダ作成 失敗", "")
+            StartupModule.Log.WriteDetail(CStr(LocalBackUp_Body))
+            StartupModule.Log.WriteEnd()
+            System.Windows.Forms.MessageBox.Show("アップロード先 フォルダ作成失敗" & vbCrLf & vbCrLf & AppGlobals.WebClient.LastErrorMessage & vbCrLf, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+            ErrorCnt = AppGlobals.WebClient.ErrorCount + 1
+            AppGlobals.WebClient = Nothing
+            Return -1
+        End If
+
+        If StartupModule.Ini.ClientInfo.AccessFile1.Trim <> "" Then
+            If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
+            Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access 設定１ アップロード中。。")
+            rtn = UploadAccessFile(FuncNo, 1, WebPath, StartupModule.Ini.ClientInfo.AccessFile1.Trim, StartupModule.Ini.ClientInfo.AccessOption1, LocalBackUp_Body, LabelWebPath)
+            If rtn >= 0 Then
+                iCount = iCount + 1
+                TotalSendPacketCnt = TotalSendPacketCnt + 1
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.ClientInfo.AccessFile1)
+            End If
+        End If
+
+        If StartupModule.Ini.ClientInfo.AccessFile2.Trim <> "" Then
+            If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
+            Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access 設定２ アップロード中。。")
+            rtn = UploadAccessFile(FuncNo, 2, WebPath, StartupModule.Ini.ClientInfo.AccessFile2.Trim, StartupModule.Ini.ClientInfo.AccessOption2, LocalBackUp_Body, LabelWebPath)
+            If rtn >= 0 Then
+                iCount = iCount + 1
+                TotalSendPacketCnt = TotalSendPacketCnt + 1
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.ClientInfo.AccessFile2)
+            End If
+        End If
+
+        If StartupModule.Ini.ClientInfo.AccessFile3.Trim <> "" Then
+            If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
+            Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access 設定３ アップロード中。。")
+            rtn = UploadAccessFile(FuncNo, 3, WebPath, StartupModule.Ini.ClientInfo.AccessFile3.Trim, StartupModule.Ini.ClientInfo.AccessOption3, LocalBackUp_Body, LabelWebPath)
+            If rtn >= 0 Then
+                iCount = iCount + 1
+                TotalSendPacketCnt = TotalSendPacketCnt + 1
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.ClientInfo.AccessFile3)
+            End If
+        End If
+        Call ObjFileTime.DisplayLabel(Labelfile, "")
+        Call ObjFileTime.DisplayLabel(LabelWebPath, "")
+
+        TotalSendByteCnt = AppGlobals.WebClient.BytesUploaded
+        ErrorCnt = AppGlobals.WebClient.ErrorCount
+        AppGlobals.WebClient = Nothing
+        UploadAccessBackups = iCount
+    End Function
+
+End Module
+
+Friend Module SqlServerBackup
+
+    Private ObjFileTime As New BackupSettings
+    Private ObjCONV As New FileCollector
+
+    Private ObjDB2 As New DbCommandRunner
+    Private ObjDAVUnit As New PathBuilder
+
+    Public Function UploadSqlServerBackup(ByVal FuncNo As Integer, ByVal AppCode As Integer, ByVal Local_DataBase_Dir As String, ByVal Local_Backup_BAT As String, ByVal BAKfname As String, ByVal UserDBName As String, ByVal Passwd As String, Optional ByRef LocalBackUp_Body As Object = Nothing, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing) As Integer
+        Dim LocalFName As String
+        Dim Local_ZipName As String '圧縮後のファイル名
+
+        Dim BkupRowCount As Integer
+        Dim WebPath As String
+        Dim LoopCount As Integer
+
+        Dim BackupBatErrCode As Integer
+
+        Dim Now_Time_NoMsec As String = ""
+        Dim FileSize As Long
+        Dim ErrMessage As String
+
+        BkupRowCount = 0
+
+        Dim DatabasePathStr As String
+        Dim DatabasePathDrive As String
+        Dim DatabasePathEXT As String
+
+        DatabasePathDrive = Path.GetDirectoryName(Local_Backup_BAT)
+        DatabasePathEXT = Path.GetFileNameWithoutExtension(BAKfname)
+        DatabasePathStr = Path.GetExtension(BAKfname)
+
+        LocalFName = ObjCONV.BuildTempPath(AppGlobals.WorkDirectory & "\" & DatabasePathEXT & DatabasePathStr)
+
+        Local_ZipName = ""
+
+        LoopCount = System.Environment.TickCount And &H7FFFFFFF
+
+        BackupBatErrCode = 0
+
+        WebPath = ""
+
+        FileSize = 0
+
+        Dim BepHashValue As String
+        Dim extName As String = ""
+
+        extName = FileTransferModule.GetExtensionByMode(StartupModule.Ini.ClientInfo.CompressMode)
+        Local_ZipName = LocalFName & extName
+        BepHashValue = ObjDAVUnit.EncodePath(Local_DataBase_Dir & "/" & AppCode.ToString(), "/")
+
+        StartupModule.Log.WriteSeparator("=")
+        StartupModule.Log.Write(0, "SQLServer Up開始 " & Local_Backup_BAT, "")
+
+        If FuncNo = 0 Then
+            Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  DataBase backup ファイル作成 中。。")
+            Try
+                System.IO.File.Delete(BAKfname)
+            Catch ex As Exception
+            End Try
+            BackupBatErrCode = 0
+            If Local_Backup_BAT.Trim <> "" Then
+                If File.Exists(Local_Backup_BAT) = False Then
+                    ErrMessage = "バッチファイルが存在しませんでした。" & vbCrLf & "ファイル名=" & Local_Backup_BAT
+                    If Not IsNothing(LocalBackUp_Body) Then
+                        LocalBackUp_Body = ErrMessage
+                    Else
+                        MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    End If
+                    AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+                    BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, ErrMessage, "")
+                    UploadSqlServerBackup = -1
+                    Exit Function
+                End If
+                Try
+                    Dim batProcessStart As New System.Diagnostics.ProcessStartInfo
+                    Dim batProcess As System.Diagnostics.Process
+
+                    batProcessStart.FileName = Local_Backup_BAT
+                    batProcessStart.Arguments = UserDBName & " " & Passwd
+                    batProcessStart.WindowStyle = ProcessWindowStyle.Hidden
+
+                    batProcess = Process.Start(batProcessStart)
+                    batProcess.WaitForExit()
+
+                    BackupBatErrCode = batProcess.ExitCode
+                Catch ex As Exception
+                    ErrMessage = "バックアップバッチの実行に失敗" & vbCrLf & "ファイル名=" & Local_Backup_BAT & vbCrLf & ex.Message
+                    If Not IsNothing(LocalBackUp_Body) Then
+                        LocalBackUp_Body = ErrMessage
+                    Else
+                        MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    End If
+                    AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+                    BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, ErrMessage, "")
+                    UploadSqlServerBackup = -1
+                    Exit Function
+                End Try
+            End If
+            If BackupBatErrCode < 0 Then
+                ErrMessage = "バックアップバッチの実行に失敗 エラーを返した BatErrCode=" & BackupBatErrCode & vbCrLf & "ファイル名=" & Local_Backup_BAT & vbCrLf
+
+                If Not IsNothing(LocalBackUp_Body) Then
+                    LocalBackUp_Body = ErrMessage
+                Else
+                    MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
+                AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+                BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, ErrMessage, "")
+
+                UploadSqlServerBackup = -1
+                Exit Function
+            End If
+        End If
+
+        If Not File.Exists(BAKfname) Then
+            ErrMessage = "バックアップファイルが、存在しません。" & vbCrLf & "ファイル名=" & BAKfname
+            StartupModule.Log.Write(2, "", ErrMessage)
+            StartupModule.Log.WriteEnd()
+            If Not IsNothing(LocalBackUp_Body) Then
+                LocalBackUp_Body = ErrMessage
+            Else
+                MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
+            AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+            BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, ErrMessage, "")
+
+            UploadSqlServerBackup = -1
+            Exit Function
+        End If
+
+        'File Compress
+        'データベースファイルを圧縮する
+
+        If FuncNo = 0 Then
+            Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  ファイルコピー 中。。")
+            Try
+                File.Copy(BAKfname, LocalFName, True)
+            Catch exp As Exception
+                StartupModule.Log.Write(2, "コピー失敗 Error", exp.Message)
+                StartupModule.Log.WriteDetail("Src=" & BAKfname)
+                StartupModule.Log.WriteDetail("Dst=" & LocalFName)
+                StartupModule.Log.WriteEnd()
+                Call ObjFileTime.DisplayLabel(Labelfile, "")
+
+                AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+                BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, "作業フォルダへファイルコピー失敗    " & exp.Message, "")
+
+                UploadSqlServerBackup = -1
+                Exit Function
+            End Try
+            Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  ファイル圧縮 中。。")
+            BkupRowCount = FileTransferModule.UploadFile(LocalFName, Local_ZipName, LocalBackUp_Body, Labelfile)
+
+            If BkupRowCount < 0 Then
+                StartupModule.Log.Write(2, "DB 暗号化、圧縮 Error", "")
+                StartupModule.Log.WriteDetail(CStr(LocalBackUp_Body))
+                StartupModule.Log.WriteEnd()
+                Call ObjFileTime.DisplayLabel(Labelfile, "")
+                AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+                BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, CStr("圧縮暗号化失敗    " & LocalBackUp_Body), "")
+                UploadSqlServerBackup = -1
+                Exit Function
+            End If
+        End If
+
+        Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  Web UpLoad 中。。")
+
+        BkupRowCount = AppGlobals.WebClient.CreateDirectory(BepHashValue, Nothing, False)
+        WebPath = ObjDAVUnit.EncodePath(BepHashValue & "/" & DatabasePathEXT.ToLower() & DatabasePathStr.ToLower() & extName, "/")
+
+        StartupModule.Log.WriteDetail("Local  =" & Local_ZipName)
+        StartupModule.Log.WriteDetail("Logical=" & WebPath)
+
+        Dim StartTime As Integer
+        Dim ElapsedTime As Integer
+        Dim SendBytes As Long
+
+        StartTime = System.Environment.TickCount And &H7FFFFFFF
+
+        BkupRowCount = AppGlobals.WebClient.UploadInParts(WebPath, Local_ZipName, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).PartSize, LocalBackUp_Body)
+
+        ElapsedTime = (System.Environment.TickCount And &H7FFFFFFF) - StartTime
+        SendBytes = (ObjCONV.GetFileSize(Local_ZipName))
+
+        If BkupRowCount < 0 Then
+            StartupModule.Log.Write(2, "Web UpLoad Error", "")
+            StartupModule.Log.WriteDetail(CStr("ファイルアップロード 失敗" & vbCrLf & vbCrLf & "Err=" & LocalBackUp_Body))
+            StartupModule.Log.WriteEnd()
+            Call ObjFileTime.DisplayLabel(Labelfile, "")
+            BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, ElapsedTime, SendBytes, CStr("送信失敗   " & LocalBackUp_Body), "")
+
+            UploadSqlServerBackup = -1
+            Exit Function
+        End If
+
+        BkupRowCount = TransferLogQueries.InsertTransferLog(2, BAKfname, ElapsedTime, SendBytes, "", "")
+
+        Dim lf As FileInfo
+        lf = New FileInfo(BAKfname)
+        FileSize = lf.Length
+
+        Dim dav010 As New OdbcRecordStore(AppGlobals.DbConnection)
+        Dim SPara As OdbcRecordStore.FileRecord
+
+        Dim action_body As String
+        Dim action_Logical_Path As String
+        Dim action_Server_File_Path As String
+        Dim rtn As Integer
+
+        Dim TmpCancelDate As String
+
+        action_body = ObjDAVUnit.DriveToServer(StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive)
+        action_Logical_Path = ""
+
+        rtn = 0
+
+        action_Server_File_Path = FileTransferModule.BuildDbPath(AppCode, Path.GetFileName(BAKfname.Trim().ToLower()))
+
+        rtn = dav010.GetRecordByKey(action_body, "0102", action_Server_File_Path.ToLower().Trim(), SPara)
+
+        If rtn < 0 Then
+            ErrMessage = "dav010の 検索に失敗した。" & vbCrLf & "WebServer=" & action_body & " ファイル名=" & BAKfname
+            StartupModule.Log.WriteError(2, "BkUp_UpLoad_SQLServer Error" & vbCrLf & ErrMessage, "")
+            Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive, ErrMessage, 1)
+            If Not IsNothing(LocalBackUp_Body) Then
+                LocalBackUp_Body = ErrMessage
+            Else
+                MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
+            dav010.Dispose(False)
+            UploadSqlServerBackup = -1
+            Exit Function
+        End If
+        TmpCancelDate = Now.ToString("yyMMddHHmmss")
+        If rtn > 0 Then
+            'Do Update
+            With SPara
+                .WorkNo = AppCode
+                .WorkFlag = 3
+                .FileUpdated = TmpCancelDate
+                .FileSize = FileSize
+                .WebSize = 0
+                .Lot = TmpCancelDate
+                .BaseFolder = System.IO.Path.GetDirectoryName(.FullFileName)
+                .ClientName = System.Environment.MachineName
+                .History = ("U" & TmpCancelDate & "," & .History)
+                .ErrorMessage = ""
+                .ReferenceUpdated = Now.ToString("yy/MM/dd HH:mm:ss")
+                .ReferenceWebDate = Now.ToString("yy/MM/dd HH:mm:ss")
+                .IsEnabled = 1
+            End With
+
+            BkupRowCount = dav010.UpdateRecord(SPara)
+            If BkupRowCount < 0 Then
+                ErrMessage = "dav010.wkfg = 1 の更新に失敗した。" & vbCrLf & "WebServer=" & action_body & " ファイル名=" & BAKfname
+                StartupModule.Log.WriteError(2, "BkUp_UpLoad_SQLServer Error" & vbCrLf & ErrMessage, "")
+                Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive, ErrMessage, 1)
+                If Not IsNothing(LocalBackUp_Body) Then
+                    LocalBackUp_Body = ErrMessage
+                Else
+                    MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
+                dav010.Dispose(False)
+                UploadSqlServerBackup = -1
+                Exit Function
+            End If
+
+        ElseIf rtn = 0 Then
+            'Do Insert
+
+            With SPara
+                .ServerName = action_body
+                .Code = "0102"
+                .WorkNo = AppCode
+                .FullFileName = action_Server_File_Path
+                .WebFileName = AppGlobals.WebClient.NormalizePath(WebPath)
+                .FileUpdated = TmpCancelDate
+                .FileSize = FileSize
+                .WebSize = 0
+                .BaseFolder = System.IO.Path.GetDirectoryName(.FullFileName)
+                .WorkFlag = 4
+                .Lot = TmpCancelDate
+                .ClientName = System.Environment.MachineName
+                .History = ("I" & TmpCancelDate & ",")
+                .ErrorMessage = ""
+                .ReferenceUpdated = Now.ToString("yy/MM/dd HH:mm:ss")
+                .ReferenceWebDate = Now.ToString("yy/MM/dd HH:mm:ss")
+                .Extra01 = ""
+                .Extra02 = ""
+                .Extra03 = ""
+                .Extra04 = ""
+                .Extra05 = ""
+                .Extra06 = ""
+                .Extra07 = ""
+                .LockFlag = ""
+                .IsEnabled = "1"
+            End With
+
+            BkupRowCount = dav010.Insert(SPara)
+
+            If BkupRowCount < 0 Then
+                ErrMessage = "dav010.wkfg = 3.4（更新、新規） の挿入に失敗した。" & vbCrLf & "WebServer=" & action_body & "  ファイル名=" & BAKfname
+                StartupModule.Log.WriteError(2, "BkUp_UpLoad_SQLServer Error" & vbCrLf & ErrMessage, "")
+                Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive, ErrMessage, 1)
+                If Not IsNothing(LocalBackUp_Body) Then
+                    LocalBackUp_Body = ErrMessage
+                Else
+                    MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                End If
+                dav010.Dispose(False)
+                UploadSqlServerBackup = -1
+                Exit Function
+            End If
+            BkupRowCount = PathRegistry.RegisterFolderPath(SPara.ServerName, SPara.Code, SPara.FullFileName)
+        End If
+
+        dav010.Dispose(False)
+
+        ' Stop計測ルーチン。
+        Dim tmpNow_Time As Integer
+        tmpNow_Time = System.Environment.TickCount And &H7FFFFFFF
+        StartupModule.Log.WriteInfo(0, "UpLoad 成功 File=" & DatabasePathEXT & "  時間=" & (tmpNow_Time - LoopCount), "")
+
+        Call ObjFileTime.DisplayLabel(Labelfile, "")
+        UploadSqlServerBackup = 1
+
+    End Function
+
+End Module
