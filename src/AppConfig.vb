@@ -131,6 +131,21 @@ Public Class AppConfig
 
     End Function
 
+    '********************************************************************************
+    '　概要　   :　ログ出力中なら、書込む値を設定移行ファイルの1行として追記する
+    '　機能説明 :　見出し（実行関数名）が空の項目は出力しない。SettingsImporter が読む書式
+    '********************************************************************************
+    Protected Sub 通知初期化(ByVal 実行関数名 As String, ByVal ルート名 As String, ByVal ｾｸｼｮﾝ名 As String, ByVal ｷｰ As String, ByVal 書込ﾃﾞｰﾀ As String)
+
+        If Not _loggingEnabled OrElse 実行関数名.Trim = "" Then
+            Return
+        End If
+
+        Dim sLine As String = ルート名 & FieldDelimiter & ｾｸｼｮﾝ名 & FieldDelimiter & ｷｰ & FieldDelimiter & 書込ﾃﾞｰﾀ
+        _logBuffer &= _helper.bkz(実行関数名, MaxLength, " "c) & "," & ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, sLine) & vbCrLf
+
+    End Sub
+
 
     ''' <summary>
     ''' 設定読込定型処理
@@ -143,7 +158,7 @@ Public Class AppConfig
             '*************************************************************************************************
             ' 基本設定
             '*************************************************************************************************
-            .SystemTitle = ReadValueOrDefault("sys", "SystemTitle", AppGlobals.Ver)
+            .SystemTitle = ReadValueOrDefault("sys", "SystemTitle", AppGlobals.TitleText)
             ' The Decrypt arguments differ by key, while every write uses the same
             ' EncryptString128Bit call. Only SysPassword passes True last. DecryptFlag is passed
             ' for the sys and web proxy entries, server logins and FilePassWord, and False for the
@@ -178,11 +193,11 @@ Public Class AppConfig
             .UpdateMessageDisplay = ParseDigitFlag(ReadValueOrDefault("sys", "UpDateMsgDisp", "0"))
             .NoCompression = ParseDigitFlag(ReadValueOrDefault("sys", "NoCompressionFg", "1"))
             .NoCompressExtensions = ReadValueOrDefault("sys", "NoCompressExtension", "ZIP,LZH,CAB,JPG,JPEG,PNG,GIF,MP3,MP4,MID,WAV,MOV,MPG,MPEG,AVI,ASF,")
-            .NoCompressExtensions = _helper.文字列置換(.NoCompressExtensions, " ", "")
-            .NoCompressExtensions = _helper.文字列置換(.NoCompressExtensions, "　", "")
-            .NoCompressExtensions = _helper.文字列置換(.NoCompressExtensions, vbTab, "")
+            .NoCompressExtensions = _helper.ReplaceText(.NoCompressExtensions, " ", "")
+            .NoCompressExtensions = _helper.ReplaceText(.NoCompressExtensions, "　", "")
+            .NoCompressExtensions = _helper.ReplaceText(.NoCompressExtensions, vbTab, "")
             .NoCompressExtensions = .NoCompressExtensions.ToUpper
-            .NoCompressExtensions = _helper.文字列最終換(.NoCompressExtensions, ",")
+            .NoCompressExtensions = _helper.EnsureEnding(.NoCompressExtensions, ",")
             .LogDisplayPeriod = Val(ReadValueOrDefault("sys", "LogDispPerio", "2"))
             '*************************************************************************************************
             ' 基本設定 （プロキシ）
@@ -448,7 +463,7 @@ Public Class AppConfig
         設定項目.RetryLimit = Val(ReadValueOrDefault(設定ｾｸｼｮﾝ名, "UpScCheck", CStr(5)))
 
         設定項目.ConnectionMode = Val(ReadValueOrDefault(設定ｾｸｼｮﾝ名, "FileNameEncodeFG", "1"))
-        設定項目.BackupCount = Val(ReadValueOrDefault(設定ｾｸｼｮﾝ名, "FileBkUpNumber", "3"))
+        設定項目.RetryCount = Val(ReadValueOrDefault(設定ｾｸｼｮﾝ名, "FileBkUpNumber", "3"))
         設定項目.SplitSizeMb = Val(ReadValueOrDefault(設定ｾｸｼｮﾝ名, "FileCutSize", "15"))
         設定項目.SlowDelayMs = Val(ReadValueOrDefault(設定ｾｸｼｮﾝ名, "ResponseSleepTime", "0"))
 
@@ -492,7 +507,7 @@ Public Class AppConfig
 
         回数 = WriteSectionValue(設定ｾｸｼｮﾝ名, "UpScCheck", 設定名.RetryLimit.ToString, "UpScCheck")
         回数 = WriteSectionValue(設定ｾｸｼｮﾝ名, "FileNameEncodeFG", 設定名.ConnectionMode.ToString, "FileNameEncodeFG")
-        回数 = WriteSectionValue(設定ｾｸｼｮﾝ名, "FileBkUpNumber", 設定名.BackupCount.ToString, "FileBkUpNumber")
+        回数 = WriteSectionValue(設定ｾｸｼｮﾝ名, "FileBkUpNumber", 設定名.RetryCount.ToString, "FileBkUpNumber")
         回数 = WriteSectionValue(設定ｾｸｼｮﾝ名, "FileCutSize", 設定名.SplitSizeMb.ToString, "FileCutSize")
         回数 = WriteSectionValue(設定ｾｸｼｮﾝ名, "ResponseSleepTime", 設定名.SlowDelayMs.ToString, "ResponseSleepTime")
 
@@ -530,6 +545,29 @@ Public Class AppConfig
         データ = ReadValueOrDefault("StartMode" & ID.ToString, 項目.Trim, 説明.Trim)
         Return (データ)
 
+    End Function
+
+    '********************************************************************************
+    '　概要　   :　区分ごとの運用データ（UpDnStop 等）を、セクション "Setting" & 区分 に書き込む
+    '********************************************************************************
+    Public Function WriteSetting(ByVal 区分 As String, ByVal 項目 As String, ByVal データ As String) As Integer
+        Return WriteSectionValue("Setting" & 区分.Trim, 項目.Trim, データ.Trim, "")
+    End Function
+
+    '********************************************************************************
+    '　概要　   :　WriteSetting と同じセクションから読み込む。無い場合は 既定値
+    '********************************************************************************
+    Public Function ReadSetting(ByVal 区分 As String, ByVal 項目 As String, Optional ByVal 既定値 As String = "") As String
+        Return ReadValueOrDefault("Setting" & 区分.Trim, 項目.Trim, 既定値.Trim)
+    End Function
+
+    '********************************************************************************
+    '　概要　   :　指定の設定ファイルの起動モード（"StartMode" & InstanceId）に書き込む
+    '********************************************************************************
+    Public Function WriteValue(ByVal 設定ﾌｧｲﾙ名 As String, ByVal 項目 As String, ByVal データ As String) As Integer
+        Dim 設定 As AppConfig = Me
+        If 設定ﾌｧｲﾙ名.Trim <> "" AndAlso 設定ﾌｧｲﾙ名.Trim <> _settingsPath Then 設定 = New AppConfig(設定ﾌｧｲﾙ名.Trim)
+        Return 設定.SetStartMode(AppGlobals.InstanceId, 項目, データ)
     End Function
 
     ''' <summary>

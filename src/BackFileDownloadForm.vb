@@ -15,7 +15,7 @@ Public Class BackFileDownloadForm
 
     Private OkFlg As Boolean = True
     Private _backupSettings As New BackupSettings
-    Private _gridLoader As New CsvLoader
+    Private _gridLoader As New GridPopulator
 
     Private Sub Frm_DownLoad_backFile_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
@@ -23,7 +23,7 @@ Public Class BackFileDownloadForm
         Me.Text = "過去ファイル ダウンロード"
 
 
-        Call StartupModule.Sync.Form_Show(Me, _assemblyName, SUB_NAME, 370, 310, 0, 0)
+        Call StartupModule.Sync.LoadFormSettings(Me, _assemblyName, SUB_NAME, 370, 310, 0, 0)
 
         Me.KeyPreview = True
         Call ClearStatus()
@@ -31,7 +31,7 @@ Public Class BackFileDownloadForm
         TitleLabel.Text = 調査中
         StatusBarLabel.Text = 調査中
 
-        ServerNameLabel.Text = StartupModule.Ini.ClientInfo.TsvCls(_serverIndex).Hjhk
+        ServerNameLabel.Text = StartupModule.Ini.Settings.Servers(_serverIndex).DisplayName
         DeleteFileLabel.Text = Path.GetFileName(_filePath)
 
         ' The list is filled on the first timer tick, not in Load, so the form appears with the
@@ -57,7 +57,7 @@ Public Class BackFileDownloadForm
             End If
         End If
 
-        Call StartupModule.Sync.Form_Hide(Me, _assemblyName, SUB_NAME)
+        Call StartupModule.Sync.SaveFormSettings(Me, _assemblyName, SUB_NAME)
         Me.Hide()
     End Sub
 
@@ -135,10 +135,10 @@ Public Class BackFileDownloadForm
 
             ' With TsvType 2 and an unmarked path, the file lands beside the original file.
             ' Otherwise it goes to maebaraiFolder.
-            If StartupModule.Ini.ClientInfo.TsvType = 2 And Not FileTransferModule.HasMarkedPath(_filePath) Then
+            If StartupModule.Ini.Settings.DownloadDestination = 2 And Not FileTransferModule.HasMarkedPath(_filePath) Then
                 LocalFolder = Path.GetDirectoryName(_filePath)
             Else
-                LocalFolder = AppGlobals.maebaraiFolder
+                LocalFolder = AppGlobals.DownloadFolder
             End If
 
 
@@ -215,9 +215,9 @@ Public Class BackFileDownloadForm
         For ii = 0 To fc1.Length - 1
             wtsvData &= fc1(ii).VersionNumber.ToString & "," & fc1(ii).ModifiedText & vbCrLf
         Next
-        rt1 = _gridLoader.DataGridView1_Mrege(Me.FileGrid, wtsvData, 1, 1, 1, Nothing)
+        rt1 = _gridLoader.egrDataGridViewSet(Me.FileGrid, wtsvData, 1, 1, 1, Nothing)
 
-        FileGrid.Font = New Font(StartupModule.Ini.ClientInfo.Gh_fontName, CSng(StartupModule.Ini.ClientInfo.Gh_FontSize))
+        FileGrid.Font = New Font(StartupModule.Ini.Settings.FontType, CSng(StartupModule.Ini.Settings.FontSize))
         FileGrid.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
 
         FileGrid.AutoResizeColumns()

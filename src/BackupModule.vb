@@ -24,9 +24,9 @@ Module BackupModule
 
         ' With no server URL configured, returns 0 before touching counters, batches or the web
         ' client.
-        If StartupModule.Ini.ClientInfo.Folders(ifolder).ServerUrl.Trim = "" Then Return 0
+        If StartupModule.Ini.Settings.Servers(ifolder).BasePath.Trim = "" Then Return 0
 
-        Dim clsOdbc As New OdbcRecordStore(AppGlobals.DbConnection)
+        Dim clsOdbc As New OdbcRecordStore(AppGlobals.MainConnection)
         Dim nRtn As Integer
         Dim errMsg As String
         Dim nExitCode As Integer
@@ -36,8 +36,8 @@ Module BackupModule
         nRtn = 0
         nExitCode = 0
 
-        Dim sFolderTokutei As String = StartupModule.Ini.ClientInfo.Folders(ifolder).WebFolderName
-        Dim sLot As String = clsMain.NewLotId()
+        Dim sFolderTokutei As String = StartupModule.Ini.Settings.Servers(ifolder).BackupSuffix
+        Dim sLot As String = clsMain.bmfGetTimeStamp()
 
         'ファイル名長さチェック
         Dim nIndex As Integer
@@ -46,8 +46,8 @@ Module BackupModule
         If ifolder = 0 Then
             For nIndex = 0 To 2
                 If FolderSettings.FolderSlots(nIndex).FolderPath.Trim <> "" Then
-                    nRtn = CheckFileNameLength(FolderSettings.FolderSlots(nIndex).FolderPath.Trim, FolderSettings.FolderSlots(nIndex).ExcludePatterns.Trim, _
-                                               FolderSettings.FolderSlots(nIndex).Wildcard.Trim, work_nErrCount_f, mainErrMsg, lblSub, blnUp)
+                    nRtn = CheckFileNameLength(FolderSettings.FolderSlots(nIndex).FolderPath.Trim, FolderSettings.FolderSlots(nIndex).ExcludeMask.Trim, _
+                                               FolderSettings.FolderSlots(nIndex).IncludeMask.Trim, work_nErrCount_f, mainErrMsg, lblSub, blnUp)
                     If nRtn < 0 Then
                         Return nRtn
                     End If
@@ -64,7 +64,7 @@ Module BackupModule
 
         ' Slots are reloaded from the config folder here, after the length check above has already
         ' read them.
-        nRtn = FolderSettings.LoadAllFolders(AppGlobals.ConfigFolder)
+        nRtn = FolderSettings.LoadAllFolders(AppGlobals.IniFilePath)
 
         'フォルダバックアップ開始
         clsMain.SetLabelText(lblSub, "フォルダーバックアップ開始。。")
@@ -72,7 +72,7 @@ Module BackupModule
         ' UploadFileCore and the deletion pass use the shared AppGlobals.WebClient, so it must be
         ' assigned before any slot is processed. It is cleared again only on the normal exit
         ' below.
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.ClientInfo.Folders(ifolder), "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(ifolder), "", "", "", False)
         WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
         AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
         AppGlobals.WebClient.ShowProgress = blnUp
@@ -85,15 +85,15 @@ Module BackupModule
                 nExitCode = 0
                 ' The lowered path is written back into the shared slot, so later readers of
                 ' FolderSlots see the lowered form.
-                FolderSettings.FolderSlots(nBatIndex).BatchPath = FolderSettings.FolderSlots(nBatIndex).BatchPath.Trim.ToLower
+                FolderSettings.FolderSlots(nBatIndex).BatchFile = FolderSettings.FolderSlots(nBatIndex).BatchFile.Trim.ToLower
 
-                If FolderSettings.FolderSlots(nBatIndex).BatchPath.Trim <> "" Then
+                If FolderSettings.FolderSlots(nBatIndex).BatchFile.Trim <> "" Then
 
-                    clsMain.SetLabelText(lblSub, CStr(nBatIndex + 1) & "バッチファイル実行 中。。File=" & FolderSettings.FolderSlots(nBatIndex).BatchPath)
+                    clsMain.SetLabelText(lblSub, CStr(nBatIndex + 1) & "バッチファイル実行 中。。File=" & FolderSettings.FolderSlots(nBatIndex).BatchFile)
 
-                    If Not System.IO.File.Exists(FolderSettings.FolderSlots(nBatIndex).BatchPath) Then
+                    If Not System.IO.File.Exists(FolderSettings.FolderSlots(nBatIndex).BatchFile) Then
                         work_nErrCount_f += 1
-                        errMsg = "バッチファイルが存在しませんでした。" & vbNewLine & "ファイル名=" & FolderSettings.FolderSlots(nBatIndex).BatchPath
+                        errMsg = "バッチファイルが存在しませんでした。" & vbNewLine & "ファイル名=" & FolderSettings.FolderSlots(nBatIndex).BatchFile
                         ' mainErrMsg is filled only when the caller passed a value, and each error
                         ' overwrites it, so only the latest message survives.
                         If Not IsNothing(mainErrMsg) Then
@@ -110,7 +110,7 @@ Module BackupModule
                         Dim objProc As System.Diagnostics.Process
 
                         objPsi = New System.Diagnostics.ProcessStartInfo
-                        objPsi.FileName = FolderSettings.FolderSlots(nBatIndex).BatchPath
+                        objPsi.FileName = FolderSettings.FolderSlots(nBatIndex).BatchFile
                         objPsi.Arguments = "" 'コマンド引数
                         objPsi.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
 
@@ -123,7 +123,7 @@ Module BackupModule
                     Catch ex As Exception
                         '^-- 例外が発生した時の処理
                         work_nErrCount_f += 1
-                        errMsg = "バッチファイルの実行に失敗" & vbNewLine & "ファイル名=" & FolderSettings.FolderSlots(nBatIndex).BatchPath & vbNewLine & ex.Message
+                        errMsg = "バッチファイルの実行に失敗" & vbNewLine & "ファイル名=" & FolderSettings.FolderSlots(nBatIndex).BatchFile & vbNewLine & ex.Message
                         If Not IsNothing(mainErrMsg) Then
                             mainErrMsg = errMsg
                         End If
@@ -143,7 +143,7 @@ Module BackupModule
                     '^-- エラー終了
 
                     work_nErrCount_f += 1
-                    errMsg = "バックアップバッチの実行に失敗 エラーを返した BatErrCode=" & nExitCode & vbNewLine & "ファイル名=" & FolderSettings.FolderSlots(nBatIndex).BatchPath & vbNewLine
+                    errMsg = "バックアップバッチの実行に失敗 エラーを返した BatErrCode=" & nExitCode & vbNewLine & "ファイル名=" & FolderSettings.FolderSlots(nBatIndex).BatchFile & vbNewLine
                     If Not IsNothing(mainErrMsg) Then
                         mainErrMsg = errMsg
                     Else
@@ -158,9 +158,9 @@ Module BackupModule
                     '^-- 正常終了　バックアップ処理へ
 
                     'アップロード処理　フォルダ指定
-                    nRtn = BackupFolderRows(ifolder, StartupModule.Ini.ClientInfo.Folders(ifolder).ServerUrl, nLocalSize, nFileCount, nBatIndex + 1, _
-                                            sLot, FolderSettings.FolderSlots(nBatIndex).FolderPath.Trim, FolderSettings.FolderSlots(nBatIndex).ExcludePatterns.Trim, _
-                                            FolderSettings.FolderSlots(nBatIndex).Wildcard.Trim, sFolderTokutei, work_nErrCount_f, mainErrMsg, nWebIndex, lblAct, lblSub, blnUp)
+                    nRtn = BackupFolderRows(ifolder, StartupModule.Ini.Settings.Servers(ifolder).BasePath, nLocalSize, nFileCount, nBatIndex + 1, _
+                                            sLot, FolderSettings.FolderSlots(nBatIndex).FolderPath.Trim, FolderSettings.FolderSlots(nBatIndex).ExcludeMask.Trim, _
+                                            FolderSettings.FolderSlots(nBatIndex).IncludeMask.Trim, sFolderTokutei, work_nErrCount_f, mainErrMsg, nWebIndex, lblAct, lblSub, blnUp)
                     ' -99998 (a backup folder is missing) and -99999 (stop requested) end the
                     ' whole run and skip the remaining slots. A slot that fails with -1 moves on
                     ' to the next slot.
@@ -177,11 +177,11 @@ Module BackupModule
         If bln_BaseMk Then
 
             'Fonline.mdb をバックアップ
-            Dim sCurDir As String = clsPath.NormalizeSeparator("/" & StartupModule.Ini.ClientInfo.Folders(ifolder).WebFolderName.Trim & "/^~!ac", "/")
+            Dim sCurDir As String = clsPath.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(ifolder).BackupSuffix.Trim & "/^~!ac", "/")
 
             Dim fnBaseMk As String = AppGlobals.WorkFolder & "Fonline.mdb"
 
-            nRtn = AccessBackup.BackupDatabase(ifolder, 0, sCurDir, fnBaseMk, AppGlobals.BackupWebFolder, errMsg, lblSub)
+            nRtn = AccessBackup.BackupDatabase(ifolder, 0, sCurDir, fnBaseMk, AppGlobals.MainDbPassword, errMsg, lblSub)
             If nRtn < 0 Then
                 MessageBox.Show("bakupOnline.mdb のバックアップに失敗しました。" & vbNewLine & errMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
@@ -277,18 +277,18 @@ Module BackupModule
 
         ' Resets the work flags, backs up one folder tree, then marks as deleted any registered
         ' files no longer found.
-        Dim clsOdbc As New OdbcRecordStore(AppGlobals.DbConnection)
+        Dim clsOdbc As New OdbcRecordStore(AppGlobals.MainConnection)
         Dim sql As String = ""
         Dim nRtn As Integer = 0
         Dim errMsg As String
         Dim nSubErrCount As Integer
-        Dim sServer As String = clsPath.ToServerName(serverUrl)
+        Dim sServer As String = clsPath.bzuMakeServerKey(serverUrl)
         Dim nSubFileCount As Integer
         Dim nSubSize As Long
         Dim FindNotInWildCard As String
         Dim FindWildCard As String
 
-        clsMain.SetLabelText(CStr(myIndex) & "：" & StartupModule.Ini.ClientInfo.DisplayName & "：フォルダ バックアップ DB検索開始", lblAct)
+        clsMain.SetLabelText(CStr(myIndex) & "：" & StartupModule.Ini.Settings.ReservedText1 & "：フォルダ バックアップ DB検索開始", lblAct)
         clsMain.SetLabelText("", lblSub)
 
         '作業フラグクリア
@@ -316,7 +316,7 @@ Module BackupModule
             Return -1
         End If
 
-        clsMain.SetLabelText(CStr(myIndex) & "：" & StartupModule.Ini.ClientInfo.DisplayName & "：フォルダ バックアップ開始", lblAct)
+        clsMain.SetLabelText(CStr(myIndex) & "：" & StartupModule.Ini.Settings.ReservedText1 & "：フォルダ バックアップ開始", lblAct)
 
         FindNotInWildCard = ""
         If notinPass = "" Then
@@ -350,7 +350,7 @@ Module BackupModule
         nErrCount += nSubErrCount
 
         '削除されたファイルの処理
-        If StartupModule.Ini.ClientInfo.TrackDeletedFiles Then
+        If StartupModule.Ini.Settings.SyncEnabled Then
             clsMain.SetLabelText(CStr(myIndex) & "削除されたファイル処理開始", lblAct)
 
             sql = ""
@@ -381,7 +381,7 @@ Module BackupModule
                         Application.DoEvents()
                         clsMain.SetLabelText("削除ファイr処理 " & clsOdbc.CurrentRecord.FullFileName, lblAct)
 
-                        nRtn = AppGlobals.WebClient.UploadSplitFile(clsOdbc.CurrentRecord.WebFileName, StartupModule.Ini.ClientInfo.Folders(ifolder).SplitSize, mainErrMsg)
+                        nRtn = AppGlobals.WebClient.UploadSplitFile(clsOdbc.CurrentRecord.WebFileName, StartupModule.Ini.Settings.Servers(ifolder).RetryCount, mainErrMsg)
 
                         clsOdbc.CurrentRecord.WorkNo = myIndex
                         clsOdbc.CurrentRecord.WorkFlag = 2
@@ -416,7 +416,7 @@ Module BackupModule
             End If
         End If
 
-        clsOdbc.Close(False)
+        clsOdbc.Dispose(False)
         Return 1
 
     End Function
@@ -486,11 +486,11 @@ Module BackupModule
 
             If clsFile.MatchesPatterns(pFileInfo.Name, mArrayNotIn, mArrayIn, True) Then
 
-                baseFolderPass = clsMain.TrimEndChar(baseFolderPass, "\").ToLower
+                baseFolderPass = clsMain.RemoveSuffix(baseFolderPass, "\").ToLower
                 wk_baseFolderPass = System.IO.Path.GetDirectoryName(pFileInfo.FullName).ToLower
-                folder = clsMain.GetSubFolder(wk_baseFolderPass, baseFolderPass)
+                folder = clsMain.RemovePrefix(wk_baseFolderPass, baseFolderPass)
 
-                clsMain.SetLabelText(StartupModule.Ini.ClientInfo.DisplayName & "：" & nWebIndex.ToString & " : " & CStr(nFileCount) & "：" & pFileInfo.Name, lblAct)
+                clsMain.SetLabelText(StartupModule.Ini.Settings.ReservedText1 & "：" & nWebIndex.ToString & " : " & CStr(nFileCount) & "：" & pFileInfo.Name, lblAct)
 
                 ' The local errMsg is passed as mainErrMsg. It is a String, never Nothing, so
                 ' every pop-up in UploadFileCore guarded by IsNothing(mainErrMsg) stays hidden
@@ -540,8 +540,8 @@ Module BackupModule
 
         ' The counter rises on every call, and the current-upload name is cleared once the core
         ' returns.
-        AppGlobals.UploadCounter += 1
-        AppGlobals.CurrentUploadName = AppGlobals.UploadPrefix & ":" & AppGlobals.UploadCounter.ToString & ":" & System.IO.Path.GetFileName(filepass)
+        AppGlobals.UploadedCount += 1
+        AppGlobals.CurrentUploadName = AppGlobals.HostPrefix & ":" & AppGlobals.UploadedCount.ToString & ":" & System.IO.Path.GetFileName(filepass)
 
         rtnValue = UploadFileCore(ifolder, serverUrl, filepass, pcode, workNo, baseFolderPass, sLot, nErrCount, mainErrMsg, lblSub)
 
@@ -582,9 +582,9 @@ Module BackupModule
 
         ' The remote path is built from the lowered local path under the slot's web folder. The
         ' compression extension is added only after the folder step below.
-        Dim webPath As String = clsPath.NormalizeSeparator("/" & StartupModule.Ini.ClientInfo.Folders(ifolder).WebFolderName.Trim & "/" & _
+        Dim webPath As String = clsPath.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(ifolder).BackupSuffix.Trim & "/" & _
                                                            AppGlobals.WebClient.NormalizePath(filepass.Trim.ToLower), "/")
-        sServer = clsPath.ToServerName(serverUrl)
+        sServer = clsPath.bzuMakeServerKey(serverUrl)
         sMsg = ""
         nRtn = 0
         zipPath = ""
@@ -597,7 +597,7 @@ Module BackupModule
         Dim zipExt As String
         webEntry = Nothing
         zipExt = ""
-        zipExt = FileTransferModule.GetExtensionByMode(StartupModule.Ini.ClientInfo.CompressMode)
+        zipExt = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
 
         StartupModule.Log.WriteLog(0, "ファイルアップロード処理 開始 " & filepass, "")
         StartupModule.Log.WriteTrace("File Up開始 " & filepass)
@@ -664,13 +664,13 @@ Module BackupModule
         StartupModule.Log.WriteLog(0, "wkWebFileName の存在確認 " & filepass, "")
         ' The remote entry fetched here is what the share-mode date comparison below reads through
         ' webEntry.
-        If StartupModule.Ini.ClientInfo.ShareMode And ifolder = 0 Then
+        If StartupModule.Ini.Settings.FileShareEnabled And ifolder = 0 Then
             nRtn = AppGlobals.WebClient.GetEntry(webPath, webEntry, Nothing, False, Nothing)
             If nRtn < 0 Then
                 mainErrMsg = AppGlobals.WebClient.LastErrorMessage
-                StartupModule.Log.WriteWebError(2, "Web DownLoad Error " & webPath, "")
-                StartupModule.Log.WriteErrorDetail("WebFile存在確認エラー" & vbNewLine & vbNewLine & "Err=" & mainErrMsg)
-                StartupModule.Log.FlushError()
+                StartupModule.Log.Write(2, "Web DownLoad Error " & webPath, "")
+                StartupModule.Log.WriteDetail("WebFile存在確認エラー" & vbNewLine & vbNewLine & "Err=" & mainErrMsg)
+                StartupModule.Log.WriteEnd()
                 clsMain.SetLabelText(lblSub, "")
                 nRtn = TransferLogQueries.InsertTransferLog(-1, clsFile.NormalizePath(filepass), 0, 0, "WebFile存在確認エラー   " & mainErrMsg, "")
                 MessageBox.Show("Webファイル存在確認エラー" & vbNewLine & vbNewLine & "File=" & webPath & vbNewLine & "" & vbNewLine & "" & vbNewLine & _
@@ -680,7 +680,7 @@ Module BackupModule
         End If
 
         '登録されたフォルダ以外のファイルは送信不可
-        If StartupModule.Ini.ClientInfo.ShareMode Then
+        If StartupModule.Ini.Settings.FileShareEnabled Then
             Dim blnFound As Boolean = False
             Dim nIndex As Integer
             For nIndex = 0 To 2
@@ -708,14 +708,14 @@ Module BackupModule
         'DBとの更新日時チェック
         StartupModule.Log.WriteLog(0, "DBとの更新日時チェック " & filepass, "")
         clsMain.SetLabelText(lblSub, " DBとの更新日時チェック中。 ")
-        clsOdbc = New OdbcRecordStore(AppGlobals.DbConnection)
+        clsOdbc = New OdbcRecordStore(AppGlobals.MainConnection)
         rec = Nothing
         ' The path is lowered before lookup, matching the lowered FullFileName written on insert
         ' below.
         filepass = filepass.Trim.ToLower
         nFound = clsOdbc.GetRecordByKey(sServer, pcode, filepass, rec)
         If nFound > 0 Then
-            If StartupModule.Ini.ClientInfo.ShareMode Then
+            If StartupModule.Ini.Settings.FileShareEnabled Then
                 Dim dtDb As DateTime
                 Dim dtWeb As DateTime
                 dtDb = Nothing
@@ -737,7 +737,7 @@ Module BackupModule
                         MessageBox.Show("更新されていません。" & vbNewLine & "バックアップの必要はありません。" & vbNewLine & vbNewLine & "File：" & _
                                         fileNameOnly & fileExt & vbNewLine & "UpDate：" & localDateText, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                     End If
-                    clsOdbc.Close(False)
+                    clsOdbc.Dispose(False)
                     nRtn = TransferLogQueries.InsertTransferLog(1, filepass, 0, 0, "変更、更新されていません。", "")
                     Return 0
                 End If
@@ -760,7 +760,7 @@ Module BackupModule
                     Else
                         MessageBox.Show(work_mainErrMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End If
-                    clsOdbc.Close(False)
+                    clsOdbc.Dispose(False)
                     nRtn = TransferLogQueries.InsertTransferLog(-1, filepass, 0, 0, work_mainErrMsg, "")
                     Return -1
                 End If
@@ -769,11 +769,11 @@ Module BackupModule
                 sMsg = "変更、更新されていません。 File=" & fileNameOnly & fileExt
                 StartupModule.Log.WriteLog(0, sMsg, "")
                 FileTransferModule.WriteLogEntry(0, serverUrl, fileNameOnly & fileExt, 1)
-                If IsNothing(mainErrMsg) AndAlso StartupModule.Ini.ClientInfo.ShowNotUpdatedMessage AndAlso ifolder = 0 Then
+                If IsNothing(mainErrMsg) AndAlso StartupModule.Ini.Settings.UpdateMessageDisplay AndAlso ifolder = 0 Then
                     MessageBox.Show("更新されていません。" & vbNewLine & "バックアップの必要はありません。" & vbNewLine & vbNewLine & "File：" & _
                                     fileNameOnly & fileExt & vbNewLine & "UpDate：" & localDateText, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
-                clsOdbc.Close(False)
+                clsOdbc.Dispose(False)
                 nRtn = TransferLogQueries.InsertTransferLog(1, filepass, 0, 0, "", "")
                 Return 0
             End If
@@ -820,7 +820,7 @@ Module BackupModule
         ' stored as WebFileName.
         webPath &= zipExt
         upStart = Environment.TickCount And Integer.MaxValue
-        nRtn = AppGlobals.WebClient.UploadInParts(webPath, zipPath, StartupModule.Ini.ClientInfo.Folders(ifolder).SplitSize, mainErrMsg)
+        nRtn = AppGlobals.WebClient.UploadInParts(webPath, zipPath, StartupModule.Ini.Settings.Servers(ifolder).RetryCount, mainErrMsg)
         upTime = (Environment.TickCount And Integer.MaxValue) - upStart
         ' upSize is the compressed temp file's size, not the local file's size.
         upSize = clsFile.GetFileSize(zipPath)
@@ -880,11 +880,11 @@ Module BackupModule
                 Else
                     MessageBox.Show(work_mainErrMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
-                clsOdbc.Close(False)
+                clsOdbc.Dispose(False)
                 Return -1
             End If
         Else
-            rec.ServerName = clsPath.ToServerName(serverUrl)
+            rec.SiteName = clsPath.bzuMakeServerKey(serverUrl)
             rec.Code = pcode
             rec.WorkNo = workNo
             rec.FullFileName = filepass.Trim.ToLower
@@ -920,16 +920,16 @@ Module BackupModule
                 Else
                     MessageBox.Show(work_mainErrMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 End If
-                clsOdbc.Close(False)
+                clsOdbc.Dispose(False)
                 Return -1
             End If
             ' The folder path is registered only for newly inserted rows, and its result is not
             ' checked.
-            nRtn = PathRegistry.RegisterFolderPath(rec.ServerName, rec.Code, rec.FullFileName)
+            nRtn = PathRegistry.RegisterFolderPath(rec.SiteName, rec.Code, rec.FullFileName)
         End If
 
         clsMain.SetLabelText(lblSub, " UpLoad 成功 ")
-        clsOdbc.Close(False)
+        clsOdbc.Dispose(False)
         endTick = Environment.TickCount And Integer.MaxValue
         StartupModule.Log.WriteLog(0, "UpLoad 成功 File=" & fileNameOnly & fileExt & "  時間=" & CStr(endTick - startTick) & " " & filepass, "")
         clsMain.SetLabelText(lblSub, "")

@@ -12,7 +12,7 @@ Friend Module AccessBackup
     Private ObjDAVUnit As New PathBuilder
 
     Public Function UploadAccessBackups(ByVal FuncNo As Integer, ByRef TotalSendByteCnt As Long, ByRef TotalCopyCnt As Long, ByRef TotalSendPacketCnt As Integer, ByRef ErrorCnt As Integer, ByRef LocalBackUp_Body As Object, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing, Optional ByRef LabelWebPath As System.Windows.Forms.Label = Nothing, Optional ByRef add As Boolean = True) As Integer
-        If StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive.Trim = "" Then
+        If StartupModule.Ini.Settings.Servers(FuncNo).BasePath.Trim = "" Then
             Exit Function
         End If
         Dim rtn As Integer = 0
@@ -21,17 +21,17 @@ Friend Module AccessBackup
         iCount = 0
 
         'クラス変数の初期化
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.ClientInfo.BackupItems(FuncNo), "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(FuncNo), "", "", "", False)
         'パスコードの設定
         Call WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
-        AppGlobals.WebClient.LogFilePath = AppGlobals.LogFileName
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
         AppGlobals.WebClient.ShowProgress = add
 
-        Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access フォルダ作成中。。。")
+        Call ObjFileTime.SetLabelText(Labelfile, StartupModule.Ini.Settings.Servers(FuncNo).DisplayName & "：Access フォルダ作成中。。。")
 
-        Call ObjFileTime.DisplayLabel(LabelWebPath, "")
+        Call ObjFileTime.SetLabelText(LabelWebPath, "")
 
-        WebPath = ObjDAVUnit.EncodePath("/" & StartupModule.Ini.ClientInfo.BackupItems(FuncNo).FolderName.Trim() & "/^~!ac", "/")
+        WebPath = ObjDAVUnit.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(FuncNo).BackupSuffix.Trim() & "/^~!ac", "/")
         rtn = AppGlobals.WebClient.CheckPathExists(WebPath, Nothing, True, False)
 
         If rtn < 0 Then
@@ -44,40 +44,40 @@ Friend Module AccessBackup
             Return -1
         End If
 
-        If StartupModule.Ini.ClientInfo.AccessFile1.Trim <> "" Then
+        If StartupModule.Ini.Settings.AccessDb1.Trim <> "" Then
             If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
-            Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access 設定１ アップロード中。。")
-            rtn = UploadAccessFile(FuncNo, 1, WebPath, StartupModule.Ini.ClientInfo.AccessFile1.Trim, StartupModule.Ini.ClientInfo.AccessOption1, LocalBackUp_Body, LabelWebPath)
+            Call ObjFileTime.SetLabelText(Labelfile, StartupModule.Ini.Settings.Servers(FuncNo).DisplayName & "：Access 設定１ アップロード中。。")
+            rtn = UploadAccessFile(FuncNo, 1, WebPath, StartupModule.Ini.Settings.AccessDb1.Trim, StartupModule.Ini.Settings.AccessPassword1, LocalBackUp_Body, LabelWebPath)
             If rtn >= 0 Then
                 iCount = iCount + 1
                 TotalSendPacketCnt = TotalSendPacketCnt + 1
-                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.ClientInfo.AccessFile1)
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.Settings.AccessDb1)
             End If
         End If
 
-        If StartupModule.Ini.ClientInfo.AccessFile2.Trim <> "" Then
+        If StartupModule.Ini.Settings.AccessDb2.Trim <> "" Then
             If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
-            Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access 設定２ アップロード中。。")
-            rtn = UploadAccessFile(FuncNo, 2, WebPath, StartupModule.Ini.ClientInfo.AccessFile2.Trim, StartupModule.Ini.ClientInfo.AccessOption2, LocalBackUp_Body, LabelWebPath)
+            Call ObjFileTime.SetLabelText(Labelfile, StartupModule.Ini.Settings.Servers(FuncNo).DisplayName & "：Access 設定２ アップロード中。。")
+            rtn = UploadAccessFile(FuncNo, 2, WebPath, StartupModule.Ini.Settings.AccessDb2.Trim, StartupModule.Ini.Settings.AccessPassword2, LocalBackUp_Body, LabelWebPath)
             If rtn >= 0 Then
                 iCount = iCount + 1
                 TotalSendPacketCnt = TotalSendPacketCnt + 1
-                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.ClientInfo.AccessFile2)
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.Settings.AccessDb2)
             End If
         End If
 
-        If StartupModule.Ini.ClientInfo.AccessFile3.Trim <> "" Then
+        If StartupModule.Ini.Settings.AccessDb3.Trim <> "" Then
             If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
-            Call ObjFileTime.DisplayLabel(Labelfile, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).DisplayName & "：Access 設定３ アップロード中。。")
-            rtn = UploadAccessFile(FuncNo, 3, WebPath, StartupModule.Ini.ClientInfo.AccessFile3.Trim, StartupModule.Ini.ClientInfo.AccessOption3, LocalBackUp_Body, LabelWebPath)
+            Call ObjFileTime.SetLabelText(Labelfile, StartupModule.Ini.Settings.Servers(FuncNo).DisplayName & "：Access 設定３ アップロード中。。")
+            rtn = UploadAccessFile(FuncNo, 3, WebPath, StartupModule.Ini.Settings.AccessDb3.Trim, StartupModule.Ini.Settings.AccessPassword3, LocalBackUp_Body, LabelWebPath)
             If rtn >= 0 Then
                 iCount = iCount + 1
                 TotalSendPacketCnt = TotalSendPacketCnt + 1
-                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.ClientInfo.AccessFile3)
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(StartupModule.Ini.Settings.AccessDb3)
             End If
         End If
-        Call ObjFileTime.DisplayLabel(Labelfile, "")
-        Call ObjFileTime.DisplayLabel(LabelWebPath, "")
+        Call ObjFileTime.SetLabelText(Labelfile, "")
+        Call ObjFileTime.SetLabelText(LabelWebPath, "")
 
         TotalSendByteCnt = AppGlobals.WebClient.BytesUploaded
         ErrorCnt = AppGlobals.WebClient.ErrorCount
@@ -119,7 +119,7 @@ Friend Module SqlServerBackup
         DatabasePathEXT = Path.GetFileNameWithoutExtension(BAKfname)
         DatabasePathStr = Path.GetExtension(BAKfname)
 
-        LocalFName = ObjCONV.BuildTempPath(AppGlobals.WorkDirectory & "\" & DatabasePathEXT & DatabasePathStr)
+        LocalFName = ObjCONV.NormalizePath(AppGlobals.WorkFolder & "\" & DatabasePathEXT & DatabasePathStr)
 
         Local_ZipName = ""
 
@@ -134,15 +134,15 @@ Friend Module SqlServerBackup
         Dim BepHashValue As String
         Dim extName As String = ""
 
-        extName = FileTransferModule.GetExtensionByMode(StartupModule.Ini.ClientInfo.CompressMode)
+        extName = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
         Local_ZipName = LocalFName & extName
-        BepHashValue = ObjDAVUnit.EncodePath(Local_DataBase_Dir & "/" & AppCode.ToString(), "/")
+        BepHashValue = ObjDAVUnit.CollapseSeparators(Local_DataBase_Dir & "/" & AppCode.ToString(), "/")
 
         StartupModule.Log.WriteSeparator("=")
         StartupModule.Log.Write(0, "SQLServer Up開始 " & Local_Backup_BAT, "")
 
         If FuncNo = 0 Then
-            Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  DataBase backup ファイル作成 中。。")
+            Call ObjFileTime.SetLabelText(Labelfile, "File=" & DatabasePathEXT & "  DataBase backup ファイル作成 中。。")
             Try
                 System.IO.File.Delete(BAKfname)
             Catch ex As Exception
@@ -222,7 +222,7 @@ Friend Module SqlServerBackup
         'データベースファイルを圧縮する
 
         If FuncNo = 0 Then
-            Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  ファイルコピー 中。。")
+            Call ObjFileTime.SetLabelText(Labelfile, "File=" & DatabasePathEXT & "  ファイルコピー 中。。")
             Try
                 File.Copy(BAKfname, LocalFName, True)
             Catch exp As Exception
@@ -230,7 +230,7 @@ Friend Module SqlServerBackup
                 StartupModule.Log.WriteDetail("Src=" & BAKfname)
                 StartupModule.Log.WriteDetail("Dst=" & LocalFName)
                 StartupModule.Log.WriteEnd()
-                Call ObjFileTime.DisplayLabel(Labelfile, "")
+                Call ObjFileTime.SetLabelText(Labelfile, "")
 
                 AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
                 BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, "作業フォルダへファイルコピー失敗    " & exp.Message, "")
@@ -238,14 +238,14 @@ Friend Module SqlServerBackup
                 UploadSqlServerBackup = -1
                 Exit Function
             End Try
-            Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  ファイル圧縮 中。。")
+            Call ObjFileTime.SetLabelText(Labelfile, "File=" & DatabasePathEXT & "  ファイル圧縮 中。。")
             BkupRowCount = FileTransferModule.UploadFile(LocalFName, Local_ZipName, LocalBackUp_Body, Labelfile)
 
             If BkupRowCount < 0 Then
                 StartupModule.Log.Write(2, "DB 暗号化、圧縮 Error", "")
                 StartupModule.Log.WriteDetail(CStr(LocalBackUp_Body))
                 StartupModule.Log.WriteEnd()
-                Call ObjFileTime.DisplayLabel(Labelfile, "")
+                Call ObjFileTime.SetLabelText(Labelfile, "")
                 AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
                 BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, 0, 0, CStr("圧縮暗号化失敗    " & LocalBackUp_Body), "")
                 UploadSqlServerBackup = -1
@@ -253,10 +253,10 @@ Friend Module SqlServerBackup
             End If
         End If
 
-        Call ObjFileTime.DisplayLabel(Labelfile, "File=" & DatabasePathEXT & "  Web UpLoad 中。。")
+        Call ObjFileTime.SetLabelText(Labelfile, "File=" & DatabasePathEXT & "  Web UpLoad 中。。")
 
         BkupRowCount = AppGlobals.WebClient.CreateDirectory(BepHashValue, Nothing, False)
-        WebPath = ObjDAVUnit.EncodePath(BepHashValue & "/" & DatabasePathEXT.ToLower() & DatabasePathStr.ToLower() & extName, "/")
+        WebPath = ObjDAVUnit.CollapseSeparators(BepHashValue & "/" & DatabasePathEXT.ToLower() & DatabasePathStr.ToLower() & extName, "/")
 
         StartupModule.Log.WriteDetail("Local  =" & Local_ZipName)
         StartupModule.Log.WriteDetail("Logical=" & WebPath)
@@ -267,7 +267,7 @@ Friend Module SqlServerBackup
 
         StartTime = System.Environment.TickCount And &H7FFFFFFF
 
-        BkupRowCount = AppGlobals.WebClient.UploadInParts(WebPath, Local_ZipName, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).PartSize, LocalBackUp_Body)
+        BkupRowCount = AppGlobals.WebClient.UploadInParts(WebPath, Local_ZipName, StartupModule.Ini.Settings.Servers(FuncNo).RetryCount, LocalBackUp_Body)
 
         ElapsedTime = (System.Environment.TickCount And &H7FFFFFFF) - StartTime
         SendBytes = (ObjCONV.GetFileSize(Local_ZipName))
@@ -276,7 +276,7 @@ Friend Module SqlServerBackup
             StartupModule.Log.Write(2, "Web UpLoad Error", "")
             StartupModule.Log.WriteDetail(CStr("ファイルアップロード 失敗" & vbCrLf & vbCrLf & "Err=" & LocalBackUp_Body))
             StartupModule.Log.WriteEnd()
-            Call ObjFileTime.DisplayLabel(Labelfile, "")
+            Call ObjFileTime.SetLabelText(Labelfile, "")
             BkupRowCount = TransferLogQueries.InsertTransferLog(-1, BAKfname, ElapsedTime, SendBytes, CStr("送信失敗   " & LocalBackUp_Body), "")
 
             UploadSqlServerBackup = -1
@@ -289,7 +289,7 @@ Friend Module SqlServerBackup
         lf = New FileInfo(BAKfname)
         FileSize = lf.Length
 
-        Dim dav010 As New OdbcRecordStore(AppGlobals.DbConnection)
+        Dim dav010 As New OdbcRecordStore(AppGlobals.MainConnection)
         Dim SPara As OdbcRecordStore.FileRecord
 
         Dim action_body As String
@@ -299,7 +299,7 @@ Friend Module SqlServerBackup
 
         Dim TmpCancelDate As String
 
-        action_body = ObjDAVUnit.DriveToServer(StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive)
+        action_body = ObjDAVUnit.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(FuncNo).BasePath)
         action_Logical_Path = ""
 
         rtn = 0
@@ -311,7 +311,7 @@ Friend Module SqlServerBackup
         If rtn < 0 Then
             ErrMessage = "dav010の 検索に失敗した。" & vbCrLf & "WebServer=" & action_body & " ファイル名=" & BAKfname
             StartupModule.Log.WriteError(2, "BkUp_UpLoad_SQLServer Error" & vbCrLf & ErrMessage, "")
-            Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive, ErrMessage, 1)
+            Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.Settings.Servers(FuncNo).BasePath, ErrMessage, 1)
             If Not IsNothing(LocalBackUp_Body) Then
                 LocalBackUp_Body = ErrMessage
             Else
@@ -344,7 +344,7 @@ Friend Module SqlServerBackup
             If BkupRowCount < 0 Then
                 ErrMessage = "dav010.wkfg = 1 の更新に失敗した。" & vbCrLf & "WebServer=" & action_body & " ファイル名=" & BAKfname
                 StartupModule.Log.WriteError(2, "BkUp_UpLoad_SQLServer Error" & vbCrLf & ErrMessage, "")
-                Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive, ErrMessage, 1)
+                Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.Settings.Servers(FuncNo).BasePath, ErrMessage, 1)
                 If Not IsNothing(LocalBackUp_Body) Then
                     LocalBackUp_Body = ErrMessage
                 Else
@@ -359,7 +359,7 @@ Friend Module SqlServerBackup
             'Do Insert
 
             With SPara
-                .ServerName = action_body
+                .SiteName = action_body
                 .Code = "0102"
                 .WorkNo = AppCode
                 .FullFileName = action_Server_File_Path
@@ -391,7 +391,7 @@ Friend Module SqlServerBackup
             If BkupRowCount < 0 Then
                 ErrMessage = "dav010.wkfg = 3.4（更新、新規） の挿入に失敗した。" & vbCrLf & "WebServer=" & action_body & "  ファイル名=" & BAKfname
                 StartupModule.Log.WriteError(2, "BkUp_UpLoad_SQLServer Error" & vbCrLf & ErrMessage, "")
-                Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.BackupItems(FuncNo).TargetDrive, ErrMessage, 1)
+                Call FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.Settings.Servers(FuncNo).BasePath, ErrMessage, 1)
                 If Not IsNothing(LocalBackUp_Body) Then
                     LocalBackUp_Body = ErrMessage
                 Else
@@ -401,7 +401,7 @@ Friend Module SqlServerBackup
                 UploadSqlServerBackup = -1
                 Exit Function
             End If
-            BkupRowCount = PathRegistry.RegisterFolderPath(SPara.ServerName, SPara.Code, SPara.FullFileName)
+            BkupRowCount = PathRegistry.RegisterFolderPath(SPara.SiteName, SPara.Code, SPara.FullFileName)
         End If
 
         dav010.Dispose(False)
@@ -409,9 +409,9 @@ Friend Module SqlServerBackup
         ' Stop計測ルーチン。
         Dim tmpNow_Time As Integer
         tmpNow_Time = System.Environment.TickCount And &H7FFFFFFF
-        StartupModule.Log.WriteInfo(0, "UpLoad 成功 File=" & DatabasePathEXT & "  時間=" & (tmpNow_Time - LoopCount), "")
+        StartupModule.Log.WriteLog(0, "UpLoad 成功 File=" & DatabasePathEXT & "  時間=" & (tmpNow_Time - LoopCount), "")
 
-        Call ObjFileTime.DisplayLabel(Labelfile, "")
+        Call ObjFileTime.SetLabelText(Labelfile, "")
         UploadSqlServerBackup = 1
 
     End Function

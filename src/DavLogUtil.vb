@@ -3,7 +3,7 @@ Public Class TransferLogBase
 End Class
 
 Public Module TransferLogQueries
-    Private sqlHelper As New SqlTextHelper
+    Private sqlHelper As New BackupSettings
 
     '-------------------------------------------------------------------------------
     'dav012送受信ログを表示する。
@@ -75,23 +75,23 @@ Public Module TransferLogQueries
         Dim wr12 As OdbcTableAccess.StoredRecord
 
         rt = 9
-        AppState.LogStore.ClearRecord(wr12)
-        wr12.SName = StartupModule.Ini.ClientInfo.SName
-        wr12.PCode = StartupModule.Ini.ClientInfo.PCode
+        AppGlobals.LogStore.ClearRecord(wr12)
+        wr12.SName = StartupModule.Ini.Settings.ReservedText1
+        wr12.PCode = StartupModule.Ini.Settings.ReservedText3
         wr12.FullFileName = fullFileName
-        wr12.SendDate = sqlHelper.GetNowStamp()
+        wr12.SendDate = sqlHelper.bmfGetTimeStamp()
         wr12.WkDevStr = ""
         wr12.Results = ""
-        wr12.WkDev = StartupModule.Ini.ClientInfo.WkDev
+        wr12.WkDev = StartupModule.Ini.Settings.ReservedNumber1
         wr12.Status = status
         wr12.TimeRequired = timeRequired
         wr12.FileName = System.IO.Path.GetFileName(fullFileName)
         wr12.SendSize = sendSize
-        wr12.Lot = StartupModule.Ini.ClientInfo.Lot
-        wr12.CallProgram = StartupModule.Ini.ClientInfo.CallProgram
+        wr12.Lot = StartupModule.Ini.Settings.ReservedText2
+        wr12.CallProgram = StartupModule.Ini.Settings.ReservedText4
         wr12.CName = SystemInformation.ComputerName
         wr12.ErrMsg = errMsg
-        wr12.RefWebDate = sqlHelper.FormatStamp(sqlHelper.GetNowStamp())
+        wr12.RefWebDate = sqlHelper.ToDateText(sqlHelper.bmfGetTimeStamp())
         wr12.Yo01 = sfn
         wr12.Yo02 = ""
         wr12.Yo03 = ""
@@ -139,7 +139,7 @@ Public Module TransferLogQueries
             wr12.RefUpdate = ""
         End Try
 
-        rt = AppState.LogStore.SaveRecord(wr12)
+        rt = AppGlobals.LogStore.SaveRecord(wr12)
 
         Return rt
 
@@ -162,7 +162,7 @@ Public Module TransferLogQueries
         sql = sql & "delete from dav012 "
         sql = sql & " where send_date <= '" & sso & "' "
         ' The result of ExecuteSql is returned to the caller as text.
-        wrtn = AppState.LogStore.ExecuteSql(sql)
+        wrtn = AppGlobals.LogStore.ExecuteSql(sql)
 
 
         Return CStr(wrtn)
@@ -172,7 +172,7 @@ Public Module TransferLogQueries
     'ログ整理
     '-------------------------------------------------------------------------------
     Public Function PurgeOldLogsInteractive(ByVal days As Integer, Optional ByRef lblMessage As System.Windows.Forms.Label = Nothing) As Integer
-        Dim cls12 As New OdbcTableAccess(AppState.Connection)
+        Dim cls12 As New OdbcTableAccess(AppGlobals.LogConnection)
         Dim wr12 As OdbcTableAccess.StoredRecord
 
         Dim nyu As Integer
@@ -195,7 +195,7 @@ Public Module TransferLogQueries
             Return 0
         End If
 
-        sqlHelper.ShowMessage(lblMessage, "ログ整理中。。。暫くお待ち下さい。")
+        sqlHelper.SetLabelText(lblMessage, "ログ整理中。。。暫くお待ち下さい。")
 
         sql = ""
         sql = sql & "delete from dav012 "
@@ -205,11 +205,11 @@ Public Module TransferLogQueries
         cls12.DisposeResources(False)
         ' Only a negative rt counts as failure. Deleting zero rows still reports completion.
         If rt < 0 Then
-            sqlHelper.ShowMessage(lblMessage, "ログ整理失敗。rt= " & rt)
+            sqlHelper.SetLabelText(lblMessage, "ログ整理失敗。rt= " & rt)
             Return rt
         End If
 
-        sqlHelper.ShowMessage(lblMessage, "ログ整理完了。")
+        sqlHelper.SetLabelText(lblMessage, "ログ整理完了。")
         MessageBox.Show("完了", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         Return rt

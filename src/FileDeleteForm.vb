@@ -7,12 +7,12 @@ Partial Public Class FileDeleteForm
     Public SelectedIndex As Integer = 0
     Public TargetFileName As String = ""
     Public DeleteSucceeded As Integer = 0
-    Public AppName As String = Startup.AppServices.Application.Info.AssemblyName
+    Public AppName As String = My.Application.Info.AssemblyName
     ''' <summary>
     ''' Same key for restoring on Load and saving on close.
     ''' </summary>
     Private Const wnd As String = "_DeleteFile"  '画面名用
-    Dim TextHelper As New SqlTextHelper
+    Dim TextHelper As New BackupSettings
 
     Public Sub New()
         InitializeComponent()
@@ -23,12 +23,12 @@ Partial Public Class FileDeleteForm
         Dim i As Integer = 0
         Me.Text = "ファイル削除処理"
         'フォーム位置の復元
-        StartupModule.Sync.Window位置復元(Me, AppName, wnd, 460, 240, 0, 0)
+        StartupModule.Sync.LoadFormSettings(Me, AppName, wnd, 460, 240, 0, 0)
 
         ' Lets the form's key handlers see keys before the focused control does.
         Me.KeyPreview = True                              'キー入力
 
-        Me.ServerNameLabel.Text = StartupModule.Ini.ClientInfo.mFileMeiCollection(Me.SelectedIndex).Server
+        Me.ServerNameLabel.Text = StartupModule.Ini.Settings.Servers(Me.SelectedIndex).DisplayName
         Me.DeleteFileLabel.Text = Me.TargetFileName
 
         ' Reset on every Load, so other synced storages are included unless unchecked.
@@ -47,9 +47,31 @@ Partial Public Class FileDeleteForm
         End If
 
         'フォーム位置の保存
-        StartupModule.Sync.Window位置保存(Me, AppName, wnd)
+        StartupModule.Sync.SaveFormSettings(Me, AppName, wnd)
 
         Me.Hide()
+    End Sub
+
+    Private Sub FileDeleteForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+
+        'Enter で次の項目へ（Shift+Enter で前へ）
+        If e.KeyCode = Keys.Enter Then
+
+            Select Case Me.ActiveControl.Name
+
+                Case "txt特記事項xxx"
+                    Exit Sub
+
+                Case "txt住棟メモxxx"
+                    Exit Sub
+
+                Case Else
+                    Me.SelectNextControl(Me.ActiveControl, e.Modifiers <> Keys.Shift, True, True, True)
+                    e.Handled = True
+
+            End Select
+        End If
+
     End Sub
 
     Private Sub FileDeleteForm_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress

@@ -192,7 +192,7 @@ Public Class FileSplitter
     Dim cnt As Integer = 0
 
     Application.DoEvents()
-    cf.SetStatus("ファイル名 解析 ファイルリスト取得中 ", p_Lbl)
+    cf.SetLabelText("ファイル名 解析 ファイルリスト取得中 ", p_Lbl)
 
     '一覧取得
     filePath = System.IO.Directory.GetFiles(SorceDir, "*", _
@@ -205,7 +205,7 @@ Public Class FileSplitter
     ' Every top-level file gets an entry, whether or not its name is recognised as a split part.
     For i = 0 To filePath.Length - 1
       '１ファイル取り出し
-      cf.SetStatus("ファイル名 解析中 " + CStr(i), p_Lbl)
+      cf.SetLabelText("ファイル名 解析中 " + CStr(i), p_Lbl)
 
       '構造体配列の拡張
       ReDim Preserve aWF(i)
@@ -249,7 +249,7 @@ Public Class FileSplitter
       ' Each base name is joined once, triggered by its part 1 entry. The join itself collects
       ' parts 1 to the highest number.
       If aWF(i).GroupId = enc And aWF(i).PartNumber = 1 Then
-        cf.SetStatus("ファイル結合中 " + CStr(cnt) + "   " + aWF(i).BaseName, p_Lbl)
+        cf.SetLabelText("ファイル結合中 " + CStr(cnt) + "   " + aWF(i).BaseName, p_Lbl)
         ret = Me.JoinSplitFile(SorceDir, aWF, enc, aWF(i).BaseName)
 
         ' Failed (-1) or empty (0) joins are skipped and the loop continues. With no success,
@@ -387,7 +387,7 @@ Public Class FileSplitter
     System.Windows.Forms.Application.DoEvents()
 
     For i As Integer = 0 To files.Length - 1
-      cf.SetStatus("ファイル復号中 " + CStr(cnt1) + "   " + files(i), p_Lbl)
+      cf.SetLabelText("ファイル復号中 " + CStr(cnt1) + "   " + files(i), p_Lbl)
       '入力ファイル
       Dim fIn As String = cs.NormalizePath(SorceDir + WorkFolderName + "\" + files(i))
       '出力先

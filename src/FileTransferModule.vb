@@ -65,7 +65,7 @@ Module FileTransferModule
 
     ' A password shorter than 10 characters counts as not registered. The method stops with -1
     ' before any file is written. The modal dialog blocks until the user closes it.
-    If StartupModule.Ini.ClientInfo.Password.Length < 10 Then
+    If StartupModule.Ini.Settings.UserPassword.Length < 10 Then
       MessageBox.Show("＜＜  Fonline  ＞＞" + vbCrLf + vbCrLf + "エラー" + vbCrLf + "まだ、パスワードが登録されていないので、処理を中止します。" + vbCrLf + vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
       Return -1
     End If
@@ -76,24 +76,24 @@ Module FileTransferModule
     Dim archiver As ZipArchiver = New ZipArchiver
     Dim result As Integer = 0
 
-    Select Case StartupModule.Ini.ClientInfo.ArchiveMode
+    Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
       Case 0
         ' Mode 0 overwrites an existing target, and result stays 0.
         File.Copy(sourcePath, targetPath, True)
       Case 1
         ' Same arguments as Case Else, so mode 1 and unknown modes pack identically.
-        result = ArchiveApi.PackFiles(targetPath, New String() {sourcePath}, StartupModule.Ini.ClientInfo.PackKey, StartupModule.Ini.ClientInfo.Password, 1, StartupModule.Ini.ClientInfo.NoCompressExtensions, "", lab, Nothing, Nothing, Nothing)
+        result = ArchiveApi.PackFiles(targetPath, New String() {sourcePath}, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, 1, StartupModule.Ini.Settings.NoCompressExtensions, "", lab, Nothing, Nothing, Nothing)
       Case 2
         ' The True fourth argument is the only difference from the RunArchive call in
         ' CopyFileToTarget, which passes False.
-        result = archiver.RunArchive(sourcePath, targetPath, StartupModule.Ini.ClientInfo.Password, True, useCompress, errMsg, lab, True)
+        result = archiver.RunArchive(sourcePath, targetPath, StartupModule.Ini.Settings.UserPassword, True, useCompress, errMsg, lab, True)
       Case 3
         ' The log labels mode 3 as double encryption. It differs from mode 1 only in passing 5
         ' instead of 1.
         StartupModule.Log.Write(0, "Fx暗号化開始(2重暗号) " + sourcePath, "")
-        result = ArchiveApi.PackFiles(targetPath, New String() {sourcePath}, StartupModule.Ini.ClientInfo.PackKey, StartupModule.Ini.ClientInfo.Password, 5, StartupModule.Ini.ClientInfo.NoCompressExtensions, "", lab, Nothing, Nothing, Nothing)
+        result = ArchiveApi.PackFiles(targetPath, New String() {sourcePath}, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, 5, StartupModule.Ini.Settings.NoCompressExtensions, "", lab, Nothing, Nothing, Nothing)
       Case Else
-        result = ArchiveApi.PackFiles(targetPath, New String() {sourcePath}, StartupModule.Ini.ClientInfo.PackKey, StartupModule.Ini.ClientInfo.Password, 1, StartupModule.Ini.ClientInfo.NoCompressExtensions, "", lab, Nothing, Nothing, Nothing)
+        result = ArchiveApi.PackFiles(targetPath, New String() {sourcePath}, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, 1, StartupModule.Ini.Settings.NoCompressExtensions, "", lab, Nothing, Nothing, Nothing)
     End Select
 
     ' Release runs after every mode, including those that never used the archiver.
@@ -112,7 +112,7 @@ Module FileTransferModule
     Dim result As Integer = 0
     useCompress = IsCompressTarget(targetPath)
 
-    Select Case StartupModule.Ini.ClientInfo.ArchiveMode
+    Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
       Case 0
         ' Copying a file onto itself fails. Paths equal apart from case and surrounding spaces
         ' are therefore left alone, and the method returns 0.
@@ -122,14 +122,14 @@ Module FileTransferModule
       Case 1
         ' Only the folder of targetPath is passed, so the file name part of targetPath is not
         ' used in modes 1 and 3.
-        result = ArchiveApi.UnpackFile(Path.GetDirectoryName(targetPath), sourcePath, StartupModule.Ini.ClientInfo.PackKey, StartupModule.Ini.ClientInfo.Password, lab, Nothing, Nothing, Nothing)
+        result = ArchiveApi.UnpackFile(Path.GetDirectoryName(targetPath), sourcePath, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, lab, Nothing, Nothing, Nothing)
       Case 2
-        result = archiver.RunArchive(sourcePath, targetPath, StartupModule.Ini.ClientInfo.Password, False, useCompress, errMsg, lab, True)
+        result = archiver.RunArchive(sourcePath, targetPath, StartupModule.Ini.Settings.UserPassword, False, useCompress, errMsg, lab, True)
       Case 3
-        result = ArchiveApi.UnpackFile(Path.GetDirectoryName(targetPath), sourcePath, StartupModule.Ini.ClientInfo.PackKey, StartupModule.Ini.ClientInfo.Password, lab, Nothing, Nothing, Nothing)
+        result = ArchiveApi.UnpackFile(Path.GetDirectoryName(targetPath), sourcePath, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, lab, Nothing, Nothing, Nothing)
       Case Else
         ' Unknown modes pass targetPath itself rather than its folder.
-        result = ArchiveApi.UnpackFile(targetPath, sourcePath, StartupModule.Ini.ClientInfo.PackKey, StartupModule.Ini.ClientInfo.Password, lab, Nothing, Nothing, Nothing)
+        result = ArchiveApi.UnpackFile(targetPath, sourcePath, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, lab, Nothing, Nothing, Nothing)
     End Select
 
     archiver.Release(False)
@@ -143,7 +143,7 @@ Module FileTransferModule
   Private Function IsCompressTarget(ByVal filePath As String) As Boolean
 
     ' With the list switched off, every file is compressed.
-    If Not StartupModule.Ini.ClientInfo.UseNoCompressList Then
+    If Not StartupModule.Ini.Settings.NoCompression Then
       Return True
     End If
 
@@ -154,9 +154,9 @@ Module FileTransferModule
     ' such as "JPG,PNG,".
     ext = stringTool.RemovePrefix(ext, ".")
     ext = ext.Trim.ToUpper
-    ext = stringTool.AddEnding(ext, ",")
+    ext = stringTool.EnsureEnding(ext, ",")
 
-    pos = StartupModule.Ini.ClientInfo.NoCompressExtensions.IndexOf(ext)
+    pos = StartupModule.Ini.Settings.NoCompressExtensions.IndexOf(ext)
     ' A hit anywhere in the list means the file is stored without compression.
     If pos >= 0 Then Return False
 
@@ -190,10 +190,10 @@ Module FileTransferModule
 
     End Select
 
-    Dim logFileName As String = pathTool.ShortName(filePath)
+    Dim logFileName As String = pathTool.bzuMakeServerKey(filePath)
     ' Padding with spaces before cutting to 10 characters keeps the column a fixed width. Short
     ' names are padded and longer ones are cut.
-    logFileName = stringTool.LeftOf(logFileName + "                     ", 10) + ","
+    logFileName = stringTool.TrimToLength(logFileName + "                     ", 10) + ","
 
     Dim tim As DateTime = DateTime.Now
     ' The timestamp has no year.
@@ -203,9 +203,9 @@ Module FileTransferModule
 
     ' A logKind of 1 goes to the standard log. Any other value goes to the error log.
     If logKind = 1 Then
-      fileTool.AppendText(AppGlobals.LogFile, ico, True, "shift_jis")
+      fileTool.AppendText(AppGlobals.UploadLogFile, ico, True, "shift_jis")
     Else
-      fileTool.AppendText(AppGlobals.ErrorLogFile, ico, True, "shift_jis")
+      fileTool.AppendText(AppGlobals.DownloadLogFile, ico, True, "shift_jis")
     End If
 
   End Sub
@@ -221,8 +221,8 @@ Module FileTransferModule
 
     Dim ico As String = CStr(0)
 
-    Dim logFileName As String = pathTool.ShortName(filePath)
-    logFileName = stringTool.LeftOf(logFileName + "                     ", 10) + ","
+    Dim logFileName As String = pathTool.bzuMakeServerKey(filePath)
+    logFileName = stringTool.TrimToLength(logFileName + "                     ", 10) + ","
 
     Dim tim As DateTime = DateTime.Now
     Dim datein As String = tim.ToString("MM/dd HH:mm:ss") + ","
@@ -233,9 +233,9 @@ Module FileTransferModule
     ico = ico + datein + logFileName + displayName + ","
 
     If logKind = 1 Then
-      fileTool.AppendText(AppGlobals.LogFile, ico, True, "shift_jis")
+      fileTool.AppendText(AppGlobals.UploadLogFile, ico, True, "shift_jis")
     Else
-      fileTool.AppendText(AppGlobals.ErrorLogFile, ico, True, "shift_jis")
+      fileTool.AppendText(AppGlobals.DownloadLogFile, ico, True, "shift_jis")
     End If
     Return
   End Sub
@@ -295,7 +295,7 @@ Module FileTransferModule
 
     ' An empty or root-only server folder only strips leading backslashes from fileName.
     If serverDir.Trim = "" Or serverDir.Trim = "\" Then
-      fileName = stringTool.RemoveLeading(fileName, "\")
+      fileName = stringTool.RemovePrefix(fileName, "\")
       Return fileName
     End If
 
@@ -306,7 +306,7 @@ Module FileTransferModule
     tmp = fileTool.NormalizePath(parentPath + "\" + stringTool.RemovePrefix(fileName, serverDir))
     tmp = NormalizeDrivePath(tmp)
     ' The result never starts with "\", so it can be joined under a server folder.
-    tmp = stringTool.RemoveLeading(tmp, "\")
+    tmp = stringTool.RemovePrefix(tmp, "\")
 
     Return tmp
 
@@ -336,7 +336,7 @@ Module FileTransferModule
 
     targetPath = targetPath.Trim
     ' Example: "\\srv\share\a" becomes "^srv\share\a".
-    If stringTool.LeftOf(targetPath, 2) = "\\" Then
+    If stringTool.TrimToLength(targetPath, 2) = "\\" Then
       targetPath = "^" + stringTool.RemoveLeft(targetPath, 2)
     End If
     ' Every ":\" is replaced, not only the first. Example: "C:\dir\f" becomes "C^d\dir\f".
@@ -352,7 +352,7 @@ Module FileTransferModule
 
     ' The password is trimmed before encryption. The section, subkey and key names here must
     ' match LoadPassword, and the same CryptKey is needed to read it back.
-    Dim retn As Integer = StartupModule.Sync.SetValue("Fonline" + AppGlobals.OemCode.ToString, "sys", "Pcv4Tnm", ConfigSerializer.Encrypt(StartupModule.CryptKey, password.Trim))
+    Dim retn As Integer = StartupModule.Sync.SaveSetting("Fonline" + AppGlobals.OemCode.ToString, "sys", "Pcv4Tnm", ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, password.Trim))
 
     Return retn
 
@@ -363,9 +363,9 @@ Module FileTransferModule
   '----------------------------------------------------
   Public Function LoadPassword() As String
 
-    Dim retn As String = CStr(StartupModule.Sync.GetValue("Fonline" + AppGlobals.OemCode.ToString, "sys", "Pcv4Tnm", ""))
+    Dim retn As String = CStr(StartupModule.Sync.GetSetting("Fonline" + AppGlobals.OemCode.ToString, "sys", "Pcv4Tnm", ""))
 
-    retn = ConfigSerializer.Decrypt(StartupModule.CryptKey, retn, False, False)
+    retn = ConfigSerializer.DecryptString128Bit(StartupModule.CryptKey, retn, False, False)
 
     Return retn
 
@@ -456,7 +456,7 @@ Module FileTransferModule
       sql += " where s_name = '" + s_Filename.Trim.Replace("'", "''") + "' "
     End If
 
-    ret = sqlRunner.ExecuteSql(AppGlobals.SecondConnection, sql, Nothing)
+    ret = sqlRunner.ExecuteSql(AppGlobals.LogConnection, sql, Nothing)
     If ret < 0 Then Return -1
 
     sql = ""
@@ -465,7 +465,7 @@ Module FileTransferModule
       sql += " where s_name = '" + s_Filename.Trim.Replace("'", "''") + "' "
     End If
 
-    ret = sqlRunner.ExecuteSql(AppGlobals.SecondConnection, sql, Nothing)
+    ret = sqlRunner.ExecuteSql(AppGlobals.LogConnection, sql, Nothing)
     If ret < 0 Then Return -1
 
 

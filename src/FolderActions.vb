@@ -31,7 +31,7 @@ Module FolderActions
     Function RestoreFolderFiles(ByVal plMsqOrder As Integer, ByVal pstrStartFolder As String, _
                               Optional ByRef fpoMsgLbl As Label = Nothing, Optional ByRef fpoMsgLbl1 As Label = Nothing) As Integer
         ' The server key is resolved once; its trimmed form is the s_name filter in the query.
-        Dim lstrServerKey As String = m_clsEnCode.strGetLocalServerKey(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_key)   'server key
+        Dim lstrServerKey As String = m_clsEnCode.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(plMsqOrder).BasePath)   'server key
 
         Dim lstrLocalPath_pre As String = ""                '対象ファイル のLocalPath取得前 のみ
 
@@ -60,29 +60,29 @@ Module FolderActions
         ' The folder is lowercased and trimmed, and strTrimEndChar is given "\" to drop, before it
         ' becomes the LIKE prefix and the base passed to ResolveRemotePath.
         pstrStartFolder = pstrStartFolder.ToLower().Trim()
-        pstrStartFolder = m_cmnFunc.strTrimEndChar(pstrStartFolder, "\")
+        pstrStartFolder = m_cmnFunc.RemoveSuffix(pstrStartFolder, "\")
 
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl)
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl1)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl1)
 
         ' Each run writes its own download log, named by timestamp, and that file is opened when
         ' the run ends.
-        lstrLogFname = "_" & m_cmnFunc.strGetDateTimeStamp()
+        lstrLogFname = "_" & m_cmnFunc.bmfGetTimeStamp()
 
-        AppGlobals.gstrWin32_DownLoadLog_fname = AppGlobals.gstrLogFileBase & "_DownLoadLog_" & lstrLogFname & ".txt"
+        AppGlobals.DownloadLogFile = AppGlobals.LogFolder & "_DownLoadLog_" & lstrLogFname & ".txt"
 
         '' 確認ダイアログ
         Dim lstrShori As String = ""
         ' Flag value 2 means restore to the original place; any other value restores under
         ' gstrWin32_HONBAN, and the dialog states which.
-        If StartupModule.Ini.ClientInfo.lbcolClientDownLoadFlg = 2 Then
+        If StartupModule.Ini.Settings.DownloadDestination = 2 Then
             lstrShori = "元の場所に戻す"
         Else
-            lstrShori = AppGlobals.gstrWin32_HONBAN
+            lstrShori = AppGlobals.DownloadFolder
         End If
 
         Dim lstrOsskakuninn As String = ""
-        If StartupModule.Ini.ClientInfo.lbColOsskakuninnFlg Then
+        If StartupModule.Ini.Settings.DownloadOverwrite Then
             lstrOsskakuninn = "上書する"
         Else
             lstrOsskakuninn = "名前を変えて残す。"
@@ -109,7 +109,7 @@ Module FolderActions
         lstrSQL += "  and  enabled = '1' "
         lstrSQL += " order by fullfname "
 
-        Dim lodbApplData As New OdbcRecordStore(AppGlobals.gcdbERPconnect)        'ODBCクラスの生成
+        Dim lodbApplData As New OdbcRecordStore(AppGlobals.MainConnection)        'ODBCクラスの生成
         Dim lodbRec As OdbcRecordStore.FileRecord                'ODBCの構造体
 
         ' A negative count is a reader error and returns -1; zero rows closes the reader and
@@ -126,7 +126,7 @@ Module FolderActions
             Exit Function
         End If
 
-        Dim lstrServer_Folder As String = m_clsEnCode.strGetLocalServerKey(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_key).Trim
+        Dim lstrServer_Folder As String = m_clsEnCode.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(plMsqOrder).BasePath).Trim
 
         ' TickCount is masked to a non-negative value. Elapsed is end minus start; 2500 ms is
         ' logged as 2 s, because CInt rounds 2.5 to the even number.
@@ -148,9 +148,9 @@ Module FolderActions
                 lintdwlrecs = lintdwlrecs + 1       '件数
                 ' チェック中のファイル名と件数を表示
                 System.Windows.Forms.Application.DoEvents()
-                lstrMsgWork = StartupModule.Ini.ClientInfo.CurrentServerKey & "：" & lintdwlrecs & " : " & Path.GetFileName(lodbApplData.CurrentRecord.FullFileName)
+                lstrMsgWork = StartupModule.Ini.Settings.ReservedText1 & "：" & lintdwlrecs & " : " & Path.GetFileName(lodbApplData.CurrentRecord.FullFileName)
                 ' 処理中メッセージ
-                m_cmnFunc.prStrMsg_disp(lstrMsgWork, fpoMsgLbl)
+                m_cmnFunc.SetLabelText(lstrMsgWork, fpoMsgLbl)
 
                 '中止チェック
                 If FileTransferModule.IsUpDnStopEnabled() Then
@@ -161,11 +161,11 @@ Module FolderActions
                 ' A path for which HasMarkedPath is true always goes under gstrWin32_HONBAN, even
                 ' in original-place mode. That target is gstrWin32_HONBAN plus the path
                 ' ResolveRemotePath returns for the record's folder.
-                If StartupModule.Ini.ClientInfo.lbcolClientDownLoadFlg = 2 And Not FileTransferModule.HasMarkedPath(lodbApplData.CurrentRecord.FullFileName) Then
+                If StartupModule.Ini.Settings.DownloadDestination = 2 And Not FileTransferModule.HasMarkedPath(lodbApplData.CurrentRecord.FullFileName) Then
                     '元の場所に戻す
                     lstrLocalPath_pre = Path.GetDirectoryName(lodbApplData.CurrentRecord.FullFileName)
                 Else
-                    lstrLocalPath_pre = m_clsFiles.strPrepareLocalFolder(AppGlobals.gstrWin32_HONBAN & "\" & _
+                    lstrLocalPath_pre = m_clsFiles.strPrepareLocalFolder(AppGlobals.DownloadFolder & "\" & _
                                     FileTransferModule.ResolveRemotePath( _
                                     Path.GetDirectoryName(lodbApplData.CurrentRecord.FullFileName), pstrStartFolder))
                 End If
@@ -188,11 +188,11 @@ Module FolderActions
             Dim lopenFolderDIr As String = ""
             ' The same rule as for each file picks the folder Explorer opens: the start folder
             ' only when restoring in place and it is not marked.
-            If StartupModule.Ini.ClientInfo.lbcolClientDownLoadFlg = 2 And Not FileTransferModule.HasMarkedPath(pstrStartFolder) Then
+            If StartupModule.Ini.Settings.DownloadDestination = 2 And Not FileTransferModule.HasMarkedPath(pstrStartFolder) Then
                 '元の場所に戻す、の場合
                 lopenFolderDIr = pstrStartFolder
             Else
-                lopenFolderDIr = AppGlobals.gstrWin32_HONBAN
+                lopenFolderDIr = AppGlobals.DownloadFolder
             End If
             Process.Start("EXPLORER.EXE", """" & lopenFolderDIr & """")
 
@@ -210,15 +210,15 @@ Module FolderActions
             "  Err=" & lintErrCnt, 0)
 
         '処理結果Log表示
-        Process.Start("""" & AppGlobals.gstrWin32_DownLoadLog_fname & """")
+        Process.Start("""" & AppGlobals.DownloadLogFile & """")
 
         If lbcolSbFlg Then
-            m_cmnFunc.prStrMsg_disp("強制停止 ", fpoMsgLbl)
-            m_cmnFunc.prStrMsg_disp("総件数= " & lintdwlrecs & "    エラー=" & lintErrCnt, fpoMsgLbl1)   '総件数ボックスへセット
+            m_cmnFunc.SetLabelText("強制停止 ", fpoMsgLbl)
+            m_cmnFunc.SetLabelText("総件数= " & lintdwlrecs & "    エラー=" & lintErrCnt, fpoMsgLbl1)   '総件数ボックスへセット
             MessageBox.Show("強制停止 " & vbCrLf & vbCrLf & "件数=" & lintdwlrecs & vbCrLf & "エラー=" & lintErrCnt, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
-            m_cmnFunc.prStrMsg_disp("ダウンロード 成功", fpoMsgLbl)
-            m_cmnFunc.prStrMsg_disp("総件数= " & lintdwlrecs & "    エラー=" & lintErrCnt, fpoMsgLbl1)   '総件数ボックスへセット
+            m_cmnFunc.SetLabelText("ダウンロード 成功", fpoMsgLbl)
+            m_cmnFunc.SetLabelText("総件数= " & lintdwlrecs & "    エラー=" & lintErrCnt, fpoMsgLbl1)   '総件数ボックスへセット
             MessageBox.Show("ダウンロード  完了" & vbCrLf & vbCrLf & "送件数=" & lintdwlrecs & vbCrLf & "エラー=" & lintErrCnt & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
@@ -244,7 +244,7 @@ Module FolderActions
 
         ' Logical delete: each matching row is kept, marked disabled and stamped in its history;
         ' it is not removed from the table.
-        Dim lstrServerKey As String = m_clsEnCode.strGetLocalServerKey(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_key)   'server key
+        Dim lstrServerKey As String = m_clsEnCode.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(plMsqOrder).BasePath)   'server key
         Dim lintErrCnt As Integer = 0                       'Function完了時のエラーcnt計
         Dim lstrLot As String                               '処理ロット
         Dim lstrMsgWork As String = ""
@@ -260,13 +260,13 @@ Module FolderActions
         lstrSQL = ""
         ' One lot stamp serves the whole run, so every row changed here has the same Lot and the
         ' same "D<lot>," history entry.
-        lstrLot = m_cmnFunc.strGetDateTimeStamp()
+        lstrLot = m_cmnFunc.bmfGetTimeStamp()
         lintDelCnt = 0
         ' Unlike the restore, no trailing "\" is removed from the folder here.
         pstrStartFolder = pstrStartFolder.ToLower().Trim()
 
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl)
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl1)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl1)
 
         '' 確認ダイアログ
         Dim lintShori As Integer
@@ -283,9 +283,9 @@ Module FolderActions
         End If
 
         'Web接続の準備
-        AppGlobals.gobjFTP_Options = New WebDavClient(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.gobjFTP_Options)
-        AppGlobals.gobjFTP_Options.LogFilePath = AppGlobals.gstrWebLogFile
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(plMsqOrder), "", "", "", False)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
         'データリーダにSELECTする
         lstrSQL = ""
@@ -295,7 +295,7 @@ Module FolderActions
         lstrSQL += "  and  enabled = '1' "
         lstrSQL += " order by fullfname "
 
-        Dim lodbApplData As New OdbcRecordStore(AppGlobals.gcdbERPconnect)        'ODBCクラスの生成
+        Dim lodbApplData As New OdbcRecordStore(AppGlobals.MainConnection)        'ODBCクラスの生成
         Dim lodbRec As OdbcRecordStore.FileRecord                'ODBCの構造体
 
         ' The query is the same as in the restore: enabled rows under the folder prefix for this
@@ -322,16 +322,16 @@ Module FolderActions
 
                 lstrMsgWork = lintdwlrecs & " : " & Path.GetFileName(lodbApplData.CurrentRecord.FullFileName)
                 ' 処理中メッセージ
-                m_cmnFunc.prStrMsg_disp(lstrMsgWork, fpoMsgLbl)
+                m_cmnFunc.SetLabelText(lstrMsgWork, fpoMsgLbl)
 
                 ' Timing covers only the web call for this record.
                 lintdwStartTime = Environment.TickCount And Integer.MaxValue
 
-                ' The web call takes the record's WebFileName and the server's s_split_size. A
+                ' The web call takes the record's WebFileName and the server's backup count. A
                 ' negative result is logged with LastErrorMessage and returns -1 at once; rows
                 ' already handled in this run stay logically deleted.
-                lintDelCnt = AppGlobals.gobjFTP_Options.UploadSplitFile(lodbApplData.CurrentRecord.WebFileName, _
-                                StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_split_size, Nothing)
+                lintDelCnt = AppGlobals.WebClient.UploadSplitFile(lodbApplData.CurrentRecord.WebFileName, _
+                                StartupModule.Ini.Settings.Servers(plMsqOrder).RetryCount, Nothing)
 
                 lintdwExecTime = (Environment.TickCount And Integer.MaxValue) - lintdwStartTime
                 ' The size is logged as 0 for a delete.
@@ -339,7 +339,7 @@ Module FolderActions
 
                 If lintDelCnt < 0 Then
                     lintDelCnt = TransferLogQueries.InsertTransferLog(-1, lodbApplData.CurrentRecord.FullFileName, lintdwExecTime, llongSize, _
-                                    "ファイル削除失敗   " & AppGlobals.gobjFTP_Options.LastErrorMessage, "")
+                                    "ファイル削除失敗   " & AppGlobals.WebClient.LastErrorMessage, "")
                     DeleteFolderLogical = -1
                     Exit Function
                 End If
@@ -368,8 +368,8 @@ Module FolderActions
                                     "DBの更新に失敗しました。" & vbCrLf & vbCrLf & _
                                     lintdwlrecs & " : " & Path.GetFileName(lodbApplData.CurrentRecord.FullFileName), _
                                     "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                    m_cmnFunc.prStrMsg_disp("", fpoMsgLbl)
-                    m_cmnFunc.prStrMsg_disp("" & lintdwlrecs, fpoMsgLbl1)
+                    m_cmnFunc.SetLabelText("", fpoMsgLbl)
+                    m_cmnFunc.SetLabelText("" & lintdwlrecs, fpoMsgLbl1)
                     DeleteFolderLogical = -1
                     Exit Function
                 End If
@@ -384,8 +384,8 @@ Module FolderActions
 
         ' This point is also reached after an exception, and the success message then shows the
         ' rows done before it.
-        m_cmnFunc.prStrMsg_disp("フォルダ削除 成功", fpoMsgLbl)
-        m_cmnFunc.prStrMsg_disp("件数= " & lintdwlrecs, fpoMsgLbl1)   '総件数ボックスへセット
+        m_cmnFunc.SetLabelText("フォルダ削除 成功", fpoMsgLbl)
+        m_cmnFunc.SetLabelText("件数= " & lintdwlrecs, fpoMsgLbl1)   '総件数ボックスへセット
         MessageBox.Show("フォルダ  削除  完了" & vbCrLf & vbCrLf & "件数= " & lintdwlrecs, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
 
         DeleteFolderLogical = lintdwlrecs
@@ -414,7 +414,7 @@ Module FolderActions
         Dim lintdwlrecs As Long               'rec数
         Dim lintdwExecTime As Integer
 
-        Dim lstrServerKey As String = m_clsEnCode.strGetLocalServerKey(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_key)   'server key
+        Dim lstrServerKey As String = m_clsEnCode.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(plMsqOrder).BasePath)   'server key
         Dim lintdwStartTime As Integer
         Dim lintErrCnt As Integer = 0                       'Function完了時のエラーcnt計
         Dim lstrMsgWork As String = ""
@@ -424,11 +424,11 @@ Module FolderActions
         ' Only the path is lowercased; the folder code is only trimmed where it is used.
         pstrFRFolder = pstrFRFolder.ToLower().Trim()
 
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl)
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl1)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl1)
 
         '処理中メッセージ
-        m_cmnFunc.prStrMsg_disp("フォルダ 物理削除 開始", fpoMsgLbl)
+        m_cmnFunc.SetLabelText("フォルダ 物理削除 開始", fpoMsgLbl)
 
         '確認ダイアログ
         lintDelKakunin = MessageBox.Show("＜＜ 物理削除 ＞＞" & vbCrLf & vbCrLf & _
@@ -440,17 +440,17 @@ Module FolderActions
         ' Declining clears the start message and returns 0 without touching the web store or the
         ' database.
         If lintDelKakunin <> MsgBoxResult.Yes Then
-            m_cmnFunc.prStrMsg_disp("", fpoMsgLbl)
+            m_cmnFunc.SetLabelText("", fpoMsgLbl)
             Exit Function
         End If
 
         'Web接続の準備
-        AppGlobals.gobjFTP_Options = New WebDavClient(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.gobjFTP_Options)
-        AppGlobals.gobjFTP_Options.LogFilePath = AppGlobals.gstrWebLogFile
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(plMsqOrder), "", "", "", False)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
         '削除フォルダ名の生成
-        Dim lstrSRVPD_Name As String = m_clsEnCode.strSFTP_ExeFilePath("/" & StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_start_folder.Trim & "/" & AppGlobals.gobjFTP_Options.NormalizePath(pstrFRFolder), "/")
+        Dim lstrSRVPD_Name As String = m_clsEnCode.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(plMsqOrder).BackupSuffix.Trim & "/" & AppGlobals.WebClient.NormalizePath(pstrFRFolder), "/")
 
         ' The web path joins the server's start folder with the normalized folder path, and timing
         ' covers only the directory delete.
@@ -458,7 +458,7 @@ Module FolderActions
 
         ' The web directory is deleted first, in one call. Database rows are removed only after it
         ' succeeds, so a web failure leaves the database as it was.
-        lbcolDelCnt = AppGlobals.gobjFTP_Options.DeleteDirectory(lstrSRVPD_Name, Nothing, False)
+        lbcolDelCnt = AppGlobals.WebClient.DeleteDirectory(lstrSRVPD_Name, Nothing, False)
 
         lintdwExecTime = (Environment.TickCount And Integer.MaxValue) - lintdwStartTime
         ' No record count exists for a folder delete, so 0 is logged.
@@ -466,11 +466,11 @@ Module FolderActions
 
         If lbcolDelCnt < 0 Then
             MessageBox.Show("＜＜ エラー＞＞" & vbCrLf & vbCrLf & vbCrLf & "フォルダの削除に失敗しました。" & vbCrLf & vbCrLf & _
-                            "Status=" & CInt(AppGlobals.gobjFTP_Options.StatusCode) & vbCrLf & _
-                            "Error =" & AppGlobals.gobjFTP_Options.LastErrorMessage & vbCrLf & vbCrLf, _
+                            "Status=" & CInt(AppGlobals.WebClient.StatusCode) & vbCrLf & _
+                            "Error =" & AppGlobals.WebClient.LastErrorMessage & vbCrLf & vbCrLf, _
                             "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            lbcolDelCnt = TransferLogQueries.InsertTransferLog(-1, pstrFRFolder, lintdwExecTime, lintdwlrecs, "フォルダ物理削除 失敗   " & AppGlobals.gobjFTP_Options.LastErrorMessage, "")
-            m_cmnFunc.prStrMsg_disp("フォルダ 物理削除 失敗", fpoMsgLbl)
+            lbcolDelCnt = TransferLogQueries.InsertTransferLog(-1, pstrFRFolder, lintdwExecTime, lintdwlrecs, "フォルダ物理削除 失敗   " & AppGlobals.WebClient.LastErrorMessage, "")
+            m_cmnFunc.SetLabelText("フォルダ 物理削除 失敗", fpoMsgLbl)
             Return -1
         End If
 
@@ -483,7 +483,7 @@ Module FolderActions
         lstrSQL = lstrSQL + "where  s_name ='" & lstrServerKey.Trim().Replace("'", "''") & "' "
         lstrSQL = lstrSQL + "  and  p_code ='" & pstrStartFolder.Trim().Replace("'", "''") & "' "
         lstrSQL = lstrSQL + "  and  fullfname like '" & pstrFRFolder.Replace("'", "''") & "%' "
-        lbcolDelCnt = m_dcRsvc.execSQL(AppGlobals.gcdbERPconnect, lstrSQL, Nothing)
+        lbcolDelCnt = m_dcRsvc.ExecuteSql(AppGlobals.MainConnection, lstrSQL, Nothing)
         ' A failed delete returns -1 after the web folder is already gone, and PathRegistry is not
         ' called.
         If lbcolDelCnt < 0 Then
@@ -493,8 +493,8 @@ Module FolderActions
         '' ＜＜対象Tableのフォルダ削除＞＞
         lbcolDelCnt = PathRegistry.DeleteFolderRecords(lstrServerKey.Trim(), pstrStartFolder.Trim(), pstrFRFolder)
 
-        m_cmnFunc.prStrMsg_disp("フォルダ 物理削除 成功", fpoMsgLbl)
-        m_cmnFunc.prStrMsg_disp("", fpoMsgLbl1)
+        m_cmnFunc.SetLabelText("フォルダ 物理削除 成功", fpoMsgLbl)
+        m_cmnFunc.SetLabelText("", fpoMsgLbl1)
 
         MessageBox.Show("フォルダ  物理削除  完了", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
 

@@ -35,32 +35,32 @@ Public Module FolderSyncService
         If Del = True Then
             Local.CreateTable()
             Dim sSql As String
-            ' The site code without hyphens is the s_name key. It must match S_name_C in
+            ' The server key of BasePath is the s_name key. It must match S_name_C in
             ' SyncFileEntry or the walk inserts rows this delete never touches.
-            sSql = "Delete from dav010 where s_name = '" & Replace(date_.RemoveHyphens(StartupModule.Ini.ClientInfo.Sites(Index).SiteCode), "'", "''") & "' "
+            sSql = "Delete from dav010 where s_name = '" & Replace(date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath), "'", "''") & "' "
             L_Update = Local.ExecuteSql(sSql)
         End If
 
         ' グローバル変数に現在の s_name を設定する。
-        StartupModule.Ini.ClientInfo.ServerName = date_.RemoveHyphens(StartupModule.Ini.ClientInfo.Sites(Index).SiteCode)
-        StartupModule.Ini.ClientInfo.VersionNo = "9999"
-        StartupModule.Ini.ClientInfo.ThreadNo = 9
+        StartupModule.Ini.Settings.ReservedText1 = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = "9999"
+        StartupModule.Ini.Settings.ReservedNumber1 = 9
 
         ' SyncFolderTree and SyncFileEntry read AppGlobals.WebClient, so it must be built and
         ' configured before the walk starts.
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.ClientInfo.Sites(Index), "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(Index), "", "", "", False)
 
         WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
-        AppGlobals.WebClient.LogFilePath = AppGlobals.LogFile
+        AppGlobals.WebClient.LogFilePath = AppGlobals.UploadLogFile
 
-        string_.ShowStatus(StartupModule.Ini.ClientInfo.ServerName, LB1)
+        string_.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
 
         ' The log day is taken once here and passed down. Every folder and row of this run
         ' then carries the same day, even if LogDay would return another value later.
-        L_Update = SyncFolderTree(Index, Local, Folder, Nothing, LB2, 0, string_.LogDay())
+        L_Update = SyncFolderTree(Index, Local, Folder, Nothing, LB2, 0, string_.bmfGetTimeStamp())
 
         ' The store is closed whatever the walk returned.
-        Local.Close(False)
+        Local.Dispose(False)
 
         Return L_Update
 
@@ -81,8 +81,8 @@ Public Module FolderSyncService
 
         ' Rec holds the raw listing of Folder. Clnt gets one entry per distinct BaseName of
         ' Kind 1, built by the merge below.
-        Dim Rec() As RemoteEntry = {}      'Web Server File情報
-        Dim Clnt() As RemoteEntry = {}     'Client の File 情報
+        Dim Rec() As WebDavClient.RemoteEntry = {}      'Web Server File情報
+        Dim Clnt() As WebDavClient.RemoteEntry = {}     'Client の File 情報
 
         Dim Local As OdbcRecordStore.FileRecord = Nothing
 
@@ -96,9 +96,9 @@ Public Module FolderSyncService
         ' A blank sLogDay falls back to a fresh LogDay, so a direct call still sets
         ' CurrentLogDay.
         If sLogDay.Trim() <> "" Then
-            StartupModule.Ini.ClientInfo.CurrentLogDay = sLogDay.Trim()
+            StartupModule.Ini.Settings.ReservedText2 = sLogDay.Trim()
         Else
-            StartupModule.Ini.ClientInfo.CurrentLogDay = string_.LogDay()
+            StartupModule.Ini.Settings.ReservedText2 = string_.bmfGetTimeStamp()
         End If
 
         ' *****************************************
@@ -121,7 +121,7 @@ Public Module FolderSyncService
         '              *********************
         '              ** Client DB Insert **
         '              *********************
-        string_.ShowStatus("ファイルリストDB書込み中", LB2)
+        string_.SetLabelText("ファイルリストDB書込み中", LB2)
 
         L_Update = 0
 
@@ -168,7 +168,7 @@ Public Module FolderSyncService
         For L_Cnt = 0 To Clnt.Length - 1
             ' All files of this folder are written before any subfolder is listed. The first
             ' failure ends the whole walk with -1.
-            RC = SyncFileEntry(Index, Connect, Clnt(L_Cnt), StartupModule.Ini.ClientInfo.CurrentLogDay, Cnt)
+            RC = SyncFileEntry(Index, Connect, Clnt(L_Cnt), StartupModule.Ini.Settings.ReservedText2, Cnt)
 
             If RC < 0 Then
                 Return -1
@@ -200,7 +200,7 @@ Public Module FolderSyncService
 
     Public Function SyncFileEntry(ByVal Index As Integer, _
                                   ByRef Connect As OdbcConnection, _
-                                  ByRef Local As RemoteEntry, _
+                                  ByRef Local As WebDavClient.RemoteEntry, _
                                   Optional ByVal sLogDay As String = "", _
                                   Optional ByVal Cnt As Integer = 0) As Integer
 
@@ -208,7 +208,7 @@ Public Module FolderSyncService
         ' is written with depth 0 and the log day from LogDay.
         Dim Store As New OdbcRecordStore(Connect)
         Dim RC As Integer = SyncFileEntry(Index, Store, Local, "", 0)
-        Store.Close(False)
+        Store.Dispose(False)
         Return RC
 
     End Function
@@ -221,7 +221,7 @@ Public Module FolderSyncService
     '
     Public Function SyncFileEntry(ByVal Index As Integer, _
                                   ByRef Connect As OdbcRecordStore, _
-                                  ByRef Local As RemoteEntry, _
+                                  ByRef Local As WebDavClient.RemoteEntry, _
                                   Optional ByVal sLogDay As String = "", _
                                   Optional ByVal Cnt As Integer = 0) As Integer
 
@@ -236,7 +236,7 @@ Public Module FolderSyncService
 
         ' The row key is site, kind code and local path. SyncFolderTreeByDate derives the path
         ' the same way; both must change together, or its deletes miss the rows written here.
-        Dim S_name_C As String = date_.RemoveHyphens(StartupModule.Ini.ClientInfo.Sites(Index).SiteCode)
+        Dim S_name_C As String = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
 
         Fullfname_C = ""
         Kind_Cnt = ""
@@ -244,7 +244,7 @@ Public Module FolderSyncService
 
         ' A blank log day is replaced by LogDay.
         If sLogDay.Trim() = "" Then
-            sLogDay = string_.LogDay()
+            sLogDay = string_.bmfGetTimeStamp()
         End If
 
         ' *******************
@@ -254,15 +254,15 @@ Public Module FolderSyncService
 
         ' In archive mode the .zip and .Fx endings are removed, in that order, so the key
         ' names the file without them.
-        If StartupModule.Ini.ClientInfo.ArchiveMode <> 0 Then
+        If StartupModule.Ini.Settings.CompareBarcodeFlag <> 0 Then
             Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".zip")
             Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".Fx")
         End If
 
         ' The server folder is mapped under the site's LocalRoot.
-        Dim Folder_C As String = AppGlobals.WebClient.ToLocalPath(Local.RootRelativePath, "/" & StartupModule.Ini.ClientInfo.Sites(Index).LocalRoot)
+        Dim Folder_C As String = AppGlobals.WebClient.ToLocalPath(Local.RootRelativePath, "/" & StartupModule.Ini.Settings.Servers(Index).BackupSuffix)
 
-        Fullfname_C = file.CleanPath(Folder_C & "\" & Fullfname_C)
+        Fullfname_C = file.NormalizePath(Folder_C & "\" & Fullfname_C)
 
         ' The kind code comes from the folder path. "~!db" is checked last, so a path holding
         ' both markers gets 0102.
@@ -353,7 +353,7 @@ Public Module FolderSyncService
                 RecLocal.IsEnabled = "0"
             End If
 
-            RecLocal.LastUpdate = CInt(string_.DateNumber(DateTime.Now))
+            RecLocal.LastUpdate = CInt(string_.bntGetSecondsNo(DateTime.Now))
 
             If RecLocal.WebFileName.Substring(0, 1) <> "/" Then
                 RecLocal.WebFileName = "/" & RecLocal.WebFileName
@@ -397,21 +397,21 @@ Public Module FolderSyncService
         Dim L_Update As Integer = 0
 
         ' グローバル変数に現在の s_name を設定する。
-        StartupModule.Ini.ClientInfo.ServerName = date_.RemoveHyphens(StartupModule.Ini.ClientInfo.Sites(Index).SiteCode)
-        StartupModule.Ini.ClientInfo.VersionNo = "9999"
-        StartupModule.Ini.ClientInfo.ThreadNo = 9
+        StartupModule.Ini.Settings.ReservedText1 = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = "9999"
+        StartupModule.Ini.Settings.ReservedNumber1 = 9
 
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.ClientInfo.Sites(Index), "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(Index), "", "", "", False)
 
         WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
-        AppGlobals.WebClient.LogFilePath = AppGlobals.LogFile
+        AppGlobals.WebClient.LogFilePath = AppGlobals.UploadLogFile
 
-        string_.ShowStatus(StartupModule.Ini.ClientInfo.ServerName, LB1)
+        string_.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
 
         ' The log day is taken once and passed down, as in SyncFolderEntry.
-        L_Update = SyncFolderTreeByDate(Index, Local, Folder, LogDay, BackUp_Day, Nothing, LB2, 0, string_.LogDay())
+        L_Update = SyncFolderTreeByDate(Index, Local, Folder, LogDay, BackUp_Day, Nothing, LB2, 0, string_.bmfGetTimeStamp())
 
-        Local.Close(False)
+        Local.Dispose(False)
 
         Return L_Update
 
@@ -426,8 +426,8 @@ Public Module FolderSyncService
                                          Optional ByRef LB2 As Label = Nothing, _
                                          Optional ByVal Cnt As Integer = 0, _
                                          Optional ByVal sLogDay As String = "") As Integer
-        Dim Rec() As RemoteEntry = {}      'Web Server File情報
-        Dim Clnt() As RemoteEntry = {}     'Client の File 情報
+        Dim Rec() As WebDavClient.RemoteEntry = {}      'Web Server File情報
+        Dim Clnt() As WebDavClient.RemoteEntry = {}     'Client の File 情報
 
         Dim Local As OdbcRecordStore.FileRecord = Nothing
 
@@ -440,9 +440,9 @@ Public Module FolderSyncService
         Cnt += 1
 
         If sLogDay.Trim() <> "" Then
-            StartupModule.Ini.ClientInfo.CurrentLogDay = sLogDay.Trim()
+            StartupModule.Ini.Settings.ReservedText2 = sLogDay.Trim()
         Else
-            StartupModule.Ini.ClientInfo.CurrentLogDay = string_.LogDay()
+            StartupModule.Ini.Settings.ReservedText2 = string_.bmfGetTimeStamp()
         End If
 
         'Web Server の Dir(folder) 情報を取得する。
@@ -511,7 +511,7 @@ Public Module FolderSyncService
             If Rec(L_Cnt).PartCount > 0 AndAlso (Rec(L_Cnt).PartCount > LogDay Or Rec(L_Cnt).ModifiedAt < BackUp_Day) Then
 
                 ' DeleteFile takes FullPath with the site's BaseUrl prefix removed.
-                sDelFile = string_.RemovePrefix(Rec(L_Cnt).FullPath, StartupModule.Ini.ClientInfo.Sites(Index).BaseUrl)
+                sDelFile = string_.RemovePrefix(Rec(L_Cnt).FullPath, StartupModule.Ini.Settings.Servers(Index).BasePath)
 
                 ' The server file is removed before its row. A failed server delete leaves the
                 ' row, and a failed row delete leaves a row whose file is gone.
@@ -534,18 +534,18 @@ Public Module FolderSyncService
 
                     ' 条件に該当するデータがあれば、データを削除する
                     If Part_Cnt > 0 Then
-                        S_name_C = date_.RemoveHyphens(StartupModule.Ini.ClientInfo.Sites(Index).SiteCode)
+                        S_name_C = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
 
                         Fullfname_C = AppGlobals.WebClient.ToLocalPath(Rec(L_Cnt).BaseName, "")
 
-                        If StartupModule.Ini.ClientInfo.ArchiveMode <> 0 Then
+                        If StartupModule.Ini.Settings.CompareBarcodeFlag <> 0 Then
                             Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".zip")
                             Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".Fx")
                         End If
 
-                        Folder_C = AppGlobals.WebClient.ToLocalPath(Rec(L_Cnt).RootRelativePath, "/" & StartupModule.Ini.ClientInfo.Sites(Index).LocalRoot)
+                        Folder_C = AppGlobals.WebClient.ToLocalPath(Rec(L_Cnt).RootRelativePath, "/" & StartupModule.Ini.Settings.Servers(Index).BackupSuffix)
 
-                        Fullfname_C = file.CleanPath(Folder_C & "\" & Fullfname_C)
+                        Fullfname_C = file.NormalizePath(Folder_C & "\" & Fullfname_C)
 
                         ' The path is built as in SyncFileEntry. The delete matches site and
                         ' path only, so rows of every kind code with that path go.

@@ -7,6 +7,11 @@ Partial Public Class HttpProgressForm
         AddHandler Me.Load, AddressOf HttpProgressForm_Load
     End Sub
 
+    Private Sub HttpProgressForm_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        StatusTitleLabel.Text = StatusMessage
+        StatusLabel.Text = DetailMessage
+    End Sub
+
     ''' <summary>
     ''' Showing this notice leaves focus on the window the user is using.
     ''' </summary>

@@ -27,9 +27,9 @@ Partial Public Class ListLookupForm
     Private Const CN_高さ As Integer = 200
 
     '　画面制御
-    Public ApplicationName As String = Startup.AppServices.Application.Info.AssemblyName           'プログラム名
+    Public ApplicationName As String = My.Application.Info.AssemblyName           'プログラム名
     Private Const mst_CsvFlNm As String = "_SelDispCSV" 'CSV制御ファイル名
-    Protected Presenter As New SqlTextHelper
+    Protected Presenter As New BackupSettings
     Protected Loader As New GridPopulator
     '-----------------------------------------------------------
     ' メソッド名  ： 初期処理
@@ -40,7 +40,7 @@ Partial Public Class ListLookupForm
         InitializeComponent()
 
         ' InitializeComponent() 呼び出しの後で初期化を追加します。
-        AddHandler AbortButton.Click, AddressOf AbortButton_Click
+        AddHandler AbortButton.Click, AddressOf CloseForm
 
     End Sub
 
@@ -87,11 +87,11 @@ Partial Public Class ListLookupForm
         End If
 
         'CSVの設定を読込む（最初に１回だけ行えばよい）
-        StartupModule.Sync.LoadFormLayout(Me, ApplicationName, mst_CsvFlNm, Me.MinWidth, Me.MinHeight, 0, 0)
+        StartupModule.Sync.LoadFormSettings(Me, ApplicationName, mst_CsvFlNm, Me.MinWidth, Me.MinHeight, 0, 0)
         Me.StatusLabel.Text = ""  '初期化
         Loader.PopulateGrid(ResultGrid, ColumnWidths, ColumnHeaders, ColumnFormats, Me.QueryText, StartRow, RowStep, FetchOffset, StatusLabel, 9)
 
-        Me.ResultGrid.Font = New Font(StartupModule.Ini.ClientInfo.FontName, StartupModule.Ini.ClientInfo.FontSize)
+        Me.ResultGrid.Font = New Font(StartupModule.Ini.Settings.FontType, StartupModule.Ini.Settings.FontSize)
 
         ResultGrid.ReadOnly = True '読み取り専用とする
         ResultGrid.AllowUserToDeleteRows = False   'ユーザーによる行削除を無効化
@@ -116,7 +116,7 @@ Partial Public Class ListLookupForm
     ''' <remarks></remarks>
     Private Sub Frm一覧参照_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         'CSV設定を格納する（最後一度だけでよい）
-        StartupModule.Sync.SaveFormLayout(Me, ApplicationName, mst_CsvFlNm)
+        StartupModule.Sync.SaveFormSettings(Me, ApplicationName, mst_CsvFlNm)
     End Sub
 
     Private Sub CloseForm()

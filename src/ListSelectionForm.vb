@@ -45,7 +45,7 @@ Public Class ListSelectionForm
   Const p_Section As String = "_SelDispCSV"
   '共通クラス
   Protected Progress As BackupSettings = New BackupSettings
-  Protected Loader As CsvLoader = New CsvLoader
+  Protected Loader As GridPopulator = New GridPopulator
 
 #End Region
 
@@ -101,7 +101,7 @@ Public Class ListSelectionForm
     StatusLabel.Text = ""
 
     'DataGridViewを読み込み
-    ret = Loader.LoadGrid(ResultGrid, RowIndexes, HeaderNames, ColumnTypes, SourcePath _
+    ret = Loader.PopulateGrid(ResultGrid, RowIndexes, HeaderNames, ColumnTypes, SourcePath _
                           , StartRow, StepSize, SortMode, StatusLabel, 9)
 
     ResultGrid.ReadOnly = True

@@ -52,10 +52,10 @@ Partial Public Class MainForm
     ''' Stays False until Load is ready, which keeps sbUpdataFileList idle during start-up.
     ''' </summary>
     Private wgdProgessDialog As Boolean = False 'フォーム表示  
-    Private wcdStrConv As New SqlTextHelper
-    Private wchFPathConv As New FileHelper
+    Private wcdStrConv As New BackupSettings
+    Private wchFPathConv As New FileCollector
     Private wcj_DGVS As New GridPopulator
-    Private wcfFileDir As New FileNameCodec
+    Private wcfFileDir As New PathBuilder
 
     '表示パス エリアボタン作成
     Private Const C_BTN_TAG_PATH As String = "btnpath_"
@@ -132,8 +132,8 @@ Partial Public Class MainForm
         '********************************
         '　UP DOWN コントロール作成 
         '********************************
-        wblLog = New OdbcRecordGateway(AppState.MainConnection)
-        LblSystemTitle.Text = StartupModule.Ini.ClientInfo.SystemTitle
+        wblLog = New OdbcRecordGateway(AppGlobals.LogConnection)
+        LblSystemTitle.Text = StartupModule.Ini.Settings.SystemTitle
 
         'URL情報 コンボボックス作成
         cmbWorkInit()
@@ -146,7 +146,7 @@ Partial Public Class MainForm
 
             ' Compares the zero-based server number of each item with the saved DefaultUrlNo. When
             ' no item matches, the first server is used.
-            If Val(Me.CmbWebServer.Items(x).ToString()) - 1 = StartupModule.Ini.ClientInfo.DefaultUrlNo Then
+            If Val(Me.CmbWebServer.Items(x).ToString()) - 1 = StartupModule.Ini.Settings.FileDownloadUrlNo Then
                 siSelectteIndex = x
             End If
         Next
@@ -164,17 +164,17 @@ Partial Public Class MainForm
         Me.CmbProjC.Items.Add(C_F_DB)
         ' DefaultStorageKind must be 0 to 2 to match the three items just added. Any other value
         ' throws here.
-        Me.CmbProjC.SelectedIndex = StartupModule.Ini.ClientInfo.DefaultStorageKind
-        Me.CmbProjC.Text = Me.CmbProjC.Items.Item(StartupModule.Ini.ClientInfo.DefaultStorageKind).ToString
+        Me.CmbProjC.SelectedIndex = StartupModule.Ini.Settings.FileDownloadProjectIndex
+        Me.CmbProjC.Text = Me.CmbProjC.Items.Item(StartupModule.Ini.Settings.FileDownloadProjectIndex).ToString
         Me.Chk削除も表示.Checked = False
 
         '作業パス
-        Dim siPathText = StartupModule.Ini.ClientInfo.DefaultPath.Trim
+        Dim siPathText = StartupModule.Ini.Settings.FileDownloadFolder.Trim
         If siPathText = "" Then
             ' With no saved path, the source path of the first folder slot is used as the starting
             ' folder.
-            If FolderSettings.FolderSlots(0).SourcePath <> "" Then
-                siPathText = FolderSettings.FolderSlots(0).SourcePath
+            If FolderSettings.FolderSlots(0).FolderPath <> "" Then
+                siPathText = FolderSettings.FolderSlots(0).FolderPath
             End If
         End If
         siPathText = StorageSync.NormalizePath(siPathText)
@@ -183,9 +183,9 @@ Partial Public Class MainForm
         LblStatusBar.Text = ""
         ' An algorithm value of 2 or more needs DotNetZip. Without it only a warning is shown and
         ' start-up continues.
-        If (StartupModule.Ini.ClientInfo.CompressAlgorithm >= 2) Then
+        If (StartupModule.Ini.Settings.CompareBarcodeFlag >= 2) Then
             LblStatusBar.Text = "圧縮には、DotNetZip を使用しています。"
-            If AppState.UseDotNetZip = False Then
+            If AppGlobals.HasZipLibrary = False Then
                 MessageBox.Show("<< 警告 >>" & vbCrLf & vbCrLf & _
                                 "暗号化方式に、「Zip 256bitAES暗号 」「２重暗号」 が指定されています。" & vbCrLf & _
                                 "しかし、DotNetZip がインストールされていません。" & vbCrLf & _
@@ -215,7 +215,7 @@ Partial Public Class MainForm
 
 
         '圧縮情報
-        If AppState.UseDotNetZip = True Then
+        If AppGlobals.HasZipLibrary = True Then
             LblStatusBar.Text = "圧縮には、DotNetZip を使用しています。"
         End If
         ' These menu entries are hidden at start-up. Their handlers stay wired and work on the
@@ -266,12 +266,12 @@ Partial Public Class MainForm
 
         '最後に作業していたパスを記憶しておく
         '   該当コンピューター
-        StartupModule.Ini.ClientInfo.DefaultUrlNo = CInt(Val(CmbWebServer.Text) - 1)
+        StartupModule.Ini.Settings.FileDownloadUrlNo = CInt(Val(CmbWebServer.Text) - 1)
         '   該当ドライブ
-        StartupModule.Ini.ClientInfo.DefaultStorageKind = Me.CmbProjC.SelectedIndex
+        StartupModule.Ini.Settings.FileDownloadProjectIndex = Me.CmbProjC.SelectedIndex
         ' Saved with a trailing "\" per segment, for example "c:\data\". An empty string means the
         ' root.
-        StartupModule.Ini.ClientInfo.DefaultPath = bueMakeUpConPath(shbButtonAreaInfo.Length - 1)
+        StartupModule.Ini.Settings.FileDownloadFolder = bueMakeUpConPath(shbButtonAreaInfo.Length - 1)
 
 
         'プログラム設定情報　書き込み
@@ -305,10 +305,10 @@ Partial Public Class MainForm
             ' Every server slot gets an item numbered i + 1, even one with a blank URL. This keeps
             ' Val(text) - 1 equal to the slot index. If a slot throws, the combo keeps the items
             ' added so far.
-            For i = 0 To AppState.MaxServerCount - 1
+            For i = 0 To AppGlobals.ServerCount - 1
                 'デフォルトの値作成
-                If (StartupModule.Ini.ClientInfo.Servers(i).Url.Trim <> "") Then
-                    text = (i + 1).ToString + ":" + StartupModule.Ini.ClientInfo.Servers(i).Name.Trim
+                If (StartupModule.Ini.Settings.Servers(i).BasePath.Trim <> "") Then
+                    text = (i + 1).ToString + ":" + StartupModule.Ini.Settings.Servers(i).DisplayName.Trim
                 Else
                     text = (i + 1).ToString + ":"
                 End If
@@ -453,7 +453,7 @@ Partial Public Class MainForm
                 ' caption gives (40+14+16) = 70 px at size 10, and 84 px at size 12.
                 shbButtonAreaInfo(sdnButtonIndex_Start).ButtonWidth = _
                     CInt((LblSizeTest.Width + 14 + 2 * ciWorkLen) * _
-                            (StartupModule.Ini.ClientInfo.ButtonTextSize / 10))
+                            (StartupModule.Ini.Settings.FontMainFolder / 10))
 
             Next
 
@@ -506,7 +506,7 @@ Partial Public Class MainForm
 
                 shbButtonAreaInfo(sdnButtonIndex_Start).PathButton.Text = shbButtonAreaInfo(sdnButtonIndex_Start).Caption
                 shbButtonAreaInfo(sdnButtonIndex_Start).PathButton.TextAlign = ContentAlignment.MiddleCenter
-                shbButtonAreaInfo(sdnButtonIndex_Start).PathButton.Font = New System.Drawing.Font(StartupModule.Ini.ClientInfo.FontName, 10.0F)
+                shbButtonAreaInfo(sdnButtonIndex_Start).PathButton.Font = New System.Drawing.Font(StartupModule.Ini.Settings.FontType, 10.0F)
 
                 AddHandler shbButtonAreaInfo(sdnButtonIndex_Start).PathButton.Click, AddressOf gaePath_ButtonClickEvent
 
@@ -605,7 +605,7 @@ Partial Public Class MainForm
             ' Strips "\\" only when the path also holds a ":" past its first character. So
             ' "\\C:\x" becomes "C:\x", while "\\server\x" is returned unchanged.
             If siLocate > 0 And afiPath.Length >= 2 AndAlso afiPath.Substring(0, 2) = "\\" Then
-                afiPath = wcdStrConv.bjqCutLeft(afiPath, 2)
+                afiPath = wcdStrConv.RemoveLeft(afiPath, 2)
             End If
             siRet = afiPath
         Catch ex As Exception
@@ -617,7 +617,7 @@ Partial Public Class MainForm
     '   処理概要：ボタン幅計算
     '=============================================================
     Private Function cdeGetButtonWidth(ByVal aiLen As Integer) As Integer
-        Return StartupModule.Ini.ClientInfo.ButtonTextSize * aiLen + 28
+        Return StartupModule.Ini.Settings.FontMainFolder * aiLen + 28
     End Function
     '=============================================================
     '   処理概要：表示用に長いパス文字列を短縮
@@ -631,11 +631,11 @@ Partial Public Class MainForm
         End If
         Dim siCut As String
         Dim siRest As String = Nothing
-        siCut = wcdStrConv.bimLeftB(afiPath, aiLen - 2, siRest)
+        siCut = wcdStrConv.TrimByBytes(afiPath, aiLen - 2, siRest)
         siRest = Nothing
         ' The name is cut to aiLen - 2 units, five dots are appended, and the result is cut to
         ' aiLen again. A 14-unit name with aiLen 10 ends up as 8 units of the name plus two dots.
-        Return wcdStrConv.bimLeftB(siCut + ".....", aiLen, siRest)
+        Return wcdStrConv.TrimByBytes(siCut + ".....", aiLen, siRest)
     End Function
 
     '================================================================================
@@ -674,7 +674,7 @@ Partial Public Class MainForm
             url_No = CInt(Val(Me.CmbWebServer.Text) - 1)
             ' Combo items read "n:Name", and Val takes the leading number. So "2:Office" becomes
             ' server index 1. Only 0 to MaxServerCount - 1 is accepted.
-            If url_No < 0 Or url_No > AppState.MaxServerCount - 1 Then
+            If url_No < 0 Or url_No > AppGlobals.ServerCount - 1 Then
                 MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
                 "URL No= " & url_No, "", _
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
@@ -682,7 +682,7 @@ Partial Public Class MainForm
             End If
 
             'サーバーURL
-            deliData = StartupModule.Ini.ClientInfo.Servers(url_No).Url
+            deliData = StartupModule.Ini.Settings.Servers(url_No).BasePath
 
             F_Data = cgcGetScheme()
 
@@ -695,7 +695,7 @@ Partial Public Class MainForm
             '**************************
             asFilePath = asFilePath.ToLower.Trim
 
-            asFilePath = wcdStrConv.bitConv_ShorBack(asFilePath, "\")
+            asFilePath = wcdStrConv.RemoveSuffix(asFilePath, "\")
             ' Folder lines come first and file lines follow in one text block. The grid is filled
             ' from the combined block.
             A_Data = StorageSync.BuildFolderListing(deliData, F_Data, asFilePath)
@@ -779,7 +779,7 @@ Partial Public Class MainForm
                 _dgv.Rows(0).Selected = False
 
                 'コントロールエリア
-                _dgv.Font = New System.Drawing.Font(StartupModule.Ini.ClientInfo.FontName, StartupModule.Ini.ClientInfo.GridTextSize)
+                _dgv.Font = New System.Drawing.Font(StartupModule.Ini.Settings.FontType, StartupModule.Ini.Settings.FontSize)
                 _dgv.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
                 _dgv.AutoResizeColumns()
 
@@ -953,7 +953,7 @@ Partial Public Class MainForm
         Dim siFilePath As String = bueMakeUpConPath(shbButtonAreaInfo.Length - 1)
 
         '末尾の \ を除く
-        siFilePath = wcdStrConv.bitConv_ShorBack(siFilePath, "\")
+        siFilePath = wcdStrConv.RemoveSuffix(siFilePath, "\")
 
         If siFilePath.Trim = "" Then
             MessageBox.Show("ルートです。" + vbCrLf + vbCrLf + _
@@ -991,7 +991,7 @@ Partial Public Class MainForm
         End If
 
         siFilePath = cdeRemoveUncPrefix(siFilePath)
-        siFilePath = wchFPathConv.bueConvFrontBackDownToUp(siFilePath)
+        siFilePath = wchFPathConv.NormalizePath(siFilePath)
 
         Call sbShowFileList(siFilePath)
         Return 1
@@ -1023,7 +1023,7 @@ Partial Public Class MainForm
     '================================================================================
     Private Sub TSMログ表示_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSMログ表示.Click
         Dim cFrmLog As New OdbcLogViewerForm
-        cFrmLog.Connection = AppState.MainConnection
+        cFrmLog.Connection = AppGlobals.LogConnection
         cFrmLog.ShowDialog()
         cFrmLog.Dispose()
     End Sub
@@ -1045,7 +1045,7 @@ Partial Public Class MainForm
         Dim siFilePath As String = CStr(_dgv(7, airowidx).Value)
         siDeleteMark = CStr(_dgv(2, airowidx).Value)
         Dim iURL_No As Integer = CInt(Val(CmbWebServer.Text) - 1)
-        If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+        If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
             MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
             "URL No= " & iURL_No, "", _
             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
@@ -1069,19 +1069,19 @@ Partial Public Class MainForm
         LblStatusBar.Refresh()
 
         '保存先フォルダ
-        If StartupModule.Ini.ClientInfo.SaveMode = 2 And Not FileTransferModule.HasMarkedPath(siFilePath) Then
+        If StartupModule.Ini.Settings.DownloadDestination = 2 And Not FileTransferModule.HasMarkedPath(siFilePath) Then
             siSaveFolder = Path.GetDirectoryName(siFilePath)
         Else
-            siSaveFolder = AppState.DownloadFolder
+            siSaveFolder = AppGlobals.DownloadFolder
         End If
 
         ' These shared Ini fields describe the current operation and are set before each call.
         ' Operation 2 is used for downloads and restores, 3 for logical deletes and 4 for physical
         ' deletes.
-        StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-        StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-        StartupModule.Ini.ClientInfo.CurrentOperation = 2
-        StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+        StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+        StartupModule.Ini.Settings.ReservedNumber1 = 2
+        StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
         siResult = RemoteFileOps.UploadSingleFile(1, iURL_No, siFilePath, siSaveFolder, 0, siErrMessage, LblStatusBar)
 
@@ -1110,17 +1110,17 @@ Partial Public Class MainForm
         Dim cFrmDel As FileDeleteForm
         Dim siFilePath As String = CStr(_dgv(7, airowidx).Value)
         Dim iURL_No As Integer = CInt(Val(CmbWebServer.Text) - 1)
-        If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+        If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
             MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
             "URL No= " & iURL_No, "", _
             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
             Exit Sub
         End If
 
-        StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-        StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-        StartupModule.Ini.ClientInfo.CurrentOperation = 3
-        StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+        StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+        StartupModule.Ini.Settings.ReservedNumber1 = 3
+        StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
         cFrmDel = New FileDeleteForm()
         cFrmDel.SelectedIndex = iURL_No
@@ -1143,7 +1143,7 @@ Partial Public Class MainForm
         Dim siFilePath As String = CStr(_dgv(7, airowidx).Value)
         Dim iURL_No As Integer = CInt(Val(CmbWebServer.Text) - 1)
         siRes = CStr(0)
-        If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+        If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
             MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
             "URL No= " & iURL_No, "", _
             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
@@ -1151,10 +1151,10 @@ Partial Public Class MainForm
         End If
 
         ' The shared fields are already set when the user declines the question below.
-        StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-        StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-        StartupModule.Ini.ClientInfo.CurrentOperation = 4
-        StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+        StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+        StartupModule.Ini.Settings.ReservedNumber1 = 4
+        StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
         siResult = MessageBox.Show("物理削除しますか？" + vbCrLf + vbCrLf + _
                                    "File=" + siFilePath + vbCrLf + vbCrLf + _
@@ -1169,7 +1169,7 @@ Partial Public Class MainForm
         siRes = RemoteFileOps.DeleteOneFile(iURL_No, siFilePath, True, Nothing, LblStatusBar)
         ' DeleteOneFile returns a numeric string; zero or more means success.
         If CDbl(siRes) >= 0 Then
-            siRes = CStr(PathRegistry.RegisterParentFolders(StartupModule.Ini.ClientInfo.CurrentServerKey, StartupModule.Ini.ClientInfo.CurrentScheme, siFilePath))
+            siRes = CStr(PathRegistry.RegisterParentFolders(StartupModule.Ini.Settings.ReservedText1, StartupModule.Ini.Settings.ReservedText3, siFilePath))
             MessageBox.Show("物理削除  完了" + vbCrLf, "", _
                             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
             sbShowFileList(bueMakeUpConPath(shbButtonAreaInfo.Length - 1))
@@ -1193,17 +1193,17 @@ Partial Public Class MainForm
         Dim cFrmBack As BackFileDownloadForm
         Dim siFilePath As String = CStr(_dgv(7, airowidx).Value)
         Dim iURL_No As Integer = CInt(Val(CmbWebServer.Text) - 1)
-        If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+        If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
             MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
             "URL No= " & iURL_No, "", _
             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
             Exit Sub
         End If
 
-        StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-        StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-        StartupModule.Ini.ClientInfo.CurrentOperation = 2
-        StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+        StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+        StartupModule.Ini.Settings.ReservedNumber1 = 2
+        StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
         cFrmBack = New BackFileDownloadForm()
         cFrmBack._serverIndex = iURL_No
@@ -1248,9 +1248,9 @@ Partial Public Class MainForm
             siFolderPath = ""
             ' bueMakeUpFullPath returns "" at the root and on error.
             If siBasePath = "" Then
-                siFolderPath = wchFPathConv.bueConvFrontBackDownToUp(sFolder + "\")
+                siFolderPath = wchFPathConv.NormalizePath(sFolder + "\")
             Else
-                siFolderPath = wchFPathConv.bueConvFrontBackDownToUp(siBasePath + "\" + sFolder + "\")
+                siFolderPath = wchFPathConv.NormalizePath(siBasePath + "\" + sFolder + "\")
             End If
 
             'ルート表示中の場合
@@ -1264,17 +1264,17 @@ Partial Public Class MainForm
             End If
 
             iURL_No = CInt(Val(CmbWebServer.Text) - 1)
-            If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+            If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
                 MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
                 "URL No= " & iURL_No, "", _
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
                 Exit Sub
             End If
 
-            StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-            StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-            StartupModule.Ini.ClientInfo.CurrentOperation = 2
-            StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+            StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+            StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+            StartupModule.Ini.Settings.ReservedNumber1 = 2
+            StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
             siResult = 0
             siResult = FolderActions.RestoreFolderFiles(iURL_No, siFolderPath, _lblStatusBas, LblStatusBar)
@@ -1297,7 +1297,7 @@ Partial Public Class MainForm
         siResult = 0
         Dim siFileSizeText As String
         Dim siBackSizeText As String
-        Dim siFolderPath As String = wchFPathConv.bueConvFrontBackDownToUp(bueMakeUpFullPath(shbButtonAreaInfo.Length - 1) + "\" + sFolder + "\")
+        Dim siFolderPath As String = wchFPathConv.NormalizePath(bueMakeUpFullPath(shbButtonAreaInfo.Length - 1) + "\" + sFolder + "\")
         Dim siTotalSizeText As String
         Dim iURL_No As Integer
         Dim siLocate As Integer
@@ -1313,7 +1313,7 @@ Partial Public Class MainForm
         End If
 
         iURL_No = CInt(Val(CmbWebServer.Text) - 1)
-        If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+        If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
             MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
             "URL No= " & iURL_No, "", _
             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
@@ -1370,7 +1370,7 @@ Partial Public Class MainForm
         Dim siLocate As Integer
         Try
             sFolder = CStr(_dgv(1, airowidx).Value)
-            siFolderPath = wchFPathConv.bueConvFrontBackDownToUp(bueMakeUpFullPath(shbButtonAreaInfo.Length - 1) + "\" + sFolder + "\")
+            siFolderPath = wchFPathConv.NormalizePath(bueMakeUpFullPath(shbButtonAreaInfo.Length - 1) + "\" + sFolder + "\")
 
             'ルート表示中の場合
             If shbButtonAreaInfo.Length = 0 Then
@@ -1383,17 +1383,17 @@ Partial Public Class MainForm
             End If
 
             iURL_No = CInt(Val(CmbWebServer.Text) - 1)
-            If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+            If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
                 MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
                 "URL No= " & iURL_No, "", _
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
                 Exit Sub
             End If
 
-            StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-            StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-            StartupModule.Ini.ClientInfo.CurrentOperation = 3
-            StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+            StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+            StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+            StartupModule.Ini.Settings.ReservedNumber1 = 3
+            StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
             siResult = 0
             siResult = FolderActions.DeleteFolderLogical(iURL_No, siFolderPath, _lblStatusBas, LblStatusBar)
@@ -1414,7 +1414,7 @@ Partial Public Class MainForm
         Dim siLocate As Integer
         Try
             sFolder = CStr(_dgv(1, wbiGridSelectRowNo).Value)
-            siFolderPath = wchFPathConv.bueConvFrontBackDownToUp(bueMakeUpFullPath(shbButtonAreaInfo.Length - 1) + "\" + sFolder + "\")
+            siFolderPath = wchFPathConv.NormalizePath(bueMakeUpFullPath(shbButtonAreaInfo.Length - 1) + "\" + sFolder + "\")
 
             'ルート表示中の場合
             If shbButtonAreaInfo.Length = 0 Then
@@ -1427,20 +1427,20 @@ Partial Public Class MainForm
             End If
 
             iURL_No = CInt(Val(CmbWebServer.Text) - 1)
-            If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+            If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
                 MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
                 "URL No= " & iURL_No, "", _
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
                 Exit Sub
             End If
 
-            StartupModule.Ini.ClientInfo.CurrentServerKey = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
-            StartupModule.Ini.ClientInfo.CurrentScheme = cgcGetScheme()
-            StartupModule.Ini.ClientInfo.CurrentOperation = 4
-            StartupModule.Ini.ClientInfo.CurrentTimeStamp = wcdStrConv.bmfGetTimeStamp()
+            StartupModule.Ini.Settings.ReservedText1 = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
+            StartupModule.Ini.Settings.ReservedText3 = cgcGetScheme()
+            StartupModule.Ini.Settings.ReservedNumber1 = 4
+            StartupModule.Ini.Settings.ReservedText2 = wcdStrConv.bmfGetTimeStamp()
 
             siResult = 0
-            siResult = FolderActions.DeleteFolderPhysical(iURL_No, StartupModule.Ini.ClientInfo.CurrentScheme, siFolderPath, _lblStatusBas, LblStatusBar)
+            siResult = FolderActions.DeleteFolderPhysical(iURL_No, StartupModule.Ini.Settings.ReservedText3, siFolderPath, _lblStatusBas, LblStatusBar)
             sbShowFileList(bueMakeUpConPath(shbButtonAreaInfo.Length - 1))
         Catch ex As Exception
         End Try
@@ -1549,7 +1549,7 @@ Partial Public Class MainForm
     Private Function cfn_OP_FLFM() As Integer
 
         Dim ciFrmForm As New ReservationDeleteForm
-        ciFrmForm.Connection = AppState.MainConnection
+        ciFrmForm.Connection = AppGlobals.LogConnection
         ciFrmForm.ShowDialog()
         ciFrmForm.Dispose()
         Return 1
@@ -1578,7 +1578,7 @@ Partial Public Class MainForm
             'URL　確認 
             '--------------------------------------
             iURL_No = CInt(Val(CmbWebServer.Text) - 1)
-            If iURL_No < 0 Or iURL_No > AppState.MaxServerCount - 1 Then
+            If iURL_No < 0 Or iURL_No > AppGlobals.ServerCount - 1 Then
                 MessageBox.Show("URL 番号の不正です。" + vbCrLf + vbCrLf + _
                 "URL No= " & iURL_No, "", _
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
@@ -1592,26 +1592,26 @@ Partial Public Class MainForm
             wsprotocol_Prj_Code_PIC = cgcGetScheme()
             siResult = 0
 
-            ' Replaces the shared AppState.WebClient with a new client for the selected server.
-            AppState.WebClient = New WebDavClient(StartupModule.Ini.ClientInfo.Servers(iURL_No), "", "", "", False)
-            WebSettingsHelper.ConfigureWebSettings(AppState.WebClient)
-            AppState.WebClient.LogFilePath = AppState.WebLogFilePath
-            ' The remote path is the server's root folder followed by the current path, in "/"
+            ' Replaces the shared AppGlobals.WebClient with a new client for the selected server.
+            AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(iURL_No), "", "", "", False)
+            WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+            AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+            ' The remote path is the server's backup folder followed by the current path, in "/"
             ' form.
-            WaURL2 = wcfFileDir.bykConv_FracBack("/" + StartupModule.Ini.ClientInfo.Servers(iURL_No).RootFolder.Trim + "/" + AppState.WebClient.NormalizePath(wksFPath), "/")
+            WaURL2 = wcfFileDir.CollapseSeparators("/" + StartupModule.Ini.Settings.Servers(iURL_No).BackupSuffix.Trim + "/" + AppGlobals.WebClient.NormalizePath(wksFPath), "/")
 
             'ファイルリスト取得
-            siResult = AppState.WebClient.FetchEntries(WaURL2, finfo1, LblStatusBar, True)
+            siResult = AppGlobals.WebClient.FetchEntries(WaURL2, finfo1, LblStatusBar, True)
 
             '不具合
             If siResult < 0 Then
                 MessageBox.Show("ファイルリスト 取得失敗" + vbCrLf + vbCrLf + _
-                AppState.WebClient.LastErrorMessage + vbCrLf + vbCrLf + "", "", _
+                AppGlobals.WebClient.LastErrorMessage + vbCrLf + vbCrLf + "", "", _
                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
                 Exit Sub
             End If
 
-            finf2 = AppState.WebClient.BuildDetailedCsv(finfo1, True)
+            finf2 = AppGlobals.WebClient.BuildDetailedCsv(finfo1, True)
 
             'データ表示
             siFile = New ListLookupForm
@@ -1672,7 +1672,7 @@ Partial Public Class MainForm
             '*************************
             '現在の管理情報を削除
             '*************************
-            WaURL = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.ClientInfo.Servers(iURL_No).Url)
+            WaURL = wcfFileDir.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(iURL_No).BasePath)
             ' The local records for this server are removed before the rescan starts. If the
             ' rescan fails, they stay removed.
             fileinfo2 = FileTransferModule.DeleteDavRecords(WaURL)
@@ -1680,8 +1680,8 @@ Partial Public Class MainForm
             '秒数表示
             start2Time = Environment.TickCount And Integer.MaxValue
 
-            strLine1 = "/" + StartupModule.Ini.ClientInfo.Servers(iURL_No).RootFolder
-            fileinfo2 = FolderSyncService.SyncFolderEntry(iURL_No, AppState.SyncConnection, strLine1, _lblStatusBas, LblStatusBar, False)
+            strLine1 = "/" + StartupModule.Ini.Settings.Servers(iURL_No).RootFolder
+            fileinfo2 = FolderSyncService.SyncFolderEntry(iURL_No, AppGlobals.MainConnection, strLine1, _lblStatusBas, LblStatusBar, False)
             If fileinfo2 < 0 Then
                 Return 0
             End If
@@ -1741,7 +1741,7 @@ Partial Public Class MainForm
         Dim Argument As String = "/BK /EM"
 
         ' A password shorter than 10 characters counts as not registered.
-        If StartupModule.Ini.ClientInfo.EncodePassword.Length < 10 Then
+        If StartupModule.Ini.Settings.UserPassword.Length < 10 Then
             MessageBox.Show("＜＜  Fonline  ＞＞" & vbCrLf & vbCrLf & _
                             "エラー" & vbCrLf & _
                             "まだ、パスワードが登録されていないので、処理を中止します。" & vbCrLf & vbCrLf & "", "", _
@@ -1784,7 +1784,7 @@ Partial Public Class MainForm
         siTotalSize = 0
         siUpCount = 0
 
-        If StartupModule.Ini.ClientInfo.EncodePassword.Length < 10 Then
+        If StartupModule.Ini.Settings.UserPassword.Length < 10 Then
             MessageBox.Show("＜＜  Fonline  ＞＞" & vbCrLf & vbCrLf & _
                             "エラー" & vbCrLf & _
                             "まだ、パスワードが登録されていないので、処理を中止します。" & vbCrLf & vbCrLf & "", "", _
@@ -1792,7 +1792,7 @@ Partial Public Class MainForm
             Return (-1)
         End If
 
-        If StartupModule.Ini.ClientInfo.Servers(0).Url.Trim = "" Then
+        If StartupModule.Ini.Settings.Servers(0).BasePath.Trim = "" Then
             MessageBox.Show("＜＜ 接続環境 設定エラー   ＞＞" & vbCrLf & vbCrLf & _
                             "まだ、環境設定が行われていません。" & vbCrLf & _
                             "接続先サーバが未設定です。" & vbCrLf + vbCrLf & _
@@ -1804,7 +1804,7 @@ Partial Public Class MainForm
             Return (0)
         End If
 
-        If StartupModule.Ini.ClientInfo.EncodePassword.Trim = "" Then
+        If StartupModule.Ini.Settings.UserPassword.Trim = "" Then
             MessageBox.Show("＜＜ 接続環境 設定エラー   ＞＞" & vbCrLf & vbCrLf & _
                             "まだ、環境設定が行われていません。" & vbCrLf & _
                             "データ暗号化用パスワードが未設定です。" & vbCrLf + vbCrLf & _
@@ -1854,7 +1854,7 @@ Partial Public Class MainForm
         ' Any failed file turns the run into an error run. The error is logged and the current log
         ' file is opened.
         If siErrCount > 0 Then
-            StartupModule.Log.RegisterError(3, "バックアップ処理", _
+            StartupModule.Log.Report(3, "バックアップ処理", _
                                  "エラーが発生しました。エラー件数=" + CStr(siErrCount) + "  処理時間= " + CStr(srElapsed) + " ms")
 
             ' ダイアログ表示
@@ -1864,14 +1864,14 @@ Partial Public Class MainForm
             siErrMessage = siErrMessage + " ◆>   又は  ★★>  で、エラー場所を検索して下さい。 "
 
             'ログファイル作成
-            StartupModule.Log.TraceLogRegister(siErrMessage)
+            StartupModule.Log.WriteError(siErrMessage)
 
             ' ファイルログファイルを開く
-            StartupModule.Log.OpenCurLogfile(-1, "")
+            StartupModule.Log.ShowErrors(-1, "")
 
         Else
 
-            StartupModule.Log.RegisterInfo(0, _
+            StartupModule.Log.Report(0, _
                                 "バックアップ処理  正常終了。" + _
                                 "エラー件数=" + CStr(siErrCount) + _
                                 "  UpSize= " + siUpSize.ToString("n0") + " Byte" + _
@@ -1914,7 +1914,7 @@ Partial Public Class MainForm
         Dim siUrlNo As Integer
         Dim siLogindex As Integer
 
-        If StartupModule.Ini.ClientInfo.EncodePassword.Length < 10 Then
+        If StartupModule.Ini.Settings.UserPassword.Length < 10 Then
             MessageBox.Show("＜＜  Fonline  ＞＞" & vbCrLf & vbCrLf & _
                             "エラー" & vbCrLf & _
                             "まだ、パスワードが登録されていないので、処理を中止します。" & vbCrLf & vbCrLf & "", "", _
@@ -1928,14 +1928,14 @@ Partial Public Class MainForm
         ' 　・システム作業フォルダ  ＞＞ アップロード不可 
         '***************************************************
         For iiIndex = 0 To str.Length - 1
-            If str(iiIndex).IndexOf(AppState.DownloadFolder.Trim) = 0 Then
+            If str(iiIndex).IndexOf(AppGlobals.DownloadFolder.Trim) = 0 Then
                 MessageBox.Show("ダウンロードフォルダのファイルは" + vbCrLf + _
                                 "アップロードできません。" + vbCrLf + vbCrLf + _
                                 str(iiIndex) + vbCrLf, "", _
                                 System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
                 Exit Sub
             End If
-            If str(iiIndex).IndexOf(AppState.SystemWorkFolder.Trim) = 0 Then
+            If str(iiIndex).IndexOf(AppGlobals.WorkFolder.Trim) = 0 Then
                 MessageBox.Show("システム作業フォルダのファイルは" + vbCrLf + _
                                 "アップロードできません。" + vbCrLf + vbCrLf + _
                                 str(iiIndex) + vbCrLf, "", _
@@ -1946,10 +1946,10 @@ Partial Public Class MainForm
         Next
 
         'URL数分の処理
-        For siUrlNo = 0 To AppState.MaxServerCount - 1
+        For siUrlNo = 0 To AppGlobals.ServerCount - 1
             For siLogindex = 0 To str.Length - 1
                 iiURL_No = FileUploader.RegisterUploadFile(siUrlNo _
-                                       , StartupModule.Ini.ClientInfo.Servers(siUrlNo).Url _
+                                       , StartupModule.Ini.Settings.Servers(siUrlNo).BasePath _
                                        , str(siLogindex) _
                                        , LblStatusBar)
 
@@ -1987,15 +1987,15 @@ Partial Public Class MainForm
         Timer1.Stop()
 
         '随時アップロード
-        AppState.NowUpdateEntry = ""
-        AppState.EndIndex = 0
+        AppGlobals.CurrentUploadName = ""
+        AppGlobals.UploadedCount = 0
         ' Uploads server by server and stops at the first negative result. Later servers are then
         ' skipped for this run.
-        For iILoop = 0 To AppState.MaxServerCount - 1
+        For iILoop = 0 To AppGlobals.ServerCount - 1
             iIRet = FileUploader.UploadWithRetry(iILoop _
-                                , StartupModule.Ini.ClientInfo.Servers(iILoop).Url _
-                                , StartupModule.Ini.ClientInfo.UpDownFileList _
-                                , StartupModule.Ini.ClientInfo.ArchiveFileList _
+                                , StartupModule.Ini.Settings.Servers(iILoop).BasePath _
+                                , StartupModule.Ini.Settings.IconExcludeMask _
+                                , StartupModule.Ini.Settings.IconMatchMask _
                                 , _lblStatusBas _
                                 , LblStatusBar)
 
@@ -2023,7 +2023,7 @@ Partial Public Class MainForm
         Dim FrmMn As MainForm2
         Dim strWork As String = ""
 
-        If StartupModule.Ini.ClientInfo.LoginPassword.Trim <> "" Then
+        If StartupModule.Ini.Settings.SysPassword.Trim <> "" Then
             Dim FrmPas As PasswordForm
             ' After three failures, the next try is refused until 180 s have passed since the last
             ' failure. After that the count starts again from zero.
@@ -2046,7 +2046,7 @@ Partial Public Class MainForm
             If FrmPas.IsConfirmed > 0 Then
                 strWork = FrmPas.EnteredPassword.Trim
                 ' The entry is compared with the stored password trimmed and in upper case.
-                If strWork <> StartupModule.Ini.ClientInfo.LoginPassword.Trim.ToUpper Then
+                If strWork <> StartupModule.Ini.Settings.SysPassword.Trim.ToUpper Then
                     MessageBox.Show("パスワードが違います！" _
                                     , "" _
                                     , MessageBoxButtons.OK _
@@ -2124,7 +2124,7 @@ Partial Public Class MainForm
         oo = System.Windows.Forms.Application.StartupPath + "\" + My.Application.Info.AssemblyName + ".exe"
 
         'デスクトップアイコン作成
-        wchFPathConv.btxMakeIcon(oo, My.Application.Info.AssemblyName + "_.lnk", 1, "", "", "")
+        wchFPathConv.CreateShortcut(oo, My.Application.Info.AssemblyName + "_.lnk", 1, "", "", "")
     End Sub
 
     '================================================================================
@@ -2141,7 +2141,7 @@ Partial Public Class MainForm
     '   
     '================================================================================
     Private Sub TSMダウンロードフォルダ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSMダウンロードフォルダ.Click
-        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppState.DownloadFolder & Chr(34))
+        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppGlobals.DownloadFolder & Chr(34))
 
         System.Threading.Thread.Sleep(2000)
 
@@ -2152,7 +2152,7 @@ Partial Public Class MainForm
     '================================================================================
     Private Sub 作業フォルダ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSM作業フォルダ.Click
         ' Opens the log folder with the shell's default handler.
-        System.Diagnostics.Process.Start(AppState.LogFolder)
+        System.Diagnostics.Process.Start(AppGlobals.LogFolder)
 
         System.Threading.Thread.Sleep(2000)
 

@@ -62,179 +62,179 @@ Partial Public Class MainForm2
         Dim ld_action_start_time As DateTime
         Dim li_status As Integer = 0
 
-        _backupSettings.SetupForm(Me)
+        _backupSettings.CenterForm(Me)
 
-        MainTabControl.TabIndex = 1
-        Button026.Visible = False
+        _mainTabControl.TabIndex = 1
+        _testButton.Visible = False
 
         ' Everything is shown first. The unlicensed branch then hides its controls again.
         Call SetControlsVisible(True)
 
         If StartupModule.IsLicensed = True Then
-            ComboBox033.Enabled = True
-            TextBox031.Enabled = True
-            CheckBox068.Enabled = True
-            TextBox072.Enabled = True
-            Button070.Enabled = True
-            TextBox031.Visible = True
-            Label030.Visible = True
-            Label029.Visible = True
+            _urlBkUpNumberComboBox.Enabled = True
+            _urlFileCutSizeTextBox.Enabled = True
+            _fileBarcodeCheckBox.Enabled = True
+            _filePassWordTextBox.Enabled = True
+            _setFilePassWordButton.Enabled = True
+            _urlFileCutSizeTextBox.Visible = True
+            _urlFileCutSizeTLabel.Visible = True
+            _urlFileCutSizeMLabel.Visible = True
             li_Max_File_Size = 09
 
         Else
             Call SetControlsVisible(False)
-            ComboBox033.Enabled = True
-            TextBox031.Enabled = False
+            _urlBkUpNumberComboBox.Enabled = True
+            _urlFileCutSizeTextBox.Enabled = False
             ' Unlicensed use gets a fixed split size and an empty option, whatever the settings
             ' file holds.
-            TextBox031.Text = (100000L).ToString()
-            CheckBox068.Enabled = False
-            TextBox072.Enabled = False
-            CheckBox068.Checked = False
-            TextBox072.Text = ""
-            Button070.Enabled = False
-            TextBox031.Visible = False
-            Label030.Visible = False
-            Label029.Visible = False
+            _urlFileCutSizeTextBox.Text = (100000L).ToString()
+            _fileBarcodeCheckBox.Enabled = False
+            _filePassWordTextBox.Enabled = False
+            _fileBarcodeCheckBox.Checked = False
+            _filePassWordTextBox.Text = ""
+            _setFilePassWordButton.Enabled = False
+            _urlFileCutSizeTextBox.Visible = False
+            _urlFileCutSizeTLabel.Visible = False
+            _urlFileCutSizeMLabel.Visible = False
             li_Max_File_Size = 01
         End If
 
-        ComboBox033.Items.Clear()
+        _urlBkUpNumberComboBox.Items.Clear()
         ' The bound is inclusive, so li_Max_File_Size = 9 adds "0" through "9".
         For li_cnt As Integer = 0 To li_Max_File_Size Step 1
-            ComboBox033.Items.Add(li_cnt.ToString)
+            _urlBkUpNumberComboBox.Items.Add(li_cnt.ToString)
         Next
 
         '-------------------------------------------------
         '環境設定【一般設定】 情報表示
         '-------------------------------------------------
-        If StartupModule.Ini.Settings.Cls_Kankyou_Plus.Trim <> "" Then
-            TextBoxThirtyEight.Text = "1234"
+        If StartupModule.Ini.Settings.SysPassword.Trim <> "" Then
+            _sysPasswordTextBox.Text = "1234"
         Else
-            TextBoxThirtyEight.Text = ""
+            _sysPasswordTextBox.Text = ""
         End If
         '「環境設定」を表示時のキー情報で更新
-        _pendingText = StartupModule.Ini.Settings.Cls_Kankyou_Plus.Trim
+        _pendingText = StartupModule.Ini.Settings.SysPassword.Trim
 
-        SecondFlagCheckBox.Checked = StartupModule.Ini.Settings.ShowSyouriJikan_Print
+        _openPasswordCheckBox.Checked = StartupModule.Ini.Settings.OpcFlag
 
-        TextBox077.Text = StartupModule.Ini.Settings.Kankyou_Jyugyo_Time
+        _systemTitleTextBox.Text = StartupModule.Ini.Settings.SystemTitle
         '設定項目
-        If StartupModule.Ini.Settings.Hozon_Name_Mode.Trim() = "1" Then
-            CheckBoxOne.Checked = True
+        If StartupModule.Ini.Settings.WorkFolderDeleteFlag.Trim() = "1" Then
+            _deleteWorkFolderCheckBox.Checked = True
         Else
-            CheckBoxOne.Checked = False
+            _deleteWorkFolderCheckBox.Checked = False
         End If
-        FlagCheckBox.Checked = StartupModule.Ini.Settings.Backup_Flag
+        _copyEndMessageCheckBox.Checked = StartupModule.Ini.Settings.CopyEndMessage
 
-        CheckBox038.Checked = StartupModule.Ini.Settings.ThreadFlg
-        CheckBox040.Checked = StartupModule.Ini.Settings.Kankyou_Harituke_Flag
+        _syncCheckBox.Checked = StartupModule.Ini.Settings.SyncEnabled
+        _downloadOverwriteCheckBox.Checked = StartupModule.Ini.Settings.DownloadOverwrite
         ' Kankyou_Harituke_Month is 1-based and the item list is 0-based, so month 1 selects index
         ' 0. A stored month of 0, or one beyond the item count, throws
         ' ArgumentOutOfRangeException.
-        ComboBox042.Text = ComboBox042.Items.Item(StartupModule.Ini.Settings.Kankyou_Harituke_Month - 1).ToString
-        ComboBox042.SelectedIndex = StartupModule.Ini.Settings.Kankyou_Harituke_Month - 1
+        _downloadDstComboBox.Text = _downloadDstComboBox.Items.Item(StartupModule.Ini.Settings.DownloadDestination - 1).ToString
+        _downloadDstComboBox.SelectedIndex = StartupModule.Ini.Settings.DownloadDestination - 1
 
-        ComboBox049.Text = StartupModule.Ini.Settings.PDFPrintOK_Mode.ToString
-        SixthInfoBox.Text = StartupModule.Ini.Settings.PrintAllOK_Mode.ToString
+        _fontSizeComboBox.Text = StartupModule.Ini.Settings.FontSize.ToString
+        _fontMainFolderTextBox.Text = StartupModule.Ini.Settings.FontMainFolder.ToString
 
 
         ' Visibility set here is decided again by UpdateButtonVisibility further down. That call
         ' also requires a nonblank key and Setup_Mode "SetData", so the value left by that call is
         ' the one that counts.
         If StartupModule.LicenseState >= LicenseInfo.Trial Then
-            Button073.Visible = True
+            _createSettingsMigrationFileButton.Visible = True
         Else
-            Button073.Visible = False
+            _createSettingsMigrationFileButton.Visible = False
         End If
         '分割チェック状態
-        CheckBox075.Checked = StartupModule.Ini.Settings.DocBunkatuOK_Mode
+        _fileShareCheckBox.Checked = StartupModule.Ini.Settings.FileShareEnabled
 
-        TextBox091.Visible = True
-        TextBox091.Text = "アップデートファイル、Ionic.Zip.dll(DotNetZip)、設定移行ファイル  を、ここにドラッグ・ドロップ"
+        _dotNetZipTextBox.Visible = True
+        _dotNetZipTextBox.Text = "アップデートファイル、Ionic.Zip.dll(DotNetZip)、設定移行ファイル  を、ここにドラッグ・ドロップ"
 
-        If AppGlobals.gbls_Use_Zip_Dll = False Then
-            Label097.Visible = False
-            Button096.Visible = False
+        If AppGlobals.HasZipLibrary = False Then
+            _dotNetZipMessageLabel.Visible = False
+            _showDotNetZipSiteButton.Visible = False
         Else
-            Label097.Visible = True
-            Button096.Visible = True
-            Label097.Text = "Zip圧縮には、DotNetZip を使用しています。"
+            _dotNetZipMessageLabel.Visible = True
+            _showDotNetZipSiteButton.Visible = True
+            _dotNetZipMessageLabel.Text = "Zip圧縮には、DotNetZip を使用しています。"
         End If
 
         'コンボボックスのセット
-        ComboBox01.Items.Clear()
-        ComboBox065.Items.Clear()
-        ComboBox079.Items.Clear()
-        UnitCombo.Items.Clear()
+        _settingNumberComboBox.Items.Clear()
+        _backupSettingComboBox.Items.Clear()
+        _backupVersionStorageComboBox.Items.Clear()
+        _hbBNameComboBox.Items.Clear()
 
         ' The shown numbers run from 1 to gi_juutou_max while SelectedIndex runs from 0. With
         ' gi_juutou_max = 3 the items are "1","2","3" at indexes 0 to 2.
-        For li_cnt1 As Integer = 0 To AppGlobals.gi_juutou_max - 1 Step 1
-            ComboBox01.Items.Add((li_cnt1 + 1).ToString)
-            ComboBox065.Items.Add((li_cnt1 + 1).ToString)
-            ComboBox079.Items.Add((li_cnt1 + 1).ToString)
-            UnitCombo.Items.Add((li_cnt1 + 1).ToString)
+        For li_cnt1 As Integer = 0 To AppGlobals.ServerCount - 1 Step 1
+            _settingNumberComboBox.Items.Add((li_cnt1 + 1).ToString)
+            _backupSettingComboBox.Items.Add((li_cnt1 + 1).ToString)
+            _backupVersionStorageComboBox.Items.Add((li_cnt1 + 1).ToString)
+            _hbBNameComboBox.Items.Add((li_cnt1 + 1).ToString)
         Next
 
         ' This needs gi_juutou_max of at least 1; an empty list makes index 0 throw.
-        ComboBox01.SelectedIndex = 0
-        ComboBox065.SelectedIndex = 0
-        ComboBox079.SelectedIndex = 0
+        _settingNumberComboBox.SelectedIndex = 0
+        _backupSettingComboBox.SelectedIndex = 0
+        _backupVersionStorageComboBox.SelectedIndex = 0
 
-        TextBox066.Text = StartupModule.Ini.Settings.Kankyou_Juutou_Name(0).JyutyuName.Trim
-        PrimaryNameBox.Text = StartupModule.Ini.Settings.Kankyou_Juutou_Name(0).JyutyuName.Trim
+        _backupSourceNameTextBox.Text = StartupModule.Ini.Settings.Servers(0).DisplayName.Trim
+        _hbBNameSourceNameTextBox.Text = StartupModule.Ini.Settings.Servers(0).DisplayName.Trim
 
         ' This has to run after the license branch and after ComboBox033 is filled, because it
         ' loads entry 0 and then reapplies the unlicensed limits.
-        Call LoadItemDetails(StartupModule.Ini, ComboBox01.SelectedIndex)
+        Call LoadItemDetails(StartupModule.Ini, _settingNumberComboBox.SelectedIndex)
 
         '環境設定表示
         Call LoadExtraSettings(StartupModule.Ini)
 
-        GroupBox01.Visible = False
-        CheckBox01.Checked = False
-        GroupBox03.Visible = False
-        CheckBox018.Checked = False
+        _webDetailGroupBox.Visible = False
+        _webDetailCheckBox.Checked = False
+        _localDetailGroupBox.Visible = False
+        _localDetailCheckBox.Checked = False
 
         Call UpdateButtonVisibility()
 
-        TextBoxThirtyOne.Text = StartupModule.Ini.Settings.HonKankei_P1
-        TextBoxTwentyNine.Text = StartupModule.Ini.Settings.HonKankei_P2
-        TextBoxTwentySeven.Text = StartupModule.Ini.Settings.HonKankei_P3
-        TextBoxThirty.Text = StartupModule.Ini.Settings.HonKankei_P4
-        TextBoxTwentyEight.Text = StartupModule.Ini.Settings.HonKankei_P5
-        TextBoxTwentyFive.Text = StartupModule.Ini.Settings.HonKankei_P6
-        TextBoxThirtyThree.Text = StartupModule.Ini.Settings.KankyouHozen_P7
-        TextBoxThirtySeven.Text = StartupModule.Ini.Settings.Guidance_P8
-        TextBoxThirtyFive.Text = StartupModule.Ini.Settings.ToRorensyou_P9
-        TextBoxThirtyTwo.Text = StartupModule.Ini.Settings.Rent_P10
-        TextBoxThirtySix.Text = StartupModule.Ini.Settings.ToRorensei_P11
-        TextBoxThirtyFour.Text = StartupModule.Ini.Settings.EigyouIkou_P12
+        _accessMdbTextBox1.Text = StartupModule.Ini.Settings.AccessDb1
+        _accessMdbTextBox2.Text = StartupModule.Ini.Settings.AccessDb2
+        _accessMdbTextBox3.Text = StartupModule.Ini.Settings.AccessDb3
+        _accessPasswordTextBox1.Text = StartupModule.Ini.Settings.AccessPassword1
+        _accessPasswordTextBox2.Text = StartupModule.Ini.Settings.AccessPassword2
+        _accessPasswordTextBox3.Text = StartupModule.Ini.Settings.AccessPassword3
+        _sqlBatFileTextBox1.Text = StartupModule.Ini.Settings.SqlBatchFile1
+        _sqlBatFileTextBox2.Text = StartupModule.Ini.Settings.SqlBatchFile2
+        _sqlBatFileTextBox3.Text = StartupModule.Ini.Settings.SqlBatchFile3
+        _sqlBackupFileTextBox1.Text = StartupModule.Ini.Settings.SqlBackupFile1
+        _sqlBackupFileTextBox2.Text = StartupModule.Ini.Settings.SqlBackupFile2
+        _sqlBackupFileTextBox3.Text = StartupModule.Ini.Settings.SqlBackupFile3
 
-        TextBox064.Text = StartupModule.Ini.Settings.Toukyu1
-        TextBox059.Text = StartupModule.Ini.Settings.Toukyu2
-        TextBox054.Text = StartupModule.Ini.Settings.Toukyu3
-        TextBox063.Text = StartupModule.Ini.Settings.Toukyu4
-        TextBox058.Text = StartupModule.Ini.Settings.Toukyu5
-        TextBox053.Text = StartupModule.Ini.Settings.Toukyu6
+        _sqlIdTextBox1.Text = StartupModule.Ini.Settings.SqlId1
+        _sqlIdTextBox2.Text = StartupModule.Ini.Settings.SqlId2
+        _sqlIdTextBox3.Text = StartupModule.Ini.Settings.SqlId3
+        _sqlPasswordTextBox1.Text = StartupModule.Ini.Settings.SqlPassword1
+        _sqlPasswordTextBox2.Text = StartupModule.Ini.Settings.SqlPassword2
+        _sqlPasswordTextBox3.Text = StartupModule.Ini.Settings.SqlPassword3
 
 
-        TextBoxFour.Text = AppGlobals.gs_ShareFolder_Master
-        TextBoxSix.Text = AppGlobals.gs_ShareFolder_Drill_Master
-        TextBox01.Text = AppGlobals.gs_ShareFolder_Juutou_Name
+        _workFolderTextBox.Text = AppGlobals.WorkFolder
+        _outFolderTextBox.Text = AppGlobals.DownloadFolder
+        _inFolderTextBox.Text = AppGlobals.UploadFolder
 
-        TextBoxFive.Text = AppGlobals.gs_ShareFolder_Setei_Master
+        _logFolderTextBox.Text = AppGlobals.LogFolder
         ' Modes 0 to 3 have a description, and any other value leaves the box empty.
-        Select Case StartupModule.Ini.Settings.Supliment_ZIP_Mode
-            Case 0 : TextBox025.Text = "なし"
-            Case 1 : TextBox025.Text = "無限鍵暗号"
-            Case 2 : TextBox025.Text = "圧縮・暗号化には、DotNetZip  256bitAES Zip64(4G越え) を使用"
-            Case 3 : TextBox025.Text = "[ 無限鍵暗号 ]、[ DotNetZip 256bitAES Zip64(4G越え) ]  ２重暗号を使用"
-            Case Else : TextBox025.Text = ""
+        Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
+            Case 0 : _compressBarcodeTextBox.Text = "なし"
+            Case 1 : _compressBarcodeTextBox.Text = "無限鍵暗号"
+            Case 2 : _compressBarcodeTextBox.Text = "圧縮・暗号化には、DotNetZip  256bitAES Zip64(4G越え) を使用"
+            Case 3 : _compressBarcodeTextBox.Text = "[ 無限鍵暗号 ]、[ DotNetZip 256bitAES Zip64(4G越え) ]  ２重暗号を使用"
+            Case Else : _compressBarcodeTextBox.Text = ""
         End Select
 
-        EighthInfoBox.Text = ArchiveApi.GetVersionString()
+        _bFxCTextBox.Text = ArchiveApi.GetVersionString()
 
         Dim li_ver As Version = My.Application.Info.Version
 
@@ -248,72 +248,72 @@ Partial Public Class MainForm2
         ls_filename = System.IO.Path.GetFileNameWithoutExtension(Application.ExecutablePath)
         ls_exe = System.IO.Path.GetExtension(Application.ExecutablePath)
 
-        TextBoxTen.Text = ls_filename + ls_exe
-        TextBoxNine.Text = li_ver.Major & ". " & li_ver.Minor & ". " & li_ver.Build & ". " & li_ver.Revision
+        _exeNameTextBox.Text = ls_filename + ls_exe
+        _exeVersionTextBox.Text = li_ver.Major & ". " & li_ver.Minor & ". " & li_ver.Build & ". " & li_ver.Revision
 
         ' This is the executable's last write time in local time, formatted with the current
         ' culture.
-        TextBoxEight.Text = ld_updatetime.ToString()
-        TextBoxSeven.Text = System.Windows.Forms.Application.StartupPath
+        _exeCreatedDateTextBox.Text = ld_updatetime.ToString()
+        _installPathTextBox.Text = System.Windows.Forms.Application.StartupPath
 
-        TextBoxEleven.Text = AppGlobals.gs_ShareFolder_Drill_Pass
+        _iniFileTextBox.Text = AppGlobals.IniFilePath
 
         'ユーザー名
-        TextBoxTwelve.Text = System.Windows.Forms.SystemInformation.UserName
+        _userNameTextBox.Text = System.Windows.Forms.SystemInformation.UserName
         'ユーザードメイン
-        TextBoxFourteen.Text = System.Windows.Forms.SystemInformation.UserDomainName
+        _userDomainTextBox.Text = System.Windows.Forms.SystemInformation.UserDomainName
         'コンピュータ名
-        TextBoxTwentyTwo.Text = System.Windows.Forms.SystemInformation.ComputerName
+        _computerNameTextBox.Text = System.Windows.Forms.SystemInformation.ComputerName
         'ネットワーク
-        TextBoxThirteen.Text = CStr(System.Windows.Forms.SystemInformation.Network)
+        _networkTextBox.Text = CStr(System.Windows.Forms.SystemInformation.Network)
         'アセンブリのランタイムバージョン
-        TextBoxTwentyFour.Text = _
+        _buildFrameworkTextBox.Text = _
             System.Reflection.Assembly.GetExecutingAssembly().ImageRuntimeVersion
 
         'インストールされている.NET Frameworkのランタイムバージョン
-        TextBoxTwentyThree.Text = System.Runtime.InteropServices.RuntimeEnvironment.GetSystemVersion()
+        _machineFrameworkTextBox.Text = System.Runtime.InteropServices.RuntimeEnvironment.GetSystemVersion()
 
         '名称取得
-        TextBoxTwenty.Text = My.Computer.Info.OSPlatform
-        TextBoxTwentyOne.Text = My.Computer.Info.OSVersion
-        TextBoxNineteen.Text = My.Computer.Info.OSFullName
+        _osPlatformTextBox.Text = My.Computer.Info.OSPlatform
+        _osVersionTextBox.Text = My.Computer.Info.OSVersion
+        _osFullNameTextBox.Text = My.Computer.Info.OSFullName
 
         '-----容量情報
-        TextBoxEighteen.Text = Format(My.Computer.Info.TotalPhysicalMemory, "#,##0")
-        TextBoxSeventeen.Text = Format(My.Computer.Info.TotalVirtualMemory, "#,##0")
-        TextBoxSixteen.Text = Format(My.Computer.Info.AvailablePhysicalMemory, "#,##0")
-        TextBoxFifteen.Text = Format(My.Computer.Info.AvailableVirtualMemory, "#,##0")
+        _totalPhysicalMemoryTextBox.Text = Format(My.Computer.Info.TotalPhysicalMemory, "#,##0")
+        _totalVirtualMemoryTextBox.Text = Format(My.Computer.Info.TotalVirtualMemory, "#,##0")
+        _availablePhysicalMemoryTextBox.Text = Format(My.Computer.Info.AvailablePhysicalMemory, "#,##0")
+        _availableVirtualMemoryTextBox.Text = Format(My.Computer.Info.AvailableVirtualMemory, "#,##0")
 
-        TextBox02.Text = StartupModule.EditionTitle
+        _freeSoftTextBox.Text = StartupModule.EditionTitle
         ' Only the exact Trial state gets the suffix, while other checks here use Trial or above.
         If StartupModule.LicenseState = LicenseInfo.Trial Then
-            TextBox02.Text = TextBox02.Text & "  試用期間中"
+            _freeSoftTextBox.Text = _freeSoftTextBox.Text & "  試用期間中"
         End If
 
         ld_action_start_time = System.DateTime.Today
         ' AddMonths clamps to the end of a shorter month, so a day 31 lands on the target month's
         ' last day.
         ld_action_start_time = ld_action_start_time.AddMonths(-3)
-        StartDatePicker.Value = ld_action_start_time
+        _backupVersionDatePicker.Value = ld_action_start_time
 
-        ComboBox086.Text = "99"
+        _backupVersionComboBox.Text = "99"
 
         ' A missing key reads as "0". Writing it straight back stores the value in normalised
         ' form, creating the key if it was absent.
         Dim lb_makeUpDateFile As Boolean = StartupModule.Ini.ParseDigitFlag(StartupModule.Ini.ReadValueOrDefault(AppGlobals.gs_Setting_Section, "MakeUpDateFile", "0"))
-        CheckBox099.Visible = lb_makeUpDateFile
+        _makeUpdateFileCheckBox.Visible = lb_makeUpDateFile
         li_status = StartupModule.Ini.WriteSectionValue(AppGlobals.gs_Setting_Section, "MakeUpDateFile", StartupModule.Ini.FormatBool(lb_makeUpDateFile), "")
 
-        ThirdFlagCheckBox.Checked = False
-        PrimaryNameBox.Text = ""
-        FourthInfoBox.Text = ""
-        ThirdInfoBox.Text = ""
-        SecondInfoBox.Text = ""
-        DropTextBox.Text = ""
-        ThirteenthInfoLabel.Text = ""
-        TextBox103.Text = ""
-        TextBox102.Text = ""
-        UnitCombo.SelectedIndex = 0
+        _hbDispPwCheckBox.Checked = False
+        _hbBNameSourceNameTextBox.Text = ""
+        _hbUserPassWdTextBox.Text = ""
+        _hbCopPassWdTextBox.Text = ""
+        _hbFilePassWordTextBox.Text = ""
+        _hbFolderTextBox.Text = ""
+        _hbWorkStepLabel.Text = ""
+        _bNameSrcTextBox.Text = ""
+        _bNameDstTextBox.Text = ""
+        _hbBNameComboBox.SelectedIndex = 0
 
         Call LoadSettingsToForm()
         ' This is cleared as the last step, after every control has been filled.
@@ -323,17 +323,17 @@ Partial Public Class MainForm2
     Private Sub UpdateButtonVisibility()
         ' Both sides of And are always evaluated. Button098 needs a nonblank key and Setup_Mode
         ' "SetData".
-        If Not (StartupModule.Ini.Settings.Cls_Kankyou_Plus.Trim = "") And StartupModule.Ini.Settings.Setup_Mode = "SetData" Then
-            Button098.Visible = True
-            Button073.Visible = True
+        If Not (StartupModule.Ini.Settings.SysPassword.Trim = "") And StartupModule.Ini.Settings.IconSet = "SetData" Then
+            _printSettingsSheetButton.Visible = True
+            _createSettingsMigrationFileButton.Visible = True
         Else
-            Button098.Visible = False
-            Button073.Visible = False
+            _printSettingsSheetButton.Visible = False
+            _createSettingsMigrationFileButton.Visible = False
         End If
         ' This is checked after the block above so a license below Trial hides Button073 whatever
         ' that block decided.
         If StartupModule.LicenseState < LicenseInfo.Trial Then
-            Button073.Visible = False
+            _createSettingsMigrationFileButton.Visible = False
         End If
     End Sub
 
@@ -342,73 +342,73 @@ Partial Public Class MainForm2
     ''' Kankyou_Juutou_Name.
     ''' </summary>
     Private Sub LoadItemDetails(ByRef config As AppConfig, ByVal index As Integer)
-        TextBox23.Text = config.Settings.Kankyou_Juutou_Name(index).JyutyuName.Trim
-        TextBoxOne.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Text1
-        TextBox21.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Text2
-        TextBoxThree.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Text3
-        TextBoxTwo.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Text4
-        TextBox27.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Count1.ToString
-        TextBox26.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Count2.ToString
-        TextBox25.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Count3.ToString
-        TextBox24.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Count4.ToString
-        NinthInfoBox.Text = config.Settings.Kankyou_Juutou_Name(index).Response_Sleep_Time.ToString
-        SeventhInfoBox.Text = config.Settings.Kankyou_Juutou_Name(index).Rn_Header.Trim
-        FourthCombo.Text = config.Settings.Kankyou_Juutou_Name(index).UpSc_Check.ToString
-        ComboBox033.Text = config.Settings.Kankyou_Juutou_Name(index).Split_Count.ToString
-        TextBox031.Text = config.Settings.Kankyou_Juutou_Name(index).Split_Size.ToString
-        CheckBox068.Checked = config.Settings.Kankyou_Juutou_Name(index).Option_Flag
-        TextBox072.Text = config.Settings.Kankyou_Juutou_Name(index).Option_Text
-        TextBox22.Text = config.Settings.Kankyou_Juutou_Name(index).Item_Note.Trim
+        _sourceNameTextBox.Text = config.Settings.Servers(index).DisplayName.Trim
+        _urlTextBox.Text = config.Settings.Servers(index).BasePath
+        _baseFolderTextBox.Text = config.Settings.Servers(index).RootFolder
+        _basicIdTextBox.Text = config.Settings.Servers(index).UserName
+        _basicPasswordTextBox.Text = config.Settings.Servers(index).Password
+        _uploadMaxSizeTextBox.Text = config.Settings.Servers(index).MaxUploadMb.ToString
+        _errorTryMaxTextBox.Text = config.Settings.Servers(index).PauseSeconds.ToString
+        _errorSleepTextBox.Text = config.Settings.Servers(index).RetryWaitMs.ToString
+        _timeoutTextBox.Text = config.Settings.Servers(index).TimeoutMs.ToString
+        _responseSleepTimeTextBox.Text = config.Settings.Servers(index).SlowDelayMs.ToString
+        _rnHeaderTextBox.Text = config.Settings.Servers(index).RenamePrefix.Trim
+        _upScCheckComboBox.Text = config.Settings.Servers(index).RetryLimit.ToString
+        _urlBkUpNumberComboBox.Text = config.Settings.Servers(index).RetryCount.ToString
+        _urlFileCutSizeTextBox.Text = config.Settings.Servers(index).SplitSizeMb.ToString
+        _fileBarcodeCheckBox.Checked = config.Settings.Servers(index).PathCodecEnabled
+        _filePassWordTextBox.Text = config.Settings.Servers(index).CodecKey
+        _davBaseFolderTextBox.Text = config.Settings.Servers(index).BackupSuffix.Trim
         If StartupModule.IsLicensed Then
         Else
             ' Unlicensed use is capped at one split. Val gives 0 for non-numeric text, so such
             ' text is not replaced here.
-            If Val(ComboBox033.Text) > 1 Then
-                ComboBox033.Text = (1).ToString()
+            If Val(_urlBkUpNumberComboBox.Text) > 1 Then
+                _urlBkUpNumberComboBox.Text = (1).ToString()
             End If
             ' Keep this value in step with the one LoadScreen writes for the unlicensed case.
-            TextBox031.Text = (100000L).ToString()
-            CheckBox068.Checked = False
-            TextBox072.Text = ""
+            _urlFileCutSizeTextBox.Text = (100000L).ToString()
+            _fileBarcodeCheckBox.Checked = False
+            _filePassWordTextBox.Text = ""
         End If
     End Sub
 
     Private Sub LoadExtraSettings(ByRef config As AppConfig)
-        CheckBox014.Checked = StartupModule.Ini.ParseDigitFlag(config.Settings.Option_Flag1.Trim)
-        TextBox30.Text = "12345678901234"
-        _backupFolderPath = config.Settings.Backup_Folder_Path
-        TextBox095.Text = "12345678901234"
-        _backupPath = config.Settings.Backup_Path
-        TextBox009.Text = config.Settings.Backup_Count.ToString
-        ComboBox019.Items.Add("Fx ２重暗号")
-        ThirdCombo.Items.Add("Fx ２重暗号")
+        _processDisplayCheckBox.Checked = StartupModule.Ini.ParseDigitFlag(config.Settings.ProcessDisplay.Trim)
+        _userPassWdTextBox.Text = "12345678901234"
+        _backupFolderPath = config.Settings.UserPassword
+        _copyPassWdTextBox.Text = "12345678901234"
+        _backupPath = config.Settings.CopPassword
+        _weightTimeTextBox.Text = config.Settings.WeightTime.ToString
+        _compressBarcodeComboBox.Items.Add("Fx ２重暗号")
+        _hbBarcodeComboBox.Items.Add("Fx ２重暗号")
         ' Supliment_ZIP_Mode is used directly as the index, so the entry appended just above must
         ' already be in place for mode 3. Each call appends it again, so this method should run
         ' once per load.
-        ComboBox019.SelectedIndex = config.Settings.Supliment_ZIP_Mode
-        CheckBox011.Checked = StartupModule.Ini.ParseDigitFlag(config.Settings.Option_Flag2.Trim)
-        FourthFlagCheckBox.Checked = config.Settings.NoCompression_Flag
-        FifthInfoBox.Text = config.Settings.NoCompress_Extension
+        _compressBarcodeComboBox.SelectedIndex = config.Settings.CompareBarcodeFlag
+        _ftpSysLogCheckBox.Checked = StartupModule.Ini.ParseDigitFlag(config.Settings.FtpSysLogFlag.Trim)
+        _noCompressionCheckBox.Checked = config.Settings.NoCompression
+        _noCompressExtensionTextBox.Text = config.Settings.NoCompressExtensions
         ' Option_Index is taken as the index unchecked, and a value outside the designer's items
         ' throws.
-        ComboBox02.SelectedIndex = config.Settings.Option_Index
-        TextBox006.Text = config.Settings.Option_Text1
-        TextBox002.Text = config.Settings.Option_Text2
-        TextBox31.Text = config.Settings.Option_Text3
-        TextBox004.Text = config.Settings.Option_Text4
+        _proxyComboBox.SelectedIndex = config.Settings.ProxyFlag
+        _proxyUrlTextBox.Text = config.Settings.ProxyUrl
+        _proxyIdTextBox.Text = config.Settings.ProxyId
+        _proxyPasswordTextBox.Text = config.Settings.ProxyPassword
+        _proxyBypassTextBox.Text = config.Settings.ProxyBypass
     End Sub
 
-    Private Sub CloseForm(sender As System.Object, e As System.EventArgs) Handles CloseButton.Click
+    Private Sub CloseForm(sender As System.Object, e As System.EventArgs) Handles _exitButton.Click
         Close()
     End Sub
 
     ''' <summary>
     ''' 印刷
     ''' </summary>
-    Private Sub PrintScreen(sender As System.Object, e As System.EventArgs) Handles PrintButton.Click
+    Private Sub PrintScreen(sender As System.Object, e As System.EventArgs) Handles _printScreenButton.Click
         ' The label is set only after PrintForm returns, so it appears once printing is done.
         _backupSettings.PrintForm(Me)
-        LabelOne.Text = "画面印刷が終了しました。"
+        _statusBarLabel.Text = "画面印刷が終了しました。"
     End Sub
 
     ''' <summary>
@@ -425,7 +425,7 @@ Partial Public Class MainForm2
                          Keys.Alt) = Keys.Alt And
                          (Control.ModifierKeys And
                          Keys.Control) = Keys.Control Then
-            Button026.Visible = True
+            _testButton.Visible = True
         ElseIf e.KeyCode = Keys.Enter Then
             Dim Ctrl As System.Windows.Forms.Control = Me.ActiveControl
             ' Enter is left to these two controls. Everywhere else it moves focus.

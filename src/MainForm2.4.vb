@@ -4,29 +4,29 @@ Imports System.Threading
 Partial Public Class MainForm2
     Inherits System.Windows.Forms.Form
 
-    Private _fileHelper As FileHelper
+    Private _fileHelper As New FileCollector
 
-    Private Sub SaveOptions(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveOptionsButton.Click
+    Private Sub SaveOptions(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _saveSystemSettingsButton.Click
         '保存
 
-        If CheckBoxOne.Checked = True Then
-            StartupModule.Ini.Settings.StartupMode = "1"
+        If _deleteWorkFolderCheckBox.Checked = True Then
+            StartupModule.Ini.Settings.WorkFolderDeleteFlag = "1"
         Else
-            StartupModule.Ini.Settings.StartupMode = "0"
+            StartupModule.Ini.Settings.WorkFolderDeleteFlag = "0"
         End If
 
         'FlashUP
-        StartupModule.Ini.Settings.FlashNew = FlagCheckBox.Checked
-        StartupModule.Ini.Settings.UseDbPassword = CheckBox038.Checked
-        StartupModule.Ini.Settings.PasswordSync = CheckBox040.Checked
+        StartupModule.Ini.Settings.CopyEndMessage = _copyEndMessageCheckBox.Checked
+        StartupModule.Ini.Settings.SyncEnabled = _syncCheckBox.Checked
+        StartupModule.Ini.Settings.DownloadOverwrite = _downloadOverwriteCheckBox.Checked
         ' The stored mode is one-based: the first item stores 1, and no selection (-1) stores 0.
-        StartupModule.Ini.Settings.DbPasswordMode = ComboBox042.SelectedIndex + 1
+        StartupModule.Ini.Settings.DownloadDestination = _downloadDstComboBox.SelectedIndex + 1
         ' Val reads only the leading number and yields 0 for text without one, so "100MB" stores
         ' 100. CInt rounds fractions and throws on values beyond Integer range.
-        StartupModule.Ini.Settings.FileSizeLimit = CInt(Val(ComboBox049.Text))
-        StartupModule.Ini.Settings.InputCount = CInt(Val(SixthInfoBox.Text))
-        StartupModule.Ini.Settings.OldSaveMode = CheckBox075.Checked
-        StartupModule.Ini.Settings.ClearOnCut = SecondFlagCheckBox.Checked
+        StartupModule.Ini.Settings.FontSize = CInt(Val(_fontSizeComboBox.Text))
+        StartupModule.Ini.Settings.FontMainFolder = CInt(Val(_fontMainFolderTextBox.Text))
+        StartupModule.Ini.Settings.FileShareEnabled = _fileShareCheckBox.Checked
+        StartupModule.Ini.Settings.OpcFlag = _openPasswordCheckBox.Checked
 
         'データ保存
         Dim SysError As String = Nothing
@@ -36,13 +36,13 @@ Partial Public Class MainForm2
     End Sub
 
 
-    Private Sub OpenPasswordDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles PasswordButton.Click
+    Private Sub OpenPasswordDialog(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _screenPasswordButton.Click
         'PassWord
         Dim ret As Integer = 0
         Dim NewPass As String = ""
         Dim pwFm2 As PasswordDialog = New PasswordDialog
         pwFm2.in_Title = "設定画面 パスワード設定"
-        pwFm2.in_PWLable = StartupModule.Ini.Settings.SystemPassword
+        pwFm2.in_PWLable = StartupModule.Ini.Settings.SysPassword
         pwFm2.in_cmnBt = 0
         pwFm2.in_OpenMode = 0
         pwFm2.ShowDialog()
@@ -53,17 +53,17 @@ Partial Public Class MainForm2
         ' password untouched.
         If ret > 0 Then
             If NewPass.Trim = "" Then
-                Me.TextBoxThirtyEight.Text = ""
+                Me._sysPasswordTextBox.Text = ""
             Else
                 ' The box shows a fixed placeholder, never the real password, so it only tells
                 ' whether one is set.
-                Me.TextBoxThirtyEight.Text = "1234"
+                Me._sysPasswordTextBox.Text = "1234"
             End If
-            StartupModule.Ini.Settings.SystemPassword = NewPass.Trim
+            StartupModule.Ini.Settings.SysPassword = NewPass.Trim
             ' Both passwords take the same trimmed value, and an empty entry clears both.
-            StartupModule.Ini.Settings.OpenPassword = StartupModule.Ini.Settings.SystemPassword
+            StartupModule.Ini.Settings.SpSetting = StartupModule.Ini.Settings.SysPassword
             ' Copied here as well, so this save carries the checkbox state shown on screen.
-            StartupModule.Ini.Settings.ClearOnCut = SecondFlagCheckBox.Checked
+            StartupModule.Ini.Settings.OpcFlag = _openPasswordCheckBox.Checked
 
             'データ保存
             Dim SysError As String = Nothing
@@ -73,7 +73,7 @@ Partial Public Class MainForm2
         End If
     End Sub
 
-    Private Sub HandleFileDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles SettingsFileTextBox.DragDrop
+    Private Sub HandleFileDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _dotNetZipTextBox.DragDrop
         'ドラッグ＆ドロップ実行メソッド
 
         Dim tag As Integer
@@ -89,7 +89,7 @@ Partial Public Class MainForm2
         tag = ImportSettingsFile(File)
 
     End Sub
-    Private Sub AllowFileDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles SettingsFileTextBox.DragEnter
+    Private Sub AllowFileDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _dotNetZipTextBox.DragEnter
         'ドラッグされてきたものがファイルの時だけ受け付ける
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             ' Without an effect set, the drop is refused and DragDrop never fires.
@@ -171,7 +171,7 @@ Partial Public Class MainForm2
         ImpCsNum = 0
         ret = 0
 
-        clc080_frmImpSetting = New SettingsImporter(AppState.SettingsFile, AppState.KeySeed)
+        clc080_frmImpSetting = New SettingsImporter(AppGlobals.IniFilePath, AppGlobals.KeySeed)
         ' The placeholder text in the box counts as no file chosen; it is compared after trimming.
         If AllFN.Trim = "設定移行ファイルを、ここにドラッグドロップ" Then
             Dim msg(1) As String
@@ -182,27 +182,27 @@ Partial Public Class MainForm2
             Return CStr(0)
         End If
         '退避
-        File.Copy(AppState.SettingsFile, AppState.SettingsFile & "_bkup", True)
+        File.Copy(AppGlobals.IniFilePath, AppGlobals.IniFilePath & "_bkup", True)
 
         ' The current key bytes are kept aside for afterwards. While the import runs, the key is
-        ' set from AppState.KeySeed, the same seed given to SettingsImporter, and folders and
+        ' set from AppGlobals.KeySeed, the same seed given to SettingsImporter, and folders and
         ' settings are written out under it.
-        KeyData = StartupModule.CryptKey.KeyData
-        CryptoHelper.SetKey(StartupModule.CryptKey, AppState.KeySeed)
+        KeyData = StartupModule.CryptKey.KeyBytes
+        CryptoHelper.SetKey(StartupModule.CryptKey, AppGlobals.KeySeed)
         Dim SysError As String = Nothing
-        ret = FolderSettings.SaveAllFolders(AppState.SettingsFile, SysError)
+        ret = FolderSettings.SaveAllFolders(AppGlobals.IniFilePath, SysError)
         SysError = Nothing
         StartupModule.Ini.SaveSettings(SysError)
 
-        ImpCsNum = clc080_frmImpSetting.ImportSettingsFile(AllFN, "UserPassWd", _retryCount, LabelOne)
+        ImpCsNum = clc080_frmImpSetting.ImportSettingsFile(AllFN, "UserPassWd", _retryCount, _statusBarLabel)
 
         '再取得
         StartupModule.Ini.LoadSettings()
-        ret = FolderSettings.LoadAllFolders(AppState.SettingsFile)
-        StartupModule.CryptKey.KeyData = KeyData
+        ret = FolderSettings.LoadAllFolders(AppGlobals.IniFilePath)
+        StartupModule.CryptKey.KeyBytes = KeyData
         CryptoHelper.SetKey(StartupModule.CryptKey)
         SysError = Nothing
-        ret = FolderSettings.SaveAllFolders(AppState.SettingsFile, SysError)
+        ret = FolderSettings.SaveAllFolders(AppGlobals.IniFilePath, SysError)
         SysError = Nothing
         StartupModule.Ini.SaveSettings(SysError)
 
@@ -216,8 +216,8 @@ Partial Public Class MainForm2
             StartupModule.Ini.LoadSettings()
 
             MessageBox.Show("設定移行ファイル、読込完了" & vbCrLf & "一旦終了します。" & vbCrLf & vbCrLf & "件数=" & CStr(ImpCsNum) & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2)
-            _connectionManager.CloseConnection(AppState.SystemDb, Nothing)                             'SYSDBｸﾛｰｽﾞ
-            _connectionManager.CloseConnection(AppState.UserDb, Nothing)
+            _connectionManager.CloseConnection(AppGlobals.MainConnection, Nothing)                             'SYSDBｸﾛｰｽﾞ
+            _connectionManager.CloseConnection(AppGlobals.LogConnection, Nothing)
 
             End
         End If
@@ -228,99 +228,99 @@ Partial Public Class MainForm2
     End Function
 
 
-    Private Sub OpenLicensePage(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LicenseButton.Click
+    Private Sub OpenLicensePage(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _dotNetZipLabel.Click
         'Lic
         System.Diagnostics.Process.Start("http://dotnetzip.codeplex.com/license")
     End Sub
 
-    Private Sub OpenProjectPage(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ProjectSiteButton.Click
+    Private Sub OpenProjectPage(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _showDotNetZipSiteButton.Click
         'DotNETZip Click
         System.Diagnostics.Process.Start("http://dotnetzip.codeplex.com/")
     End Sub
 
-    Private Sub UpdateOptionStates(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox075.CheckedChanged
+    Private Sub UpdateOptionStates(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _fileShareCheckBox.CheckedChanged
         ' While _isReady is True the dependent controls are left as they are.
         If _isReady Then Exit Sub
         ' Old-version mode forces DB password off, the second password mode and password sync on,
         ' and locks the first two. Unchecking only unlocks them; the forced values stay.
-        If CheckBox075.Checked Then
+        If _fileShareCheckBox.Checked Then
             '旧バージョン対応
-            CheckBox038.Checked = False
+            _syncCheckBox.Checked = False
             ' ComboBox042 must hold at least two items or Items(1) throws.
-            ComboBox042.Text = ComboBox042.Items(1).ToString
-            CheckBox038.Enabled = False
-            ComboBox042.Enabled = False
+            _downloadDstComboBox.Text = _downloadDstComboBox.Items(1).ToString
+            _syncCheckBox.Enabled = False
+            _downloadDstComboBox.Enabled = False
 
 
             'パスワード同期設定対応
-            CheckBox040.Checked = True
+            _downloadOverwriteCheckBox.Checked = True
 
         Else
             '通常モード
-            CheckBox038.Enabled = True
-            ComboBox042.Enabled = True
+            _syncCheckBox.Enabled = True
+            _downloadDstComboBox.Enabled = True
 
         End If
 
     End Sub
 
-    Private Sub SaveAllSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonSeven.Click
+    Private Sub SaveAllSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _registerDbFileButton.Click
 
         Dim ret As Integer = 0
 
         'パス確認
-        ret = _fileHelper.CheckPath(Me.TextBoxThirtyOne.Text.Trim, 1, 240)
+        ret = _fileHelper.CheckPath(Me._accessMdbTextBox1.Text.Trim, 1, 240)
         If ret < 0 Then
             Exit Sub
         End If
-        ret = _fileHelper.CheckPath(Me.TextBoxTwentyNine.Text.Trim, 1, 240)
+        ret = _fileHelper.CheckPath(Me._accessMdbTextBox2.Text.Trim, 1, 240)
         If ret < 0 Then
             Exit Sub
         End If
-        ret = _fileHelper.CheckPath(Me.TextBoxTwentySeven.Text.Trim, 1, 240)
+        ret = _fileHelper.CheckPath(Me._accessMdbTextBox3.Text.Trim, 1, 240)
         If ret < 0 Then
             Exit Sub
         End If
 
         'SQL関連
-        ret = _fileHelper.CheckPath(Me.TextBoxThirtyTwo.Text.Trim, 1, 240)
+        ret = _fileHelper.CheckPath(Me._sqlBackupFileTextBox1.Text.Trim, 1, 240)
         If ret < 0 Then
             Exit Sub
         End If
-        ret = _fileHelper.CheckPath(Me.TextBoxThirtySix.Text.Trim, 1, 240)
+        ret = _fileHelper.CheckPath(Me._sqlBackupFileTextBox2.Text.Trim, 1, 240)
         If ret < 0 Then
             Exit Sub
         End If
-        ret = _fileHelper.CheckPath(Me.TextBoxThirtyFour.Text.Trim, 1, 240)
+        ret = _fileHelper.CheckPath(Me._sqlBackupFileTextBox3.Text.Trim, 1, 240)
         If ret < 0 Then
             Exit Sub
         End If
 
         ' The in-memory settings take the new values before the Access checks below. If a check
         ' fails they stay changed in memory but are not written.
-        StartupModule.Ini.Settings.AccessMdbPath1 = Me.TextBoxThirtyOne.Text.Trim
-        StartupModule.Ini.Settings.AccessMdbPath2 = Me.TextBoxTwentyNine.Text.Trim
-        StartupModule.Ini.Settings.AccessMdbPath3 = Me.TextBoxTwentySeven.Text.Trim
-        StartupModule.Ini.Settings.DbName1 = Me.TextBoxThirty.Text.Trim
-        StartupModule.Ini.Settings.DbName2 = Me.TextBoxTwentyEight.Text.Trim
-        StartupModule.Ini.Settings.DbName3 = Me.TextBoxTwentyFive.Text.Trim
-        StartupModule.Ini.Settings.SqlBatFile1 = Me.TextBoxThirtyThree.Text.Trim
-        StartupModule.Ini.Settings.SqlBatFile2 = Me.TextBoxThirtySeven.Text.Trim
-        StartupModule.Ini.Settings.SqlBatFile3 = Me.TextBoxThirtyFive.Text.Trim
-        StartupModule.Ini.Settings.SqlBackupFile1 = Me.TextBoxThirtyTwo.Text.Trim
-        StartupModule.Ini.Settings.SqlBackupFile2 = Me.TextBoxThirtySix.Text.Trim
-        StartupModule.Ini.Settings.SqlBackupFile3 = Me.TextBoxThirtyFour.Text.Trim
-        StartupModule.Ini.Settings.DbUserId1 = Me.TextBox064.Text.Trim
-        StartupModule.Ini.Settings.DbUserId2 = Me.TextBox059.Text.Trim
-        StartupModule.Ini.Settings.DbUserId3 = Me.TextBox054.Text.Trim
-        StartupModule.Ini.Settings.DbPassword1 = Me.TextBox063.Text.Trim
-        StartupModule.Ini.Settings.DbPassword2 = Me.TextBox058.Text.Trim
-        StartupModule.Ini.Settings.DbPassword3 = Me.TextBox053.Text.Trim
+        StartupModule.Ini.Settings.AccessDb1 = Me._accessMdbTextBox1.Text.Trim
+        StartupModule.Ini.Settings.AccessDb2 = Me._accessMdbTextBox2.Text.Trim
+        StartupModule.Ini.Settings.AccessDb3 = Me._accessMdbTextBox3.Text.Trim
+        StartupModule.Ini.Settings.AccessPassword1 = Me._accessPasswordTextBox1.Text.Trim
+        StartupModule.Ini.Settings.AccessPassword2 = Me._accessPasswordTextBox2.Text.Trim
+        StartupModule.Ini.Settings.AccessPassword3 = Me._accessPasswordTextBox3.Text.Trim
+        StartupModule.Ini.Settings.SqlBatchFile1 = Me._sqlBatFileTextBox1.Text.Trim
+        StartupModule.Ini.Settings.SqlBatchFile2 = Me._sqlBatFileTextBox2.Text.Trim
+        StartupModule.Ini.Settings.SqlBatchFile3 = Me._sqlBatFileTextBox3.Text.Trim
+        StartupModule.Ini.Settings.SqlBackupFile1 = Me._sqlBackupFileTextBox1.Text.Trim
+        StartupModule.Ini.Settings.SqlBackupFile2 = Me._sqlBackupFileTextBox2.Text.Trim
+        StartupModule.Ini.Settings.SqlBackupFile3 = Me._sqlBackupFileTextBox3.Text.Trim
+        StartupModule.Ini.Settings.SqlId1 = Me._sqlIdTextBox1.Text.Trim
+        StartupModule.Ini.Settings.SqlId2 = Me._sqlIdTextBox2.Text.Trim
+        StartupModule.Ini.Settings.SqlId3 = Me._sqlIdTextBox3.Text.Trim
+        StartupModule.Ini.Settings.SqlPassword1 = Me._sqlPasswordTextBox1.Text.Trim
+        StartupModule.Ini.Settings.SqlPassword2 = Me._sqlPasswordTextBox2.Text.Trim
+        StartupModule.Ini.Settings.SqlPassword3 = Me._sqlPasswordTextBox3.Text.Trim
 
         'AccessDB確認
-        If ValidateAccessFile(StartupModule.Ini.Settings.AccessMdbPath1) < 1 Then Exit Sub
-        If ValidateAccessFile(StartupModule.Ini.Settings.AccessMdbPath2) < 1 Then Exit Sub
-        If ValidateAccessFile(StartupModule.Ini.Settings.AccessMdbPath3) < 1 Then Exit Sub
+        If ValidateAccessFile(StartupModule.Ini.Settings.AccessDb1) < 1 Then Exit Sub
+        If ValidateAccessFile(StartupModule.Ini.Settings.AccessDb2) < 1 Then Exit Sub
+        If ValidateAccessFile(StartupModule.Ini.Settings.AccessDb3) < 1 Then Exit Sub
 
         'データ保存
         Dim SysError As String = Nothing
@@ -331,9 +331,9 @@ Partial Public Class MainForm2
 
     End Sub
 
-    Private Sub OpenDataFolder(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button035.Click
+    Private Sub OpenDataFolder(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _openTemplateBatchFolderButton.Click
         'エクスプローラ起動
-        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppState.ProgramRoot & Chr(34))
+        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppGlobals.PluginFolder & Chr(34))
 
         ' The UI thread is blocked for two seconds after Explorer is started.
         Thread.Sleep(2000)
@@ -363,7 +363,7 @@ Partial Public Class MainForm2
         Return 1
     End Function
 
-    Private Sub DropAccessMdbPath(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBoxTwentySeven.DragDrop, TextBoxTwentyNine.DragDrop, TextBoxThirtyOne.DragDrop
+    Private Sub DropAccessMdbPath(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _accessMdbTextBox3.DragDrop, _accessMdbTextBox2.DragDrop, _accessMdbTextBox1.DragDrop
         'Accessファイル入力用
         Dim Lp As Integer
 
@@ -378,7 +378,7 @@ Partial Public Class MainForm2
         textbox1.Text = FileName
     End Sub
 
-    Private Sub AllowAccessMdbDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBoxTwentySeven.DragEnter, TextBoxTwentyNine.DragEnter, TextBoxThirtyOne.DragEnter
+    Private Sub AllowAccessMdbDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _accessMdbTextBox3.DragEnter, _accessMdbTextBox2.DragEnter, _accessMdbTextBox1.DragEnter
         'ドラッグされてきたものがファイルの時だけ受け付ける
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.Copy
@@ -386,7 +386,7 @@ Partial Public Class MainForm2
     End Sub
 
 
-    Private Sub DropSqlBatPath(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBoxThirtyThree.DragDrop, TextBoxThirtyFive.DragDrop, TextBoxThirtySeven.DragDrop
+    Private Sub DropSqlBatPath(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _sqlBatFileTextBox1.DragDrop, _sqlBatFileTextBox3.DragDrop, _sqlBatFileTextBox2.DragDrop
         'Batファイル
         Dim Lp As Integer
 
@@ -404,7 +404,7 @@ Partial Public Class MainForm2
     End Sub
 
 
-    Private Sub AllowSqlBatDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBoxThirtyThree.DragEnter, TextBoxThirtyFive.DragEnter, TextBoxThirtySeven.DragEnter
+    Private Sub AllowSqlBatDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _sqlBatFileTextBox1.DragEnter, _sqlBatFileTextBox3.DragEnter, _sqlBatFileTextBox2.DragEnter
         'ドラッグされてきたものがファイルの時だけ受け付ける
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.Copy
@@ -412,7 +412,7 @@ Partial Public Class MainForm2
     End Sub
 
 
-    Private Sub DropSqlBackupPath(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBoxThirtyTwo.DragDrop, TextBoxThirtyFour.DragDrop, TextBoxThirtySix.DragDrop
+    Private Sub DropSqlBackupPath(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _sqlBackupFileTextBox1.DragDrop, _sqlBackupFileTextBox3.DragDrop, _sqlBackupFileTextBox2.DragDrop
         ' DBバックアップファイル
         Dim Lp As Integer
 
@@ -428,20 +428,20 @@ Partial Public Class MainForm2
 
     End Sub
 
-    Private Sub AllowSqlBackupDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBoxThirtyTwo.DragEnter, TextBoxThirtyFour.DragEnter, TextBoxThirtySix.DragEnter
+    Private Sub AllowSqlBackupDrag(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _sqlBackupFileTextBox1.DragEnter, _sqlBackupFileTextBox3.DragEnter, _sqlBackupFileTextBox2.DragEnter
         'ドラッグされてきたものがファイルの時だけ受け付ける
         If e.Data.GetDataPresent(DataFormats.FileDrop) Then
             e.Effect = DragDropEffects.Copy
         End If
     End Sub
 
-    Private Sub SetDbPassword(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button052.Click, Button057.Click, Button062.Click
+    Private Sub SetDbPassword(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _setDbPasswordButton3.Click, _setDbPasswordButton2.Click, _setDbPasswordButton1.Click
         'データベース pass 設定ボタン 
         Dim Lp As Integer
         Dim tmp2 As String = DirectCast(sender, Button).Name
 
         Lp = CInt(tmp2.Substring("BtnSetDBPW_".Length, tmp2.Length - "BtnSetDBPW_".Length))
-        Dim textbox1 As TextBox = CType(MainTabControl.TabPages(2).Controls("TxtSQLPW_" + Lp.ToString()), TextBox)
+        Dim textbox1 As TextBox = CType(_mainTabControl.TabPages(2).Controls("TxtSQLPW_" + Lp.ToString()), TextBox)
 
         Dim ret As Integer = 0
         Dim NewPass As String = ""
@@ -470,191 +470,191 @@ Partial Public Class MainForm2
         '設定項目の表示・非表示設定
         '------------------------------------------------------------------------------------------
 
-        Label023.Visible = Visible
-        LabelThirtyTwo.Visible = Visible
-        LabelThirtyFive.Visible = Visible
-        ButtonSeven.Visible = Visible
-        Button035.Visible = Visible
-        LabelThirtyOne.Visible = Visible
-        LabelTwentyNine.Visible = Visible
-        LabelTwentySix.Visible = Visible
-        LabelThirty.Visible = Visible
-        LabelTwentyEight.Visible = Visible
-        LabelTwentyFive.Visible = Visible
-        LabelThirtyFour.Visible = Visible
-        LabelThirtyNine.Visible = Visible
-        LabelThirtySeven.Visible = Visible
-        LabelThirtyThree.Visible = Visible
-        LabelThirtyEight.Visible = Visible
-        LabelThirtySix.Visible = Visible
-        Label061.Visible = Visible
-        Label056.Visible = Visible
-        Label051.Visible = Visible
-        Label060.Visible = Visible
-        Label055.Visible = Visible
-        Label050.Visible = Visible
-        TextBoxThirtyOne.Visible = Visible
-        TextBoxTwentyNine.Visible = Visible
-        TextBoxTwentySeven.Visible = Visible
-        TextBoxThirty.Visible = Visible
-        TextBoxTwentyEight.Visible = Visible
-        TextBoxTwentyFive.Visible = Visible
-        TextBoxThirtyThree.Visible = Visible
-        TextBoxThirtySeven.Visible = Visible
-        TextBoxThirtyFive.Visible = Visible
-        TextBoxThirtyTwo.Visible = Visible
-        TextBoxThirtySix.Visible = Visible
-        TextBoxThirtyFour.Visible = Visible
-        TextBox064.Visible = Visible
-        TextBox059.Visible = Visible
-        TextBox054.Visible = Visible
-        TextBox063.Visible = Visible
-        TextBox058.Visible = Visible
-        TextBox053.Visible = Visible
-        Button062.Visible = Visible
-        Button057.Visible = Visible
-        Button052.Visible = Visible
-        TextBox08.Visible = Visible
-        TextBox15.Visible = Visible
-        TextBox09.Visible = Visible
-        Label10.Visible = Visible
-        Label17.Visible = Visible
-        Label11.Visible = Visible
+        _dbDescriptionLabel.Visible = Visible
+        _accessTitleLabel.Visible = Visible
+        _dbTitleLabel.Visible = Visible
+        _registerDbFileButton.Visible = Visible
+        _openTemplateBatchFolderButton.Visible = Visible
+        _accessFileLabel1.Visible = Visible
+        _accessFileLabel2.Visible = Visible
+        _accessFileLabel3.Visible = Visible
+        _accessPasswordLabel1.Visible = Visible
+        _accessPasswordLabel2.Visible = Visible
+        _accessPasswordLabel3.Visible = Visible
+        _dbBatLabel1.Visible = Visible
+        _dbBatLabel2.Visible = Visible
+        _dbBatLabel3.Visible = Visible
+        _dbFileLabel1.Visible = Visible
+        _dbFileLabel2.Visible = Visible
+        _dbFileLabel3.Visible = Visible
+        _dbIdLabel1.Visible = Visible
+        _dbIdLabel2.Visible = Visible
+        _dbIdLabel3.Visible = Visible
+        _dbPasswordLabel1.Visible = Visible
+        _dbPasswordLabel2.Visible = Visible
+        _dbPasswordLabel3.Visible = Visible
+        _accessMdbTextBox1.Visible = Visible
+        _accessMdbTextBox2.Visible = Visible
+        _accessMdbTextBox3.Visible = Visible
+        _accessPasswordTextBox1.Visible = Visible
+        _accessPasswordTextBox2.Visible = Visible
+        _accessPasswordTextBox3.Visible = Visible
+        _sqlBatFileTextBox1.Visible = Visible
+        _sqlBatFileTextBox2.Visible = Visible
+        _sqlBatFileTextBox3.Visible = Visible
+        _sqlBackupFileTextBox1.Visible = Visible
+        _sqlBackupFileTextBox2.Visible = Visible
+        _sqlBackupFileTextBox3.Visible = Visible
+        _sqlIdTextBox1.Visible = Visible
+        _sqlIdTextBox2.Visible = Visible
+        _sqlIdTextBox3.Visible = Visible
+        _sqlPasswordTextBox1.Visible = Visible
+        _sqlPasswordTextBox2.Visible = Visible
+        _sqlPasswordTextBox3.Visible = Visible
+        _setDbPasswordButton1.Visible = Visible
+        _setDbPasswordButton2.Visible = Visible
+        _setDbPasswordButton3.Visible = Visible
+        _patternBatFileTextBox00.Visible = Visible
+        _patternBatFileTextBox01.Visible = Visible
+        _patternBatFileTextBox02.Visible = Visible
+        _patternBatFileLabel00.Visible = Visible
+        _patternBatFileLabel01.Visible = Visible
+        _patternBatFileLabel02.Visible = Visible
 
     End Sub
 
-    Private Sub SwitchTab(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox01.SelectedIndexChanged
+    Private Sub SwitchTab(ByVal sender As Object, ByVal e As System.EventArgs) Handles _settingNumberComboBox.SelectedIndexChanged
         Dim AWork As String
         '表示中か？
-        If ComboBox01.SelectedIndex = _errorCount Then Exit Sub
+        If _settingNumberComboBox.SelectedIndex = _errorCount Then Exit Sub
 
         '選択された
         AWork = "表示を切り替えても、いいですか？" & vbCrLf & vbCrLf & "注）変更して ＆ 保存していない場合は、失われます。"
         Dim ret As DialogResult = MessageBox.Show(AWork, "", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If ret <> DialogResult.Yes Then
-            Me.ComboBox01.SelectedIndex = _errorCount
+            Me._settingNumberComboBox.SelectedIndex = _errorCount
             Exit Sub
         End If
         ' LoadItemDetails overwrites the controls, so unsaved edits for the previous server are
         ' lost. _errorCount moves only after the load.
-        LoadItemDetails(StartupModule.Ini, ComboBox01.SelectedIndex)
-        _errorCount = ComboBox01.SelectedIndex
+        LoadItemDetails(StartupModule.Ini, _settingNumberComboBox.SelectedIndex)
+        _errorCount = _settingNumberComboBox.SelectedIndex
 
     End Sub
 
     Private Sub StoreSiteSettings(ByRef clsWork As AppConfig, ByVal Num As Integer)
         'オプションシート(データ記録)
-        clsWork.Settings.Sites(Num).ServerName = TextBox23.Text.ToLower.Trim
-        clsWork.Settings.Sites(Num).ServerUrl = _backupSettings.AddTrailingChar(TextBoxOne.Text.Trim, "/")
-        clsWork.Settings.Sites(Num).RemotePath = _backupSettings.AddTrailingChar(TextBox21.Text.Trim, "/")
-        clsWork.Settings.Sites(Num).RemotePath = _backupSettings.RemoveLeadingChar(clsWork.Settings.Sites(Num).RemotePath, "/")
-        clsWork.Settings.Sites(Num).AccountName = TextBoxThree.Text.Trim
-        clsWork.Settings.Sites(Num).AccountPassword = TextBoxTwo.Text.Trim
-        clsWork.Settings.Sites(Num).MainContentCount = CInt(Val(TextBox27.Text))
-        clsWork.Settings.Sites(Num).TimeLimit = CInt(Val(TextBox26.Text))
-        clsWork.Settings.Sites(Num).BlockLimit = CInt(Val(TextBox25.Text))
-        clsWork.Settings.Sites(Num).MaxSendLength = CInt(Val(TextBox24.Text))
-        clsWork.Settings.Sites(Num).SplitSize = CInt(Val(NinthInfoBox.Text))
-        clsWork.Settings.Sites(Num).Note = SeventhInfoBox.Text.Trim
-        clsWork.Settings.Sites(Num).FileNameLength = CInt(Val(FourthCombo.Text))
+        clsWork.Settings.Servers(Num).DisplayName = _sourceNameTextBox.Text.ToLower.Trim
+        clsWork.Settings.Servers(Num).BasePath = _backupSettings.EnsureEnding(_urlTextBox.Text.Trim, "/")
+        clsWork.Settings.Servers(Num).RootFolder = _backupSettings.EnsureEnding(_baseFolderTextBox.Text.Trim, "/")
+        clsWork.Settings.Servers(Num).RootFolder = _backupSettings.RemovePrefix(clsWork.Settings.Servers(Num).RootFolder, "/")
+        clsWork.Settings.Servers(Num).UserName = _basicIdTextBox.Text.Trim
+        clsWork.Settings.Servers(Num).Password = _basicPasswordTextBox.Text.Trim
+        clsWork.Settings.Servers(Num).MaxUploadMb = CInt(Val(_uploadMaxSizeTextBox.Text))
+        clsWork.Settings.Servers(Num).PauseSeconds = CInt(Val(_errorTryMaxTextBox.Text))
+        clsWork.Settings.Servers(Num).RetryWaitMs = CInt(Val(_errorSleepTextBox.Text))
+        clsWork.Settings.Servers(Num).TimeoutMs = CInt(Val(_timeoutTextBox.Text))
+        clsWork.Settings.Servers(Num).SlowDelayMs = CInt(Val(_responseSleepTimeTextBox.Text))
+        clsWork.Settings.Servers(Num).RenamePrefix = _rnHeaderTextBox.Text.Trim
+        clsWork.Settings.Servers(Num).RetryLimit = CInt(Val(_upScCheckComboBox.Text))
 
         'バックアップ設定
-        clsWork.Settings.Sites(Num).BackupGenerations = CInt(Val(ComboBox033.Text))
-        clsWork.Settings.Sites(Num).FileSplitSize = CInt(Val(TextBox031.Text))    'ファイル分割サイズ
-        clsWork.Settings.Sites(Num).EncryptFileNames = CheckBox068.Checked
-        clsWork.Settings.Sites(Num).FilePassword = TextBox072.Text.Trim
-        clsWork.Settings.Sites(Num).Domain = TextBox22.Text.ToLower.Trim
+        clsWork.Settings.Servers(Num).RetryCount = CInt(Val(_urlBkUpNumberComboBox.Text))
+        clsWork.Settings.Servers(Num).SplitSizeMb = CInt(Val(_urlFileCutSizeTextBox.Text))    'ファイル分割サイズ
+        clsWork.Settings.Servers(Num).PathCodecEnabled = _fileBarcodeCheckBox.Checked
+        clsWork.Settings.Servers(Num).CodecKey = _filePassWordTextBox.Text.Trim
+        clsWork.Settings.Servers(Num).BackupSuffix = _davBaseFolderTextBox.Text.ToLower.Trim
 
         ' Without a licence the form values are overridden regardless of what is shown: one backup
         ' generation at most, split size 100000, no file name encryption and an empty file
         ' password.
         If Not StartupModule.IsLicensed Then
-            If clsWork.Settings.Sites(Num).BackupGenerations > 1 Then
-                clsWork.Settings.Sites(Num).BackupGenerations = 1
+            If clsWork.Settings.Servers(Num).RetryCount > 1 Then
+                clsWork.Settings.Servers(Num).RetryCount = 1
             End If
-            clsWork.Settings.Sites(Num).FileSplitSize = 100000
-            clsWork.Settings.Sites(Num).EncryptFileNames = False
-            clsWork.Settings.Sites(Num).FilePassword = ""
+            clsWork.Settings.Servers(Num).SplitSizeMb = 100000
+            clsWork.Settings.Servers(Num).PathCodecEnabled = False
+            clsWork.Settings.Servers(Num).CodecKey = ""
         End If
 
     End Sub
 
     Private Sub StoreGeneralSettings(ByRef clsWork As AppConfig)
-        clsWork.Settings.DataFolder = TextBox077.Text.Trim
-        clsWork.Settings.BackupFolder = _backupFolderPath
-        clsWork.Settings.BackupPath = _backupPath
-        clsWork.Settings.IntervalValue = CInt(Val(TextBox009.Text))
-        clsWork.Settings.AutoStartFlag = StartupModule.Ini.FormatBool(CheckBox014.Checked)
-        clsWork.Settings.ModeIndex = ComboBox019.SelectedIndex
-        clsWork.Settings.MinimizeFlag = StartupModule.Ini.FormatBool(CheckBox011.Checked)
-        clsWork.Settings.ExcludeEnabled = FourthFlagCheckBox.Checked
-        clsWork.Settings.ExcludeExtensions = FifthInfoBox.Text
+        clsWork.Settings.SystemTitle = _systemTitleTextBox.Text.Trim
+        clsWork.Settings.UserPassword = _backupFolderPath
+        clsWork.Settings.CopPassword = _backupPath
+        clsWork.Settings.WeightTime = CInt(Val(_weightTimeTextBox.Text))
+        clsWork.Settings.ProcessDisplay = StartupModule.Ini.FormatBool(_processDisplayCheckBox.Checked)
+        clsWork.Settings.CompareBarcodeFlag = _compressBarcodeComboBox.SelectedIndex
+        clsWork.Settings.FtpSysLogFlag = StartupModule.Ini.FormatBool(_ftpSysLogCheckBox.Checked)
+        clsWork.Settings.NoCompression = _noCompressionCheckBox.Checked
+        clsWork.Settings.NoCompressExtensions = _noCompressExtensionTextBox.Text
         ' Spaces, ideographic spaces (U+3000) and tabs are removed and the list is upper-cased
-        ' before commas are trimmed, so case and spacing in the box do not matter.
-        clsWork.Settings.ExcludeExtensions = _backupSettings.ReplaceText(clsWork.Settings.ExcludeExtensions, " ", "")
-        clsWork.Settings.ExcludeExtensions = _backupSettings.ReplaceText(clsWork.Settings.ExcludeExtensions, ChrW(&H3000), "")
-        clsWork.Settings.ExcludeExtensions = _backupSettings.ReplaceText(clsWork.Settings.ExcludeExtensions, vbTab, "")
-        clsWork.Settings.ExcludeExtensions = clsWork.Settings.ExcludeExtensions.ToUpper
-        clsWork.Settings.ExcludeExtensions = _backupSettings.TrimChar(clsWork.Settings.ExcludeExtensions, ",")
+        ' before a trailing comma is ensured, so case and spacing in the box do not matter.
+        clsWork.Settings.NoCompressExtensions = _backupSettings.ReplaceText(clsWork.Settings.NoCompressExtensions, " ", "")
+        clsWork.Settings.NoCompressExtensions = _backupSettings.ReplaceText(clsWork.Settings.NoCompressExtensions, ChrW(&H3000), "")
+        clsWork.Settings.NoCompressExtensions = _backupSettings.ReplaceText(clsWork.Settings.NoCompressExtensions, vbTab, "")
+        clsWork.Settings.NoCompressExtensions = clsWork.Settings.NoCompressExtensions.ToUpper
+        clsWork.Settings.NoCompressExtensions = _backupSettings.EnsureEnding(clsWork.Settings.NoCompressExtensions, ",")
 
         'プロキシ設定
-        clsWork.Settings.ProxyIndex = ComboBox02.SelectedIndex
-        clsWork.Settings.ProxyAddress = TextBox006.Text.Trim
-        clsWork.Settings.ProxyPort = TextBox002.Text.Trim
-        clsWork.Settings.ProxyUser = TextBox31.Text.Trim
-        clsWork.Settings.ProxyPassword = TextBox004.Text.Trim
+        clsWork.Settings.ProxyFlag = _proxyComboBox.SelectedIndex
+        clsWork.Settings.ProxyUrl = _proxyUrlTextBox.Text.Trim
+        clsWork.Settings.ProxyId = _proxyIdTextBox.Text.Trim
+        clsWork.Settings.ProxyPassword = _proxyPasswordTextBox.Text.Trim
+        clsWork.Settings.ProxyBypass = _proxyBypassTextBox.Text.Trim
     End Sub
 
     '---------------------------------------------------------------------------
-    Private Sub ClearWebSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ClearWebButton.Click
+    Private Sub ClearWebSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _clearWebSettingsButton.Click
         'Web接続設定クリア
         '---------------------------------------------------------------------------
         Dim ret As DialogResult
         ' SvrNo is one-based for the message only; the site index passed on stays zero-based.
-        Dim SvrNo As Integer = ComboBox01.SelectedIndex + 1
-        Dim SvrName As String = TextBox23.Text
+        Dim SvrNo As Integer = _settingNumberComboBox.SelectedIndex + 1
+        Dim SvrName As String = _sourceNameTextBox.Text
         ret = MessageBox.Show("Web接続設定をクリアしますか" & vbCrLf & vbCrLf & vbCrLf & "サーバ= " & SvrNo.ToString() & ":" & SvrName, "", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
         If ret <> DialogResult.Yes Then Exit Sub
 
-        TextBox23.Text = ""
-        FirstInfoBox.Text = ""
-        TextBoxOne.Text = ""
-        TextBox21.Text = ""
-        TextBoxThree.Text = ""
-        TextBoxTwo.Text = ""
-        CheckBox068.Checked = False
-        TextBox072.Text = ""
+        _sourceNameTextBox.Text = ""
+        _makeFolderTextBox.Text = ""
+        _urlTextBox.Text = ""
+        _baseFolderTextBox.Text = ""
+        _basicIdTextBox.Text = ""
+        _basicPasswordTextBox.Text = ""
+        _fileBarcodeCheckBox.Checked = False
+        _filePassWordTextBox.Text = ""
 
-        TextBox27.Text = "500"
-        TextBox26.Text = "7"
-        TextBox25.Text = "5000"
-        TextBox24.Text = 300000.ToString
-        NinthInfoBox.Text = "0"
-        SeventhInfoBox.Text = ""
-        FourthCombo.Text = CStr(5)
+        _uploadMaxSizeTextBox.Text = "500"
+        _errorTryMaxTextBox.Text = "7"
+        _errorSleepTextBox.Text = "5000"
+        _timeoutTextBox.Text = 300000.ToString
+        _responseSleepTimeTextBox.Text = "0"
+        _rnHeaderTextBox.Text = ""
+        _upScCheckComboBox.Text = CStr(5)
 
         ' These defaults match the limits above. Paid level gets split size 12 and 3 generations;
         ' otherwise 100000 and 1.
         If StartupModule.LicenseState >= LicenseInfo.PaidLevel Then
-            TextBox031.Text = "12"
-            ComboBox033.Text = "3"
+            _urlFileCutSizeTextBox.Text = "12"
+            _urlBkUpNumberComboBox.Text = "3"
         Else
-            TextBox031.Text = "100000"
-            ComboBox033.Text = "1"
+            _urlFileCutSizeTextBox.Text = "100000"
+            _urlBkUpNumberComboBox.Text = "1"
         End If
 
         ' Clearing writes the defaults into the selected site and saves at once; no separate Save
         ' is needed.
-        StoreSiteSettings(StartupModule.Ini, ComboBox01.SelectedIndex)
+        StoreSiteSettings(StartupModule.Ini, _settingNumberComboBox.SelectedIndex)
         Dim SysError As String = Nothing
         StartupModule.Ini.SaveSettings(SysError)
 
     End Sub
 
     '-------------------------------------------------------------------------
-    Private Sub SaveWebSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveWebButton.Click
+    Private Sub SaveWebSettings(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _registerWebSettingsButton.Click
         '-------------------------------------------------------------------------
-        If TextBoxOne.Text.Trim = "" Then
+        If _urlTextBox.Text.Trim = "" Then
             Dim ret As DialogResult = MessageBox.Show("接続先サーバのＵＲＬが、未設定です。" & vbCrLf & vbCrLf & "このまま、保存しますか？", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2)
             If ret <> DialogResult.Yes Then Exit Sub
         End If
@@ -662,12 +662,12 @@ Partial Public Class MainForm2
         If StartupModule.IsLicensed Then
             ' Licensed limit is 99 generations. Val gives 0 for non-numeric text, so a split size
             ' such as "abc" is rejected by the next check.
-            If Val(ComboBox033.Text) > 99 Then
+            If Val(_urlBkUpNumberComboBox.Text) > 99 Then
                 MessageBox.Show("残せるバックアップは、" & 99.ToString() & "  世代までです。", "エラーメッセージ", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                ComboBox033.Focus()
+                _urlBkUpNumberComboBox.Focus()
                 Exit Sub
             End If
-            If Val(TextBox031.Text) <= 0 Then
+            If Val(_urlFileCutSizeTextBox.Text) <= 0 Then
                 MessageBox.Show("ファイル 分割サイズは、ゼロの設定出来ません。", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
@@ -675,41 +675,41 @@ Partial Public Class MainForm2
             Dim ret2 As DialogResult
             ' The warning appears only when the flag differs from the value saved for this site.
             ' The message states that changing it makes anything already stored unreadable.
-            If StartupModule.Ini.Settings.Sites(ComboBox01.SelectedIndex).EncryptFileNames <> CheckBox068.Checked Then
+            If StartupModule.Ini.Settings.Servers(_settingNumberComboBox.SelectedIndex).PathCodecEnabled <> _fileBarcodeCheckBox.Checked Then
                 ret2 = MessageBox.Show("＜＜  注意 ＞＞" & vbCrLf & vbCrLf & "ファイル名の暗号化を  する、しない  を変更すると、" & vbCrLf & "今までストレージに保存したものが読めなくなってしまいます。" & vbCrLf & vbCrLf & "よろしいですか？" & vbCrLf & "試用期間中の注意）ファイル名を暗号化していると、継続してFree版として使用する場合に読み出せなくなります。" & vbCrLf & vbCrLf & _currentSettingsPath, "", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
                 If ret2 <> DialogResult.Yes Then Exit Sub
             End If
 
             ' The box offers Yes/No but either answer stops the save. The password group is opened
             ' so the user can enter one.
-            If CheckBox068.Checked And TextBox072.Text.Trim = "" Then
+            If _fileBarcodeCheckBox.Checked And _filePassWordTextBox.Text.Trim = "" Then
                 MessageBox.Show("ファイルパスワードが、未設定です。" & vbCrLf & vbCrLf & "File PassWord を設定して下さい。" & vbCrLf, "", MessageBoxButtons.YesNo, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1)
-                CheckBox01.Checked = True
-                GroupBox01.Visible = True
-                Button070.Focus()
+                _webDetailCheckBox.Checked = True
+                _webDetailGroupBox.Visible = True
+                _setFilePassWordButton.Focus()
                 Exit Sub
             End If
 
             Dim ret3 As DialogResult
             ' There is a warning only when encryption is on, a password was saved before and the
             ' new one differs. Setting a password for the first time passes without a prompt.
-            If CheckBox068.Checked And Not (StartupModule.Ini.Settings.Sites(ComboBox01.SelectedIndex).FilePassword = "") And Not (TextBox072.Text.Trim = StartupModule.Ini.Settings.Sites(ComboBox01.SelectedIndex).FilePassword) Then
+            If _fileBarcodeCheckBox.Checked And Not (StartupModule.Ini.Settings.Servers(_settingNumberComboBox.SelectedIndex).CodecKey = "") And Not (_filePassWordTextBox.Text.Trim = StartupModule.Ini.Settings.Servers(_settingNumberComboBox.SelectedIndex).CodecKey) Then
                 ret3 = MessageBox.Show("＜＜  注意 ＞＞" & vbCrLf & vbCrLf & "ファイル名を暗号化するパスワードを変更すると、" & vbCrLf & "今までストレージに保存したものが読めなくなってしまいます。" & vbCrLf & vbCrLf & "よろしいですか？" & vbCrLf & vbCrLf & _currentSettingsPath, "", MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1)
                 If ret3 <> DialogResult.Yes Then Exit Sub
             End If
 
             ' With encryption off the password box is emptied, so an empty file password is
             ' stored.
-            If Not CheckBox068.Checked Then
-                TextBox072.Text = ""
+            If Not _fileBarcodeCheckBox.Checked Then
+                _filePassWordTextBox.Text = ""
             End If
-        ElseIf Val(ComboBox033.Text) > 1 Then
+        ElseIf Val(_urlBkUpNumberComboBox.Text) > 1 Then
             MessageBox.Show("無償版の場合、残せるバックアップは、" & CStr(1) & "世代までです。", "エラーメッセージ", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            ComboBox033.Focus()
+            _urlBkUpNumberComboBox.Focus()
             Exit Sub
         End If
 
-        StoreSiteSettings(StartupModule.Ini, ComboBox01.SelectedIndex)
+        StoreSiteSettings(StartupModule.Ini, _settingNumberComboBox.SelectedIndex)
         'データ保存
         Dim SysError As String = Nothing
         StartupModule.Ini.SaveSettings(SysError)
@@ -718,16 +718,16 @@ Partial Public Class MainForm2
     End Sub
 
     '-------------------------------------------------------------------------
-    Private Sub ApplyServerSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ApplyServerButton.Click
+    Private Sub ApplyServerSelection(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _proxyTestButton.Click
         '-------------------------------------------------------------------------
-        Dim ProxyNo As Integer = ComboBox02.SelectedIndex
+        Dim ProxyNo As Integer = _proxyComboBox.SelectedIndex
         Dim ProxyAddress As String
         Dim ProxyPort As String
         Dim ProxyUser As String
-        Dim ProxyName As String = ComboBox02.Text.Trim
-        ProxyAddress = TextBox006.Text.Trim
-        ProxyPort = TextBox002.Text.Trim
-        ProxyUser = TextBox31.Text.Trim
+        Dim ProxyName As String = _proxyComboBox.Text.Trim
+        ProxyAddress = _proxyUrlTextBox.Text.Trim
+        ProxyPort = _proxyIdTextBox.Text.Trim
+        ProxyUser = _proxyPasswordTextBox.Text.Trim
         Dim ret As Integer = RunProxyTest(ProxyNo, ProxyName, ProxyAddress, ProxyPort, ProxyUser)
     End Sub
 End Class

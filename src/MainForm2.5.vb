@@ -51,7 +51,7 @@ Partial Public Class MainForm2
         End Try
 
         Try
-            LabelOne.Text = "表示開始"
+            _statusBarLabel.Text = "表示開始"
 
             Dim request As System.Net.HttpWebRequest = System.Net.WebRequest.Create(testUrl)
             Select Case mode
@@ -89,7 +89,7 @@ Partial Public Class MainForm2
 
             _fileCollector.SaveText(testFile, body, False)
 
-            _backupSettings.Wait(3000)
+            _backupSettings.Sleep(3000)
 
             ' Process.Start on an .htm path opens it with the associated program. Notepad shows
             ' the raw text.
@@ -97,7 +97,7 @@ Partial Public Class MainForm2
 
             System.Diagnostics.Process.Start("notepad.exe", testFile)
 
-            LabelOne.Text = ""
+            _statusBarLabel.Text = ""
 
         Catch ex As Exception
             MessageBox.Show("プロキシテスト エラー" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
@@ -106,7 +106,7 @@ Partial Public Class MainForm2
                             "Proxy_ID= " + proxyId + ChrW(13) + ChrW(10) +
                             "Proxy_PW= " + proxyPassword + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
                             ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            LabelOne.Text = ""
+            _statusBarLabel.Text = ""
             Return (-1)
         End Try
 
@@ -117,11 +117,11 @@ Partial Public Class MainForm2
     ''' Does nothing when no advanced password is configured. The report is shown only after a
     ''' confirmed dialog and a matching password.
     ''' </summary>
-    Private Sub OnAdvancedSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles AdvancedSettingsButton.Click
+    Private Sub OnAdvancedSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _printSettingsSheetButton.Click
 
         Dim entered As String = ""
 
-        If StartupModule.Ini.Settings.AdvancedPassword.Trim = "" Then Exit Sub
+        If StartupModule.Ini.Settings.SysPassword.Trim = "" Then Exit Sub
 
         Dim inputForm As New PasswordForm
 
@@ -133,7 +133,7 @@ Partial Public Class MainForm2
         If inputForm.IsConfirmed > 0 Then
             entered = inputForm.EnteredPassword.Trim()
 
-            If entered <> StartupModule.Ini.Settings.AdvancedPassword.Trim.ToUpper() Then
+            If entered <> StartupModule.Ini.Settings.SysPassword.Trim.ToUpper() Then
                 MessageBox.Show("パスワードが違います。", "",
                                 MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
@@ -148,7 +148,7 @@ Partial Public Class MainForm2
     ''' Saves the form into Ini. It only proceeds when TextBox30 is non-empty and ComboBox019 is not
     ''' at index 0.
     ''' </summary>
-    Private Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles SaveSettingsButton.Click
+    Private Sub OnSaveSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _registerLocalSettingsButton.Click
 
 
         Dim index As Integer = 0
@@ -156,13 +156,13 @@ Partial Public Class MainForm2
 
         ' This checks the box, which ShowDataPasswordDialog fills with a fixed placeholder, not
         ' the stored password itself.
-        If TextBox30.Text.Trim = "" Then
+        If _userPassWdTextBox.Text.Trim = "" Then
             MessageBox.Show("データパスワードが、未設定です。", "エラーメッセージ",
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
 
-        If ComboBox019.SelectedIndex = 0 Then
+        If _compressBarcodeComboBox.SelectedIndex = 0 Then
             MessageBox.Show("圧縮暗号化で、この設定は選択できません。", "",
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
@@ -172,7 +172,7 @@ Partial Public Class MainForm2
         ' _backupFolderPath holds the password last entered through ShowDataPasswordDialog.
         ' Changing the Zip password makes previously uploaded files unreadable, so a differing
         ' stored password needs confirmation.
-        If StartupModule.Ini.Settings.DataPassword <> "" And _backupFolderPath <> StartupModule.Ini.Settings.DataPassword Then
+        If StartupModule.Ini.Settings.UserPassword <> "" And _backupFolderPath <> StartupModule.Ini.Settings.UserPassword Then
             answer = MessageBox.Show("＜＜  注意 ＞＞" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
                                   "ファイルを暗号化する Zip パスワードを変更すると、" + ChrW(13) + ChrW(10) +
                                   "今までストレージに保存したものが読めなくなってしまいます。" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
@@ -188,11 +188,11 @@ Partial Public Class MainForm2
         ' servers share one proxy configuration. This runs after StoreGeneralSettings.
         For index = 0 To AppGlobals.ServerCount - 1
 
-            StartupModule.Ini.Settings.Servers(index).ProxyMode = StartupModule.Ini.Settings.ProxyMode
-            StartupModule.Ini.Settings.Servers(index).ProxyHost = StartupModule.Ini.Settings.ProxyHost
-            StartupModule.Ini.Settings.Servers(index).ProxyUser = StartupModule.Ini.Settings.ProxyUser
+            StartupModule.Ini.Settings.Servers(index).ProxyMode = StartupModule.Ini.Settings.ProxyFlag
+            StartupModule.Ini.Settings.Servers(index).ProxyHost = StartupModule.Ini.Settings.ProxyUrl
+            StartupModule.Ini.Settings.Servers(index).ProxyUser = StartupModule.Ini.Settings.ProxyId
             StartupModule.Ini.Settings.Servers(index).ProxyPassword = StartupModule.Ini.Settings.ProxyPassword
-            StartupModule.Ini.Settings.Servers(index).ProxyBypassList = _backupSettings.ToBypassList(StartupModule.Ini.Settings.ProxyBypassList)
+            StartupModule.Ini.Settings.Servers(index).ProxyBypassList = _backupSettings.文字列分離取得(StartupModule.Ini.Settings.ProxyBypass)
         Next
 
         StartupModule.Ini.SaveSettings()
@@ -212,7 +212,7 @@ Partial Public Class MainForm2
     ''' Ini to their usual files. The order matters because the key bytes captured at the start are
     ''' the ones restored afterwards.
     ''' </summary>
-    Private Sub OnExportMigrationClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExportMigrationButton.Click
+    Private Sub OnExportMigrationClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _createSettingsMigrationFileButton.Click
 
         Dim settingsText As String = ""
         Dim result As Integer = 0
@@ -220,17 +220,17 @@ Partial Public Class MainForm2
 
         Dim exportFile As String
         Dim settingsFile As String
-        exportFile = AppGlobals.ExportFolder + "\Fonline_SetFile.txt"
+        exportFile = AppGlobals.DownloadFolder + "\Fonline_SetFile.txt"
         settingsText = ""
         result = 0
 
         ' Overwrite is True, so each export replaces the previous _bkup copy. If the settings file
         ' is missing, File.Copy throws before anything is exported.
-        File.Copy(AppGlobals.SettingsFilePath, AppGlobals.SettingsFilePath + "_bkup", True)
+        File.Copy(AppGlobals.IniFilePath, AppGlobals.IniFilePath + "_bkup", True)
 
         savedKey = StartupModule.CryptKey.KeyBytes
 
-        ConfigSerializer.SaveKey(StartupModule.CryptKey, AppGlobals.KeyExportPath)
+        ConfigSerializer.SaveKey(StartupModule.CryptKey, AppGlobals.KeySeed)
 
         ' Any earlier export file is removed before this run writes to it.
         _fileCollector.DeleteFile(exportFile, 0)
@@ -239,7 +239,7 @@ Partial Public Class MainForm2
 
         _fileCollector.WriteText(exportFile, settingsText, True, False, "shift_jis")
 
-        result = FolderSettings.SaveAllFolders(AppGlobals.SettingsFilePath, settingsText)
+        result = FolderSettings.SaveAllFolders(AppGlobals.IniFilePath, settingsText)
 
         _fileCollector.WriteText(exportFile, settingsText, True, False, "shift_jis")
 
@@ -249,14 +249,14 @@ Partial Public Class MainForm2
 
         ConfigSerializer.SaveKey(StartupModule.CryptKey)
 
-        settingsFile = AppGlobals.SettingsFilePath
+        settingsFile = AppGlobals.IniFilePath
         result = FolderSettings.SaveAllFolders(settingsFile)
         StartupModule.Ini.SaveSettings()
 
         Dim importPassword As Integer
         ' The number shown is derived from the trimmed data password with a bound of 100000. The
         ' user must enter it when importing, so it changes whenever the data password changes.
-        importPassword = _backupSettings.HashToNumber(StartupModule.Ini.Settings.DataPassword.Trim, 100000)
+        importPassword = _backupSettings.HashToNumber(StartupModule.Ini.Settings.UserPassword.Trim, 100000)
         MessageBox.Show("詳細設定移行ファイルの作成に成功しました。" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
                          "設定を取込時に、入力するパスワードは、下記の通りです。" + ChrW(13) + ChrW(10) +
                          "大切にメモして下さい。" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
@@ -265,13 +265,13 @@ Partial Public Class MainForm2
                          MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
 
         ' Sleep blocks the UI thread for 2 seconds after starting Explorer.
-        System.Diagnostics.Process.Start("EXPLORER.EXE", AppGlobals.ExportFolder)
+        System.Diagnostics.Process.Start("EXPLORER.EXE", AppGlobals.DownloadFolder)
 
         Thread.Sleep(2000)
 
     End Sub
 
-    Private Sub OnConnectionTestClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ConnectionTestButton.Click
+    Private Sub OnConnectionTestClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _loginTestButton.Click
 
         Dim connection As WebDavClient.ConnectionSettings
         Dim message As String = "", status As Integer = 0
@@ -282,14 +282,14 @@ Partial Public Class MainForm2
 
         ' Refresh paints the label now, because the following calls run on the UI thread and block
         ' painting until they return.
-        LabelOne.Text = "接続テスト開始。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "接続テスト開始。。"
+        _statusBarLabel.Refresh()
 
         rootPath = "/"
 
         FillConnectionSettings(connection)
 
-        status = WebSettingsHelper.TestConnection(connection, message, AppGlobals.LogPath, False)
+        status = WebSettingsHelper.TestConnection(connection, message, AppGlobals.WebLogFilePath, False)
 
         ' TestConnection fills message in both cases, and a positive status means success.
         If status > 0 Then
@@ -300,7 +300,7 @@ Partial Public Class MainForm2
                            MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
-        LabelOne.Text = ""
+        _statusBarLabel.Text = ""
 
     End Sub
 
@@ -314,61 +314,61 @@ Partial Public Class MainForm2
     Private Sub FillConnectionSettings(ByRef target As WebDavClient.ConnectionSettings)
         Dim index As Integer
 
-        index = ComboBox01.SelectedIndex
+        index = _settingNumberComboBox.SelectedIndex
 
         target.BasePath = StartupModule.Ini.Settings.Servers(index).BasePath
         target.RootFolder = StartupModule.Ini.Settings.Servers(index).RootFolder
         target.UserName = StartupModule.Ini.Settings.Servers(index).UserName
         target.Password = StartupModule.Ini.Settings.Servers(index).Password
         target.BackupSuffix = StartupModule.Ini.Settings.Servers(index).BackupSuffix
-        target.ProxyMode = StartupModule.Ini.Settings.ProxyMode
-        target.ProxyHost = StartupModule.Ini.Settings.ProxyHost
-        target.ProxyUser = StartupModule.Ini.Settings.ProxyUser
+        target.ProxyMode = StartupModule.Ini.Settings.ProxyFlag
+        target.ProxyHost = StartupModule.Ini.Settings.ProxyUrl
+        target.ProxyUser = StartupModule.Ini.Settings.ProxyId
         target.ProxyPassword = StartupModule.Ini.Settings.ProxyPassword
-        target.ProxyBypassList = _backupSettings.ToBypassList(StartupModule.Ini.Settings.ProxyBypassList)
+        target.ProxyBypassList = _backupSettings.文字列分離取得(StartupModule.Ini.Settings.ProxyBypass)
         target.MaxUploadMb = StartupModule.Ini.Settings.Servers(index).MaxUploadMb
         target.ConnectionMode = StartupModule.Ini.Settings.Servers(index).ConnectionMode
         target.PauseSeconds = StartupModule.Ini.Settings.Servers(index).PauseSeconds
         target.RetryWaitMs = StartupModule.Ini.Settings.Servers(index).RetryWaitMs
         target.TimeoutMs = StartupModule.Ini.Settings.Servers(index).TimeoutMs
         target.ConnectionMode = StartupModule.Ini.Settings.Servers(index).ConnectionMode
-        target.SplitMode = StartupModule.Ini.Settings.Servers(index).SplitMode
+        target.RetryCount = StartupModule.Ini.Settings.Servers(index).RetryCount
         target.SplitSizeMb = StartupModule.Ini.Settings.Servers(index).SplitSizeMb
         target.PathCodecEnabled = StartupModule.Ini.Settings.Servers(index).PathCodecEnabled
         target.CodecKey = StartupModule.Ini.Settings.Servers(index).CodecKey
 
-        target.DisplayName = TextBox23.Text.ToLower.Trim
+        target.DisplayName = _sourceNameTextBox.Text.ToLower.Trim
 
-        target.BasePath = _backupSettings.TrimTrailing(TextBoxOne.Text.Trim, "/")
-        target.RootFolder = _backupSettings.TrimTrailing(TextBox21.Text.Trim, "/")
-        target.RootFolder = _backupSettings.TrimLeading(target.RootFolder, "/")
-        target.BackupSuffix = TextBox22.Text.ToLower.Trim
+        target.BasePath = _backupSettings.RemoveSuffix(_urlTextBox.Text.Trim, "/")
+        target.RootFolder = _backupSettings.RemoveSuffix(_baseFolderTextBox.Text.Trim, "/")
+        target.RootFolder = _backupSettings.RemovePrefix(target.RootFolder, "/")
+        target.BackupSuffix = _davBaseFolderTextBox.Text.ToLower.Trim
 
-        target.UserName = TextBoxThree.Text.Trim
-        target.Password = TextBoxTwo.Text.Trim
+        target.UserName = _basicIdTextBox.Text.Trim
+        target.Password = _basicPasswordTextBox.Text.Trim
 
-        target.ProxyMode = ComboBox02.SelectedIndex
-        target.ProxyHost = TextBox006.Text.Trim
-        target.ProxyUser = TextBox002.Text.Trim
-        target.ProxyPassword = TextBox31.Text.Trim
-        target.ProxyBypassList = _backupSettings.ToBypassList(TextBox004.Text.Trim)
+        target.ProxyMode = _proxyComboBox.SelectedIndex
+        target.ProxyHost = _proxyUrlTextBox.Text.Trim
+        target.ProxyUser = _proxyIdTextBox.Text.Trim
+        target.ProxyPassword = _proxyPasswordTextBox.Text.Trim
+        target.ProxyBypassList = _backupSettings.文字列分離取得(_proxyBypassTextBox.Text.Trim)
 
         ' Val reads leading digits and returns 0 when there are none. "30s" gives 30, while blank
         ' or "abc" gives 0.
-        target.PauseSeconds = Val(TextBox26.Text.Trim)
-        target.RetryWaitMs = Val(TextBox25.Text.Trim)
-        target.TimeoutMs = Val(TextBox24.Text.Trim)
+        target.PauseSeconds = Val(_errorTryMaxTextBox.Text.Trim)
+        target.RetryWaitMs = Val(_errorSleepTextBox.Text.Trim)
+        target.TimeoutMs = Val(_timeoutTextBox.Text.Trim)
 
-        target.SlowDelayMs = Val(NinthInfoBox.Text.Trim)
-        target.RenamePrefix = SeventhInfoBox.Text.Trim
+        target.SlowDelayMs = Val(_responseSleepTimeTextBox.Text.Trim)
+        target.RenamePrefix = _rnHeaderTextBox.Text.Trim
         ' The combo's displayed text is used, not its SelectedIndex.
-        target.RetryLimit = Val(FourthCombo.Text)
+        target.RetryLimit = Val(_upScCheckComboBox.Text)
 
-        target.SplitMode = Val(ComboBox033.Text.Trim)
-        target.SplitSizeMb = Val(TextBox031.Text.Trim)
+        target.RetryCount = Val(_urlBkUpNumberComboBox.Text.Trim)
+        target.SplitSizeMb = Val(_urlFileCutSizeTextBox.Text.Trim)
 
-        target.PathCodecEnabled = CheckBox068.Checked
-        target.CodecKey = TextBox072.Text.Trim
+        target.PathCodecEnabled = _fileBarcodeCheckBox.Checked
+        target.CodecKey = _filePassWordTextBox.Text.Trim
 
     End Sub
 
@@ -377,7 +377,7 @@ Partial Public Class MainForm2
     ''' into FirstInfoBox, and the create and delete actions then use it instead of prompting. An
     ''' empty listing is reported as a failure.
     ''' </summary>
-    Private Sub OnListFilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListFilesButton.Click
+    Private Sub OnListFilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _ftpListButton.Click
 
         Dim connection As New WebDavClient.ConnectionSettings
         Dim selected As Integer = 0, rootPath As String = ""
@@ -385,22 +385,22 @@ Partial Public Class MainForm2
 
         Dim listing As String = ""
 
-        LabelOne.Text = "ファイルリスト 取得開始。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "ファイルリスト 取得開始。。"
+        _statusBarLabel.Refresh()
 
         rootPath = "/"
 
         FillConnectionSettings(connection)
 
-        AppGlobals.DavClient = New WebDavClient(connection, "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(connection, "", "", "", False)
 
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
 
-        AppGlobals.DavClient.VerboseLogging = True
-        AppGlobals.DavClient.LogFilePath = AppGlobals.LogPath
-        AppGlobals.DavClient.ShowProgress = True
+        AppGlobals.WebClient.VerboseLogging = True
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        AppGlobals.WebClient.ShowProgress = True
 
-        listing = AppGlobals.DavClient.ListFiles(rootPath, True, True)
+        listing = AppGlobals.WebClient.ListFiles(rootPath, True, True)
 
         If listing.Trim <> "" Then
             Dim selector As New ListSelectionForm
@@ -408,19 +408,19 @@ Partial Public Class MainForm2
             selected = selector.ShowSelection(listing, items, 0, "", 0, 0)
 
             If selected > 0 Then
-                FirstInfoBox.Text = items(1)
+                _makeFolderTextBox.Text = items(1)
             End If
 
         Else
 
             MessageBox.Show("ファイルリスト取得 失敗" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
-                                       "Err=" + AppGlobals.DavClient.LastErrorMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                       "Err=" + AppGlobals.WebClient.LastErrorMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
 
-        LabelOne.Text = ""
+        _statusBarLabel.Text = ""
 
         ' The shared client is cleared so later actions build their own.
-        AppGlobals.DavClient = Nothing
+        AppGlobals.WebClient = Nothing
 
 
     End Sub
@@ -430,7 +430,7 @@ Partial Public Class MainForm2
     ''' only in the prompt text. Status above 1 means the folder already existed, 1 means it was
     ''' created, and anything else is a failure.
     ''' </summary>
-    Private Sub OnCreateFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles CreateFolderButton.Click
+    Private Sub OnCreateFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _createFolderButton.Click
 
         Dim connection As WebDavClient.ConnectionSettings
         Dim message As String = "", selected As Integer = 0, status As Integer = 0
@@ -438,13 +438,13 @@ Partial Public Class MainForm2
 
         Dim basePath As String, folderName As String = ""
 
-        LabelOne.Text = "フォルダ 作成開始。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "フォルダ 作成開始。。"
+        _statusBarLabel.Refresh()
 
-        basePath = _helpDocument.NormalizePath(TextBoxOne.Text.Trim + "/" + TextBox21.Text.Trim + "/", "/")
+        basePath = _helpDocument.CollapseSeparators(_urlTextBox.Text.Trim + "/" + _baseFolderTextBox.Text.Trim + "/", "/")
 
-        If FirstInfoBox.Text.Trim <> "" Then
-            folderName = FirstInfoBox.Text.Trim()
+        If _makeFolderTextBox.Text.Trim <> "" Then
+            folderName = _makeFolderTextBox.Text.Trim()
         Else
             folderName = InputBox(basePath + " 以下に作成するフォルダを指定して下さい。" + ChrW(13) + ChrW(10) + "複数階層指定可  例：  a/b/c/ ",
                                    "フォルダ作成", "")
@@ -457,21 +457,21 @@ Partial Public Class MainForm2
 
         FillConnectionSettings(connection)
 
-        AppGlobals.DavClient = New WebDavClient(connection, "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(connection, "", "", "", False)
 
 
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
 
-        AppGlobals.DavClient.VerboseLogging = True
-        AppGlobals.DavClient.LogFilePath = AppGlobals.LogPath
-        AppGlobals.DavClient.ShowProgress = True
+        AppGlobals.WebClient.VerboseLogging = True
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        AppGlobals.WebClient.ShowProgress = True
 
-        LabelOne.Text = "フォルダ作成中。。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "フォルダ作成中。。。"
+        _statusBarLabel.Refresh()
 
-        status = AppGlobals.DavClient.CheckPathExists(folderName, Nothing, True, False)
+        status = AppGlobals.WebClient.CheckPathExists(folderName, Nothing, True, False)
 
-        LabelOne.Text = ""
+        _statusBarLabel.Text = ""
         If status > 1 Then
             MessageBox.Show("既に、このフォルダは、存在しています。" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
                                        "フォルダ= " + folderName + ChrW(13) + ChrW(10), "",
@@ -483,13 +483,13 @@ Partial Public Class MainForm2
                                        MessageBoxButtons.OK, MessageBoxIcon.Information)
         Else
             MessageBox.Show("フォルダ作成 失敗" + ChrW(13) + ChrW(10) + folderName + ChrW(13) + ChrW(10) +
-                                       "Err=" + AppGlobals.DavClient.DescribeStatus(), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                       "Err=" + AppGlobals.WebClient.DescribeStatus(), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
 
-        LabelOne.Text = ""
+        _statusBarLabel.Text = ""
 
-        AppGlobals.DavClient = Nothing
+        AppGlobals.WebClient = Nothing
 
 
     End Sub
@@ -499,7 +499,7 @@ Partial Public Class MainForm2
     ''' means the check failed; both stop before DeleteDirectory. The delete removes everything
     ''' below the folder, and a positive status means success.
     ''' </summary>
-    Private Sub OnDeleteFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DeleteFolderButton.Click
+    Private Sub OnDeleteFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _deleteFolderButton.Click
 
         Dim connection As WebDavClient.ConnectionSettings
         Dim message As String = "", selected As Integer = 0, status As Integer = 0
@@ -508,13 +508,13 @@ Partial Public Class MainForm2
 
         Dim basePath As String, folderName As String = ""
 
-        LabelOne.Text = "フォルダ 削除開始。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "フォルダ 削除開始。。"
+        _statusBarLabel.Refresh()
 
-        basePath = _helpDocument.NormalizePath(TextBoxOne.Text.Trim + "/" + TextBox21.Text.Trim + "/", "/")
+        basePath = _helpDocument.CollapseSeparators(_urlTextBox.Text.Trim + "/" + _baseFolderTextBox.Text.Trim + "/", "/")
 
-        If FirstInfoBox.Text.Trim <> "" Then
-            folderName = FirstInfoBox.Text.Trim()
+        If _makeFolderTextBox.Text.Trim <> "" Then
+            folderName = _makeFolderTextBox.Text.Trim()
         Else
             folderName = InputBox(basePath + " 以下に削除するフォルダを指定して下さい。" + ChrW(13) + ChrW(10) + "指定されたフォルダ階層の下が全て削除されます。 ",
                "フォルダ削除", "")
@@ -526,18 +526,18 @@ Partial Public Class MainForm2
 
         FillConnectionSettings(connection)
 
-        AppGlobals.DavClient = New WebDavClient(connection, "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(connection, "", "", "", False)
 
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
 
-        AppGlobals.DavClient.VerboseLogging = True
-        AppGlobals.DavClient.LogFilePath = AppGlobals.LogPath
-        AppGlobals.DavClient.ShowProgress = True
+        AppGlobals.WebClient.VerboseLogging = True
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        AppGlobals.WebClient.ShowProgress = True
 
-        LabelOne.Text = "フォルダ存在確認中。。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "フォルダ存在確認中。。。"
+        _statusBarLabel.Refresh()
 
-        status = AppGlobals.DavClient.CheckItemExists(folderName, Nothing, True, True)
+        status = AppGlobals.WebClient.CheckItemExists(folderName, Nothing, True, True)
 
         If status <= 0 Then
             If status = 0 Then
@@ -547,17 +547,17 @@ Partial Public Class MainForm2
                 Exit Sub
             Else
                 MessageBox.Show("フォルダ存在確認 失敗" + ChrW(13) + ChrW(10) + folderName + ChrW(13) + ChrW(10) +
-                                           "Err=" + AppGlobals.DavClient.DescribeStatus(), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                           "Err=" + AppGlobals.WebClient.DescribeStatus(), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Exit Sub
             End If
         End If
 
-        LabelOne.Text = "フォルダ削除中。。。"
-        LabelOne.Refresh()
+        _statusBarLabel.Text = "フォルダ削除中。。。"
+        _statusBarLabel.Refresh()
 
-        status = AppGlobals.DavClient.DeleteDirectory(folderName, Nothing, True)
+        status = AppGlobals.WebClient.DeleteDirectory(folderName, Nothing, True)
 
-        LabelOne.Text = ""
+        _statusBarLabel.Text = ""
 
         If status > 0 Then
             MessageBox.Show("フォルダ削除 成功" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
@@ -566,20 +566,20 @@ Partial Public Class MainForm2
         Else
 
             MessageBox.Show("フォルダ削除 失敗" + ChrW(13) + ChrW(10) + folderName + ChrW(13) + ChrW(10) +
-                                       "Err=" + AppGlobals.DavClient.DescribeStatus(), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                       "Err=" + AppGlobals.WebClient.DescribeStatus(), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End If
 
-        LabelOne.Text = ""
+        _statusBarLabel.Text = ""
 
-        AppGlobals.DavClient = Nothing
+        AppGlobals.WebClient = Nothing
 
 
     End Sub
 
-    Private Sub OnClearTablesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ClearTablesButton.Click
+    Private Sub OnClearTablesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _clearManagementTableButton.Click
 
-        Dim result As Integer = ClearManagementTables(ComboBox01.SelectedIndex)
+        Dim result As Integer = ClearManagementTables(_settingNumberComboBox.SelectedIndex)
 
     End Sub
 
@@ -596,7 +596,7 @@ Partial Public Class MainForm2
         Dim answer As Integer, result As Integer, sql As String
         Dim serverName As String
 
-        serverName = _helpDocument.GetServerName(StartupModule.Ini.Settings.Servers(index).BasePath)
+        serverName = _helpDocument.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(index).BasePath)
 
         result = 0
 
@@ -606,7 +606,7 @@ Partial Public Class MainForm2
 
         If answer <> DialogResult.Yes Then Return (0)
 
-        recordStore = New OdbcRecordStore(AppGlobals.RecordDbPath)
+        recordStore = New OdbcRecordStore(AppGlobals.MainConnection)
 
         sql = ""
         sql = ""
@@ -621,9 +621,9 @@ Partial Public Class MainForm2
             Return (-1)
         End If
 
-        recordStore.Close(False)
+        recordStore.Dispose(False)
 
-        gateway = New OdbcRecordGateway(AppGlobals.TableDbPath)
+        gateway = New OdbcRecordGateway(AppGlobals.LogConnection)
 
         sql = ""
         ' There is no where clause, so every row of dav011 is removed whatever server is selected.
@@ -637,7 +637,7 @@ Partial Public Class MainForm2
 
         gateway.Dispose(False)
 
-        tableAccess = New OdbcTableAccess(AppGlobals.TableDbPath)
+        tableAccess = New OdbcTableAccess(AppGlobals.LogConnection)
 
         sql = ""
         sql = sql + "delete from dav012 "
@@ -657,11 +657,11 @@ Partial Public Class MainForm2
         Return (1)
     End Function
 
-    Private Sub OnProxyCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox01.CheckedChanged
-        If CheckBox01.Checked = True Then
-            GroupBox01.Visible = True
+    Private Sub OnProxyCheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _webDetailCheckBox.CheckedChanged
+        If _webDetailCheckBox.Checked = True Then
+            _webDetailGroupBox.Visible = True
         Else
-            GroupBox01.Visible = False
+            _webDetailGroupBox.Visible = False
         End If
     End Sub
 
@@ -670,7 +670,7 @@ Partial Public Class MainForm2
     ''' shown only when file-name encryption is on, a key is already stored, and the new entry
     ''' differs from it.
     ''' </summary>
-    Private Sub OnFileNamePasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles FileNamePasswordButton.Click
+    Private Sub OnFileNamePasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _setFilePassWordButton.Click
 
         Dim dialog As ImportForm
         Dim result As Integer = 0, password As String
@@ -696,8 +696,8 @@ Partial Public Class MainForm2
 
         Dim answer As Integer
 
-        If CheckBox068.Checked = True And StartupModule.Ini.Settings.Servers(ComboBox01.SelectedIndex).CodecKey <> "" And
-        password.Trim <> StartupModule.Ini.Settings.Servers(ComboBox01.SelectedIndex).CodecKey Then
+        If _fileBarcodeCheckBox.Checked = True And StartupModule.Ini.Settings.Servers(_settingNumberComboBox.SelectedIndex).CodecKey <> "" And
+        password.Trim <> StartupModule.Ini.Settings.Servers(_settingNumberComboBox.SelectedIndex).CodecKey Then
             answer = MessageBox.Show("＜＜  注意 ＞＞" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
                                   "ファイル名を暗号化するパスワードを変更すると、" + ChrW(13) + ChrW(10) +
                                   "今までストレージに保存したものが読めなくなってしまいます。" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
@@ -709,19 +709,19 @@ Partial Public Class MainForm2
 
         ' The key also goes into TextBox072, so FillConnectionSettings passes it to later
         ' connections.
-        TextBox072.Text = password
-        StartupModule.Ini.Settings.Servers(ComboBox01.SelectedIndex).CodecKey = password
+        _filePassWordTextBox.Text = password
+        StartupModule.Ini.Settings.Servers(_settingNumberComboBox.SelectedIndex).CodecKey = password
         StartupModule.Ini.SaveSettings()
 
     End Sub
 
-    Private Sub OnWebPasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles WebPasswordButton.Click
+    Private Sub OnWebPasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _loginPasswordButton.Click
 
         ShowWebPasswordDialog()
 
     End Sub
 
-    Private Sub OnWebPasswordMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TextBoxTwo.MouseDoubleClick
+    Private Sub OnWebPasswordMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _basicPasswordTextBox.MouseDoubleClick
 
         ShowWebPasswordDialog()
 
@@ -751,27 +751,27 @@ Partial Public Class MainForm2
 
         If result > 0 Then
 
-            TextBoxTwo.Text = password
+            _basicPasswordTextBox.Text = password
         End If
 
 
     End Sub
 
-    Private Sub OnSecondaryPanelChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CheckBox018.CheckedChanged
-        If CheckBox018.Checked = True Then
-            GroupBox03.Visible = True
+    Private Sub OnSecondaryPanelChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _localDetailCheckBox.CheckedChanged
+        If _localDetailCheckBox.Checked = True Then
+            _localDetailGroupBox.Visible = True
         Else
-            GroupBox03.Visible = False
+            _localDetailGroupBox.Visible = False
         End If
     End Sub
 
-    Private Sub OnDataPasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DataPasswordButton.Click
+    Private Sub OnDataPasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _userPassWdButton.Click
 
         ShowDataPasswordDialog()
 
     End Sub
 
-    Private Sub OnDataPasswordMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TextBox30.MouseDoubleClick
+    Private Sub OnDataPasswordMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _userPassWdTextBox.MouseDoubleClick
 
         ShowDataPasswordDialog()
 
@@ -792,7 +792,7 @@ Partial Public Class MainForm2
         dialog.Mode = 13
         dialog.MinLength = 10
         dialog.RequireStrong = True
-        If ComboBox019.SelectedIndex >= 2 Then
+        If _compressBarcodeComboBox.SelectedIndex >= 2 Then
             dialog.Mode = 13
             dialog.Hint = _backupSettings.BuildHint(43, 23)
         Else
@@ -811,22 +811,22 @@ Partial Public Class MainForm2
 
             ' Only a fixed placeholder goes into the box. The real password is kept in
             ' _backupFolderPath and in Ini.
-            TextBox30.Text = "12345678901234"
+            _userPassWdTextBox.Text = "12345678901234"
             _backupFolderPath = password.Trim
-            StartupModule.Ini.Settings.DataPassword = _backupFolderPath
+            StartupModule.Ini.Settings.UserPassword = _backupFolderPath
             StartupModule.Ini.SaveSettings()
 
         End If
 
     End Sub
 
-    Private Sub OnArchivePasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ArchivePasswordButton.Click
+    Private Sub OnArchivePasswordClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _setCopyPassWdButton.Click
 
         ShowArchivePasswordDialog()
 
     End Sub
 
-    Private Sub OnArchivePasswordMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TextBox095.MouseDoubleClick
+    Private Sub OnArchivePasswordMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles _copyPassWdTextBox.MouseDoubleClick
 
         ShowArchivePasswordDialog()
 
@@ -857,15 +857,15 @@ Partial Public Class MainForm2
 
         If result > 0 Then
 
-            TextBox095.Text = "12345678901234"
+            _copyPassWdTextBox.Text = "12345678901234"
             _backupPath = password.Trim
 
-            ' A blank entry after trimming falls back to AppGlobals.DefaultArchivePassword.
+            ' A blank entry after trimming falls back to AppGlobals.CONCopy操作パスワード初期値.
             If _backupPath = "" Then
-                _backupPath = AppGlobals.DefaultArchivePassword
+                _backupPath = AppGlobals.CONCopy操作パスワード初期値
             End If
 
-            StartupModule.Ini.Settings.ArchivePassword = _backupPath
+            StartupModule.Ini.Settings.CopPassword = _backupPath
             StartupModule.Ini.SaveSettings()
 
         End If
@@ -876,7 +876,7 @@ Partial Public Class MainForm2
     ''' After opening the page, a warning says that passwords checked there must not be used, and
     ''' describes the recommended pattern.
     ''' </summary>
-    Private Sub OnIntelPasswordLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles IntelPasswordLink.Click
+    Private Sub OnIntelPasswordLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _passwordStrengthLabel.Click
         Dim url As String = "https://www-ssl.intel.com/content/www/us/en/forms/passwordwin.html"
         System.Diagnostics.Process.Start(url)
 
@@ -894,39 +894,39 @@ Partial Public Class MainForm2
                                    MessageBoxButtons.OK, MessageBoxIcon.Warning)
     End Sub
 
-    Private Sub OnIntelLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles IntelPasswordLink.MouseHover
+    Private Sub OnIntelLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles _passwordStrengthLabel.MouseHover
         Cursor.Current = Cursors.Hand
     End Sub
 
-    Private Sub OnIntelLinkLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles IntelPasswordLink.MouseLeave
+    Private Sub OnIntelLinkLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles _passwordStrengthLabel.MouseLeave
         Cursor.Current = Cursors.Default
     End Sub
 
-    Private Sub OnDitLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles DitLink.Click
+    Private Sub OnDitLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _encryptionStrengthLabel.Click
         Dim url As String = "http://www.dit.co.jp/service/report/security-threat_v3.html"
         System.Diagnostics.Process.Start(url)
     End Sub
 
-    Private Sub OnDitLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles DitLink.MouseHover
+    Private Sub OnDitLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles _encryptionStrengthLabel.MouseHover
         Cursor.Current = Cursors.Hand
     End Sub
 
-    Private Sub OnDitLinkLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles DitLink.MouseLeave
+    Private Sub OnDitLinkLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles _encryptionStrengthLabel.MouseLeave
         Cursor.Current = Cursors.Default
     End Sub
 
 
-    Private Sub OnVectorLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles VectorLink.Click
+    Private Sub OnVectorLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _extractToolLabel.Click
         Dim url As String = "http://www.vector.co.jp/soft/dl/winnt/util/se433376.html"
         System.Diagnostics.Process.Start(url)
     End Sub
 
 
-    Private Sub OnVectorLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles VectorLink.MouseHover
+    Private Sub OnVectorLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles _extractToolLabel.MouseHover
         Cursor.Current = Cursors.Hand
     End Sub
 
-    Private Sub OnVectorLinkLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles VectorLink.MouseLeave
+    Private Sub OnVectorLinkLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles _extractToolLabel.MouseLeave
         Cursor.Current = Cursors.Default
     End Sub
 
@@ -936,8 +936,8 @@ Partial Public Class MainForm2
     ''' ProxyBypassList. Indexes 0 and 1 disable them, and 2 or higher enables them. This matches
     ''' RunProxyTest, where only mode 2 uses the entered proxy values.
     ''' </summary>
-    Private Sub OnEncryptionModeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox02.SelectedIndexChanged
-        Select Case ComboBox02.SelectedIndex
+    Private Sub OnEncryptionModeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _proxyComboBox.SelectedIndexChanged
+        Select Case _proxyComboBox.SelectedIndex
             Case 0
                 DisableFileEncryptionControls()
             Case 1
@@ -951,55 +951,55 @@ Partial Public Class MainForm2
     End Sub
 
     Private Sub SetEncryptionControlsEnabled(ByVal enabled As Boolean)
-        TextBox006.Enabled = enabled
-        TextBox002.Enabled = enabled
-        TextBox31.Enabled = enabled
-        TextBox004.Enabled = enabled
+        _proxyUrlTextBox.Enabled = enabled
+        _proxyIdTextBox.Enabled = enabled
+        _proxyPasswordTextBox.Enabled = enabled
+        _proxyBypassTextBox.Enabled = enabled
     End Sub
 
     Private Sub DisableFileEncryptionControls()
-        TextBox006.Enabled = False
-        TextBox002.Enabled = False
-        TextBox31.Enabled = False
-        TextBox004.Enabled = False
+        _proxyUrlTextBox.Enabled = False
+        _proxyIdTextBox.Enabled = False
+        _proxyPasswordTextBox.Enabled = False
+        _proxyBypassTextBox.Enabled = False
     End Sub
 
     Private Sub DisableFileNameEncryptionControls()
-        TextBox006.Enabled = False
-        TextBox002.Enabled = False
-        TextBox31.Enabled = False
-        TextBox004.Enabled = False
+        _proxyUrlTextBox.Enabled = False
+        _proxyIdTextBox.Enabled = False
+        _proxyPasswordTextBox.Enabled = False
+        _proxyBypassTextBox.Enabled = False
     End Sub
 
     Private Sub EnableEncryptionControls()
-        TextBox006.Enabled = True
-        TextBox002.Enabled = True
-        TextBox31.Enabled = True
-        TextBox004.Enabled = True
+        _proxyUrlTextBox.Enabled = True
+        _proxyIdTextBox.Enabled = True
+        _proxyPasswordTextBox.Enabled = True
+        _proxyBypassTextBox.Enabled = True
     End Sub
 
-    Private Sub OnOpenFirstPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenFirstPathButton.Click
+    Private Sub OnOpenFirstPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openWorkFolderButton.Click
 
-        System.Diagnostics.Process.Start("""" + TextBoxFour.Text + """")
-
-    End Sub
-
-    Private Sub OnOpenSecondPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenSecondPathButton.Click
-
-        System.Diagnostics.Process.Start("""" + TextBoxSix.Text + """")
+        System.Diagnostics.Process.Start("""" + _workFolderTextBox.Text + """")
 
     End Sub
 
-    Private Sub OnOpenStorageFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenStorageFolderButton.Click
+    Private Sub OnOpenSecondPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openOutFolderButton.Click
+
+        System.Diagnostics.Process.Start("""" + _outFolderTextBox.Text + """")
+
+    End Sub
+
+    Private Sub OnOpenStorageFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openInFolderButton.Click
 
         ' The folder is wrapped in quotes so a path with spaces reaches Explorer as one argument.
-        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + AppGlobals.StorageFolder + """")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + AppGlobals.UploadFolder + """")
         Thread.Sleep(2000)
     End Sub
 
-    Private Sub OnOpenThirdPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles OpenThirdPathButton.Click
+    Private Sub OnOpenThirdPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openLogFolderButton.Click
 
-        System.Diagnostics.Process.Start("""" + TextBoxFive.Text + """")
+        System.Diagnostics.Process.Start("""" + _logFolderTextBox.Text + """")
 
     End Sub
 
@@ -1008,7 +1008,7 @@ Partial Public Class MainForm2
     ''' cleared. A non-empty batch file must end in .bat, in any case: RUN.BAT passes, while run.cmd
     ''' or run fail. The first failure stops everything before any setting is saved.
     ''' </summary>
-    Private Sub OnRegisterBatchFilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles RegisterBatchFilesButton.Click
+    Private Sub OnRegisterBatchFilesClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _registerPatternButton.Click
 
         Dim saveResult As Integer = 0, index As Integer = 0
         Dim extension As String
@@ -1042,7 +1042,7 @@ Partial Public Class MainForm2
         ' Form values go into settings first, so SaveAllFolders and SaveSettings write the checked
         ' rows.
         SaveFormToSettings()
-        saveResult = FolderSettings.SaveAllFolders(AppGlobals.SettingsFilePath)
+        saveResult = FolderSettings.SaveAllFolders(AppGlobals.IniFilePath)
 
         StartupModule.Ini.SaveSettings()
 

@@ -5,7 +5,7 @@ Imports System.IO
 Partial Public Class MainForm2
     Inherits System.Windows.Forms.Form
 
-	Private Sub OnScanButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnFBp_調査00.Click, BtnFBp_調査01.Click, BtnFBp_調査02.Click
+	Private Sub OnScanButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _patternInvestigateButton00.Click, _patternInvestigateButton01.Click, _patternInvestigateButton02.Click
 		
 		Dim num As Integer
 		Dim strNo As String
@@ -53,7 +53,7 @@ Partial Public Class MainForm2
 			strMatchMask = "*"
 		End If
 		
-		size = ScanFolder(strFolder, i, strExcMask, strMatchMask, LabelOne)
+		size = ScanFolder(strFolder, i, strExcMask, strMatchMask, _statusBarLabel)
 		
 		GetFileCountBox(num).Text = i.ToString("#,0")
 		' The size box shows kilobytes with thousands separators. For example, 2,097,152 bytes
@@ -63,7 +63,7 @@ Partial Public Class MainForm2
 		Dim msg As String
 		msg = "調査終了" & vbCrLf & vbCrLf & "ファイル数 = " & CStr(i) & vbCrLf & "サイズ = " & (size / 1024).ToString("#,0") & "kb"
 		Call MessageBox.Show(msg, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
-		LabelOne.Text = CStr(i) & "/" & (size / 1024).ToString("#,0")
+		_statusBarLabel.Text = CStr(i) & "/" & (size / 1024).ToString("#,0")
 		
 	End Sub
 	
@@ -79,10 +79,10 @@ Partial Public Class MainForm2
 		di = New DirectoryInfo(strFolder)
 		
 		Dim excludeList As String()
-		excludeList = _fileCollector.SplitMaskList(strExclude, True)
+		excludeList = _fileCollector.SplitPatterns(strExclude, True)
 		
 		Dim matchList As String()
-		matchList = _fileCollector.SplitMaskList(strMatch, True)
+		matchList = _fileCollector.SplitPatterns(strMatch, True)
 		
 		file_total = ScanFolderRecursive(di, file_n, excludeList, matchList)
 		
@@ -112,12 +112,12 @@ Partial Public Class MainForm2
 		
 		' The scan runs on the UI thread, so Refresh is needed to repaint the label before the
 		' file loop blocks again.
-		LabelOne.Text = dirInfo.FullName
-		LabelOne.Refresh()
+		_statusBarLabel.Text = dirInfo.FullName
+		_statusBarLabel.Refresh()
 		
 		For Each fileInfo In dirInfo.GetFiles()
 			i = i + 1
-			If _fileCollector.MatchesMask(fileInfo.Name, strExclude, strMatch, True) Then
+			If _fileCollector.MatchesPatterns(fileInfo.Name, strExclude, strMatch, True) Then
 				
 				file_total = file_total + fileInfo.Length
 				file_n = file_n + 1
@@ -131,7 +131,7 @@ Partial Public Class MainForm2
 			
 			' The status runs for every file, matching or not. Its format is matched count/files
 			' seen/bytes so far.
-			_backupSettings.ShowStatus("フォルダ調査中 " & CStr(file_n) & "/" & CStr(i) & "/" & CStr(file_total) & ":" & fileInfo.FullName, LblKMB)
+			_backupSettings.SetLabelText("フォルダ調査中 " & CStr(file_n) & "/" & CStr(i) & "/" & CStr(file_total) & ":" & fileInfo.FullName, LblKMB)
 			
 		Next fileInfo
 		
@@ -145,7 +145,7 @@ Partial Public Class MainForm2
 		Return file_total
 	End Function
 	
-	Private Sub OnBrowseButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnFBp_参照00.Click, BtnFBp_参照01.Click, BtnFBp_参照02.Click
+	Private Sub OnBrowseButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _patternBrowseButton00.Click, _patternBrowseButton01.Click, _patternBrowseButton02.Click
 		
 		Dim fbd As FolderBrowserDialog
 		Dim num As Integer
@@ -173,7 +173,7 @@ Partial Public Class MainForm2
 		
 	End Sub
 	
-	Private Sub OnFolderTextDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TxtFBp_Folder00.DragDrop, TxtFBp_Folder01.DragDrop, TxtFBp_Folder02.DragDrop
+	Private Sub OnFolderTextDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _patternFolderTextBox00.DragDrop, _patternFolderTextBox01.DragDrop, _patternFolderTextBox02.DragDrop
 		
 		Dim obj As TextBox
 		
@@ -183,7 +183,7 @@ Partial Public Class MainForm2
 		obj.Text = CStr(e.Data.GetData(System.Windows.Forms.DataFormats.FileDrop)(0))
 	End Sub
 	
-	Private Sub OnFolderTextDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TxtFBp_Folder00.DragEnter, TxtFBp_Folder01.DragEnter, TxtFBp_Folder02.DragEnter
+	Private Sub OnFolderTextDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _patternFolderTextBox00.DragEnter, _patternFolderTextBox01.DragEnter, _patternFolderTextBox02.DragEnter
 		
 		' The copy effect is set only for file drops. For other data the effect stays None and the
 		' drop is refused.
@@ -192,7 +192,7 @@ Partial Public Class MainForm2
 		End If
 	End Sub
 	
-	Private Sub OnBatFileDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TxtFBp_BatFile00.DragDrop, TxtFBp_BatFile01.DragDrop, TxtFBp_BatFile02.DragDrop
+	Private Sub OnBatFileDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _patternBatFileTextBox00.DragDrop, _patternBatFileTextBox01.DragDrop, _patternBatFileTextBox02.DragDrop
 		
 		Dim obj As TextBox
 		Dim strExt As String
@@ -212,7 +212,7 @@ Partial Public Class MainForm2
 		End If
 	End Sub
 	
-	Private Sub OnBatFileDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TxtFBp_BatFile00.DragEnter, TxtFBp_BatFile01.DragEnter, TxtFBp_BatFile02.DragEnter
+	Private Sub OnBatFileDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _patternBatFileTextBox00.DragEnter, _patternBatFileTextBox01.DragEnter, _patternBatFileTextBox02.DragEnter
 		
 		If e.Data.GetDataPresent(DataFormats.FileDrop) = True Then
 			e.Effect = DragDropEffects.Copy
@@ -226,23 +226,23 @@ Partial Public Class MainForm2
 		
 		Dim i As Integer
 		
-		TextBox29.Text = StartupModule.Ini.ClientInfo.Thumb_Folder
-		TextBox28.Text = StartupModule.Ini.ClientInfo.Thumb_Time
+		_iconExcMaskTextBox.Text = StartupModule.Ini.Settings.IconExcludeMask
+		_iconMatchMaskTextBox.Text = StartupModule.Ini.Settings.IconMatchMask
 		
 		For i = 0 To 2
 			
-			GetFolderBox(i).Text = FolderSettings.FolderSlots(i).Folder
-			GetExcludeMaskBox(i).Text = FolderSettings.FolderSlots(i).ExcMask
-			GetMatchMaskBox(i).Text = FolderSettings.FolderSlots(i).MatchMask
+			GetFolderBox(i).Text = FolderSettings.FolderSlots(i).FolderPath
+			GetExcludeMaskBox(i).Text = FolderSettings.FolderSlots(i).ExcludeMask
+			GetMatchMaskBox(i).Text = FolderSettings.FolderSlots(i).IncludeMask
 			' An empty match mask is shown as "*.*", so the box never appears blank.
 			If GetMatchMaskBox(i).Text.Trim = "" Then
 				GetMatchMaskBox(i).Text = "*.*"
 			End If
-			GetBatFileBox(i).Text = FolderSettings.FolderSlots(i).BatFile
+			GetBatFileBox(i).Text = FolderSettings.FolderSlots(i).BatchFile
 			
-			GetFileCountBox(i).Text = FolderSettings.FolderSlots(i).file_count.ToString("#,0")
+			GetFileCountBox(i).Text = FolderSettings.FolderSlots(i).Number.ToString("#,0")
 			
-			GetSizeBox(i).Text = FolderSettings.FolderSlots(i).size_mb.ToString("#,0")
+			GetSizeBox(i).Text = FolderSettings.FolderSlots(i).Size.ToString("#,0")
 			
 		Next i
 		
@@ -256,74 +256,74 @@ Partial Public Class MainForm2
 		
 		Dim i As Integer
 		
-		StartupModule.Ini.ClientInfo.Thumb_Folder = TextBox29.Text.Trim
-		StartupModule.Ini.ClientInfo.Thumb_Time = TextBox28.Text.Trim
-		If StartupModule.Ini.ClientInfo.Thumb_Time = "" Then
-			StartupModule.Ini.ClientInfo.Thumb_Time = "*.*"
+		StartupModule.Ini.Settings.IconExcludeMask = _iconExcMaskTextBox.Text.Trim
+		StartupModule.Ini.Settings.IconMatchMask = _iconMatchMaskTextBox.Text.Trim
+		If StartupModule.Ini.Settings.IconMatchMask = "" Then
+			StartupModule.Ini.Settings.IconMatchMask = "*.*"
 		End If
 		' The box is written back so it shows the "*.*" default that was stored.
-		TextBox28.Text = StartupModule.Ini.ClientInfo.Thumb_Time
+		_iconMatchMaskTextBox.Text = StartupModule.Ini.Settings.IconMatchMask
 		
 		For i = 0 To 2
-			FolderSettings.FolderSlots(i).Folder = GetFolderBox(i).Text.Trim.ToLower
-			FolderSettings.FolderSlots(i).ExcMask = GetExcludeMaskBox(i).Text.Trim.ToLower
-			FolderSettings.FolderSlots(i).MatchMask = GetMatchMaskBox(i).Text.Trim.ToLower
-			If FolderSettings.FolderSlots(i).MatchMask.Trim = "" Then
-				FolderSettings.FolderSlots(i).MatchMask = "*.*"
+			FolderSettings.FolderSlots(i).FolderPath = GetFolderBox(i).Text.Trim.ToLower
+			FolderSettings.FolderSlots(i).ExcludeMask = GetExcludeMaskBox(i).Text.Trim.ToLower
+			FolderSettings.FolderSlots(i).IncludeMask = GetMatchMaskBox(i).Text.Trim.ToLower
+			If FolderSettings.FolderSlots(i).IncludeMask.Trim = "" Then
+				FolderSettings.FolderSlots(i).IncludeMask = "*.*"
 			End If
 			
 			' Without a licence the batch file is cleared, whatever the box holds.
 			If StartupModule.IsLicensed Then
-				FolderSettings.FolderSlots(i).BatFile = GetBatFileBox(i).Text
+				FolderSettings.FolderSlots(i).BatchFile = GetBatFileBox(i).Text
 			Else
-				FolderSettings.FolderSlots(i).BatFile = ""
+				FolderSettings.FolderSlots(i).BatchFile = ""
 			End If
 			
 			' The separators must be stripped first because Val stops at the first comma.
 			' Val("1,234") gives 1, while Val("1234") gives 1234.
-			FolderSettings.FolderSlots(i).file_count = CLng(Val(_backupSettings.ReplaceText(GetFileCountBox(i).Text, ",", "")))
-			FolderSettings.FolderSlots(i).size_mb = CLng(Val(_backupSettings.ReplaceText(GetSizeBox(i).Text, ",", "")))
+			FolderSettings.FolderSlots(i).Number = CLng(Val(_backupSettings.ReplaceText(GetFileCountBox(i).Text, ",", "")))
+			FolderSettings.FolderSlots(i).Size = CLng(Val(_backupSettings.ReplaceText(GetSizeBox(i).Text, ",", "")))
 		Next i
 	End Sub
 	
 	Private Function GetFolderBox(ByVal ID As Integer) As TextBox
 		' Only direct children of the second tab page are searched, by exact control name.
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_Folder0" & ID.ToString), TextBox)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_Folder0" & ID.ToString), TextBox)
 	End Function
 	
 	Private Function GetExcludeMaskBox(ByVal ID As Integer) As TextBox
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_ExcMask0" & ID.ToString), TextBox)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_ExcMask0" & ID.ToString), TextBox)
 	End Function
 	
 	Private Function GetMatchMaskBox(ByVal ID As Integer) As TextBox
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_MatchMask0" & ID.ToString), TextBox)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_MatchMask0" & ID.ToString), TextBox)
 	End Function
 	
 	Private Function GetBatFileBox(ByVal ID As Integer) As TextBox
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_BatFile0" & ID.ToString), TextBox)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_BatFile0" & ID.ToString), TextBox)
 	End Function
 	
 	Private Function GetFileCountBox(ByVal ID As Integer) As TextBox
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_number0" & ID.ToString), TextBox)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_number0" & ID.ToString), TextBox)
 	End Function
 	
 	Private Function GetSizeBox(ByVal ID As Integer) As TextBox
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_Size0" & ID.ToString), TextBox)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_Size0" & ID.ToString), TextBox)
 	End Function
 	
 	Private Function GetBrowseButton(ByVal ID As Integer) As Button
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_参照0" & ID.ToString), Button)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_参照0" & ID.ToString), Button)
 	End Function
 	
 	Private Function GetScanButton(ByVal ID As Integer) As Button
-		Return CType(MainTabControl.TabPages(1).Controls.Item("TxtFBp_調査0" & ID.ToString), Button)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("TxtFBp_調査0" & ID.ToString), Button)
 	End Function
 	
 	Private Function GetBatFileLabel(ByVal ID As Integer) As Label
-		Return CType(MainTabControl.TabPages(1).Controls.Item("FBp_BatFile0" & ID.ToString), Label)
+		Return CType(_mainTabControl.TabPages(1).Controls.Item("FBp_BatFile0" & ID.ToString), Label)
 	End Function
 	
-	Private Sub OnRestoreFromWebClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnFB_Web2Storage.Click
+	Private Sub OnRestoreFromWebClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _rebuildDav010TableButton.Click
 		
 		Dim ReStFolder As String
 		Dim result As Integer
@@ -334,7 +334,7 @@ Partial Public Class MainForm2
 		Dim i As Integer
 		Dim sps As String
 		
-		sps = ComboBox065.Text
+		sps = _backupSettingComboBox.Text
 		
 		' The combo shows 1-based numbers, so "2" maps to index 1. Non-numeric text gives Val 0
 		' and index -1.
@@ -349,7 +349,7 @@ Partial Public Class MainForm2
 			Exit Sub
 		End If
 		
-		ReStFolder = _helpDocument.BuildFolderPath(StartupModule.Ini.ClientInfo.ST(i).Folder)
+		ReStFolder = _helpDocument.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(i).BasePath)
 		
 		' Existing records under the storage folder are deleted before the re-sync. The returned
 		' count is replaced by the sync result below.
@@ -359,9 +359,9 @@ Partial Public Class MainForm2
 		' later is in milliseconds.
 		Wah = System.Environment.TickCount And Integer.MaxValue
 		
-		msg = msg & "/" & StartupModule.Ini.ClientInfo.ST(i).DisplayName
+		msg = msg & "/" & StartupModule.Ini.Settings.Servers(i).RootFolder
 		
-		StartReStNo = FolderSyncService.SyncFolderEntry(i, AppGlobals.DataConnection, msg, SeventeenthInfoLabel, LabelOne, False)
+		StartReStNo = FolderSyncService.SyncFolderEntry(i, AppGlobals.MainConnection, msg, _statusBaseLabel, _statusBarLabel, False)
 		
 		' A negative result means the sync did not finish, and no completion message is shown.
 		If StartReStNo < 0 Then
@@ -374,17 +374,17 @@ Partial Public Class MainForm2
 		
 	End Sub
 	
-	Private Sub OnStorageSelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox065.SelectedIndexChanged
+	Private Sub OnStorageSelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _backupSettingComboBox.SelectedIndexChanged
 		
-		TextBox066.Text = StartupModule.Ini.ClientInfo.ST(ComboBox065.SelectedIndex).StorageName.Trim
+		_backupSourceNameTextBox.Text = StartupModule.Ini.Settings.Servers(_backupSettingComboBox.SelectedIndex).DisplayName.Trim
 	End Sub
 	
-	Private Sub OnTargetSelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ComboBox079.SelectedIndexChanged
+	Private Sub OnTargetSelectionChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles _backupVersionStorageComboBox.SelectedIndexChanged
 		
-		TextBox080.Text = StartupModule.Ini.ClientInfo.ST(ComboBox079.SelectedIndex).StorageName.Trim
+		_backupVersionStorageTextBox.Text = StartupModule.Ini.Settings.Servers(_backupVersionStorageComboBox.SelectedIndex).DisplayName.Trim
 	End Sub
 	
-	Private Sub OnCleanHistoryClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Clear.Click
+	Private Sub OnCleanHistoryClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _cleanHistoryButton.Click
 		
 		Dim res As Integer
 		Dim j As Integer
@@ -393,18 +393,18 @@ Partial Public Class MainForm2
 		Dim StorageName As String
 		Dim elem As DateTime
 		
-		History = CInt(Val(ComboBox086.Text))
+		History = CInt(Val(_backupVersionComboBox.Text))
 		
 		elem = New DateTime
 		
 		j = 0
 		
 		' The same 1-based-to-index rule applies as in the restore handler.
-		Storage = CInt(Val(ComboBox065.Text) - 1)
-		StorageName = StartupModule.Ini.ClientInfo.ST(Storage).StorageName.Trim
+		Storage = CInt(Val(_backupSettingComboBox.Text) - 1)
+		StorageName = StartupModule.Ini.Settings.Servers(Storage).DisplayName.Trim
 		
 		Try
-			elem = StartDatePicker.Value
+			elem = _backupVersionDatePicker.Value
 		Catch Excep As Exception
 			' If the picker value cannot be read, 2001/01/01 is used as the cutoff date.
 			elem = DateTime.Parse("2001/01/01")
@@ -417,13 +417,13 @@ Partial Public Class MainForm2
 		End If
 		
 		' History rows matching either the count limit or the date cutoff are removed.
-		j = FolderSyncService.SyncFolderByDate(Storage, AppGlobals.DataConnection, "/", History, elem, Nothing, LabelOne)
+		j = FolderSyncService.SyncFolderByDate(Storage, AppGlobals.MainConnection, "/", History, elem, Nothing, _statusBarLabel)
 		
 		MessageBox.Show("終了しました。" & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
 		
 	End Sub
 	
-	Private Sub OnClearDatabaseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Del_All.Click
+	Private Sub OnClearDatabaseClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _clearAllTablesButton.Click
 		
 		Dim res As Integer
 		Dim Success As Integer
@@ -451,7 +451,7 @@ Partial Public Class MainForm2
 		
 	End Sub
 	
-	Private Sub OnClearUploadTableClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Clear_HAV10.Click
+	Private Sub OnClearUploadTableClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _clearUpdateTableButton.Click
 		
 		Dim mResult As Integer
 		
@@ -473,7 +473,7 @@ Partial Public Class MainForm2
 			Return 0
 		End If
 		
-		recordStore = New OdbcRecordStore(AppGlobals.DataConnection)
+		recordStore = New OdbcRecordStore(AppGlobals.MainConnection)
 		s10 = New OdbcRecordStore.FileRecord
 		
 		Dim sql As String = ""
@@ -483,7 +483,7 @@ Partial Public Class MainForm2
 		sql = sql & "Delete from dav010 ; "
 		
 		mResult = recordStore.ExecuteSql(sql)
-		recordStore.DisposeResources(False)
+		recordStore.Dispose(False)
 		
 		' A result below 1 skips the completion message.
 		If mResult < 1 Then
@@ -495,7 +495,7 @@ Partial Public Class MainForm2
 		Return mResult
 	End Function
 	
-	Private Sub OnInfoDialogClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Clear_DAV12.Click
+	Private Sub OnInfoDialogClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _clearReservationTableButton.Click
 		
 		Dim mResult As Integer
 		
@@ -515,7 +515,7 @@ Partial Public Class MainForm2
 		Return 1
 	End Function
 	
-	Private Sub OnClearReceiveLogClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Clear_DAV13.Click
+	Private Sub OnClearReceiveLogClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _clearTransferTableButton.Click
 		
 		Dim mResult As Integer
 		
@@ -557,16 +557,16 @@ Partial Public Class MainForm2
 		Return mResult
 	End Function
 	
-	Private Sub OnRestoreItemClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Restorre_DAV18.Click
+	Private Sub OnRestoreItemClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _organizeDav012Button.Click
 		
-		Dim intNumber As Integer = CInt(Val(SecondCombo.Text))
+		Dim intNumber As Integer = CInt(Val(_dav012OldComboBox.Text))
 		Dim mResult As Integer
 		
-		mResult = TransferLogQueries.PurgeOldLogsInteractive(intNumber, LabelOne)
+		mResult = TransferLogQueries.PurgeOldLogsInteractive(intNumber, _statusBarLabel)
 		
 	End Sub
 	
-	Private Sub OnRestoreFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Restore_TID13.Click
+	Private Sub OnRestoreFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _restoreDav013Button.Click
 		
 		Dim result As Integer
 		Dim reNum As Integer
@@ -578,7 +578,7 @@ Partial Public Class MainForm2
 		End If
 		
 		reNum = 0
-		reNum = PathRegistry.RebuildFileIndex(LabelOne)
+		reNum = PathRegistry.RebuildFileIndex(_statusBarLabel)
 		
 		' Zero processed items still counts as success; only a negative result is a failure.
 		If reNum >= 0 Then
@@ -587,11 +587,11 @@ Partial Public Class MainForm2
 			Call MessageBox.Show("復元に、失敗しました。", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
 		End If
 		
-		LabelOne.Text = ""
+		_statusBarLabel.Text = ""
 		
 	End Sub
 	
-	Private Sub OnOptimizeClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnRec_Optimise.Click
+	Private Sub OnOptimizeClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _optimizeAccessButton.Click
 		
 		Dim Success As Integer
 		
@@ -607,7 +607,7 @@ Partial Public Class MainForm2
 		
 	End Sub
 	
-	Private Sub OnShowPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnShowPath.Click
+	Private Sub OnShowPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _bNameButton.Click
 		
 		Call ConvertPathText()
 		
@@ -619,89 +619,89 @@ Partial Public Class MainForm2
 		Dim strPath As String
 		Dim strSource As String
 		
-		strSource = TextBox103.Text.Trim
+		strSource = _bNameSrcTextBox.Text.Trim
 		strPath = ""
-		TextBox102.Text = ""
+		_bNameDstTextBox.Text = ""
 		
 		' The decoding key is the certificate text currently in the box, so decoding needs that
 		' box filled.
-		cipher = New PathCipher(SecondInfoBox.Text.Trim)
+		cipher = New PathCipher(_hbFilePassWordTextBox.Text.Trim)
 		strPath = cipher.DecodePath(strSource)
 		' Decoded paths use forward slashes and are shown with Windows separators.
 		strPath = strPath.Replace("/", "\")
 		
-		TextBox102.Text = strPath
+		_bNameDstTextBox.Text = strPath
 		
 	End Sub
 	
-	Private Sub LoadStorageCredentials(ByVal sender As Object, ByVal e As System.EventArgs) Handles UnitCombo.SelectedIndexChanged
+	Private Sub LoadStorageCredentials(ByVal sender As Object, ByVal e As System.EventArgs) Handles _hbBNameComboBox.SelectedIndexChanged
 		
-		ThirdFlagCheckBox.Checked = False
-		PrimaryNameBox.Text = StartupModule.Ini.ClientInfo.ST(UnitCombo.SelectedIndex).StorageName.Trim
+		_hbDispPwCheckBox.Checked = False
+		_hbBNameSourceNameTextBox.Text = StartupModule.Ini.Settings.Servers(_hbBNameComboBox.SelectedIndex).DisplayName.Trim
 		' Selecting a storage always re-masks the three credential boxes before refilling them.
-		FourthInfoBox.PasswordChar = "*"c
-		ThirdInfoBox.PasswordChar = "*"c
-		SecondInfoBox.PasswordChar = "*"c
+		_hbUserPassWdTextBox.PasswordChar = "*"c
+		_hbCopPassWdTextBox.PasswordChar = "*"c
+		_hbFilePassWordTextBox.PasswordChar = "*"c
 		' The BasicAuthentication setting is used directly as the combo index.
-		ThirdCombo.SelectedIndex = StartupModule.Ini.ClientInfo.BasicAuthentication
-		FourthInfoBox.Text = StartupModule.Ini.ClientInfo.UserName.Trim
-		ThirdInfoBox.Text = StartupModule.Ini.ClientInfo.UserPassword.Trim
+		_hbBarcodeComboBox.SelectedIndex = StartupModule.Ini.Settings.CompareBarcodeFlag
+		_hbUserPassWdTextBox.Text = StartupModule.Ini.Settings.UserPassword.Trim
+		_hbCopPassWdTextBox.Text = StartupModule.Ini.Settings.CopPassword.Trim
 		
-		If StartupModule.Ini.ClientInfo.ST(UnitCombo.SelectedIndex).UseMyCertificate Then
-			SecondInfoBox.Text = StartupModule.Ini.ClientInfo.ST(UnitCombo.SelectedIndex).MyCertificate.Trim
+		If StartupModule.Ini.Settings.Servers(_hbBNameComboBox.SelectedIndex).PathCodecEnabled Then
+			_hbFilePassWordTextBox.Text = StartupModule.Ini.Settings.Servers(_hbBNameComboBox.SelectedIndex).CodecKey.Trim
 		Else
-			SecondInfoBox.Text = ""
+			_hbFilePassWordTextBox.Text = ""
 		End If
 		
 	End Sub
 	
-	Private Sub OnPasswordVisibilityToggle(ByVal sender As Object, ByVal e As System.EventArgs) Handles ThirdFlagCheckBox.CheckedChanged
+	Private Sub OnPasswordVisibilityToggle(ByVal sender As Object, ByVal e As System.EventArgs) Handles _hbDispPwCheckBox.CheckedChanged
 		
 		' Revealing the boxes also clears them, so stored credentials are never shown as plain
 		' text. The user types new values instead.
-		If ThirdFlagCheckBox.Checked Then
-			FourthInfoBox.PasswordChar = ControlChars.NullChar
-			ThirdInfoBox.PasswordChar = ControlChars.NullChar
-			SecondInfoBox.PasswordChar = ControlChars.NullChar
-			FourthInfoBox.Text = ""
-			ThirdInfoBox.Text = ""
-			SecondInfoBox.Text = ""
+		If _hbDispPwCheckBox.Checked Then
+			_hbUserPassWdTextBox.PasswordChar = ControlChars.NullChar
+			_hbCopPassWdTextBox.PasswordChar = ControlChars.NullChar
+			_hbFilePassWordTextBox.PasswordChar = ControlChars.NullChar
+			_hbUserPassWdTextBox.Text = ""
+			_hbCopPassWdTextBox.Text = ""
+			_hbFilePassWordTextBox.Text = ""
 		Else
-			FourthInfoBox.PasswordChar = "*"c
-			ThirdInfoBox.PasswordChar = "*"c
-			SecondInfoBox.PasswordChar = "*"c
+			_hbUserPassWdTextBox.PasswordChar = "*"c
+			_hbCopPassWdTextBox.PasswordChar = "*"c
+			_hbFilePassWordTextBox.PasswordChar = "*"c
 		End If
 	End Sub
 	
-	Private Sub OnDroppedPathChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBox103.DragDrop
+	Private Sub OnDroppedPathChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _bNameSrcTextBox.DragDrop
 		
 		Dim obj As TextBox
 		obj = CType(sender, TextBox)
 		obj.Text = CStr(e.Data.GetData(System.Windows.Forms.DataFormats.FileDrop)(0))
 	End Sub
 	
-	Private Sub OnDroppedPathDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles TextBox103.DragEnter
+	Private Sub OnDroppedPathDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _bNameSrcTextBox.DragEnter
 		
 		If (e.Data.GetDataPresent(DataFormats.FileDrop) = True) Then
 			e.Effect = DragDropEffects.Copy
 		End If
 	End Sub
 	
-	Private Sub OnDroppedFileChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles DropTextBox.DragDrop
+	Private Sub OnDroppedFileChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _hbFolderTextBox.DragDrop
 		
 		Dim obj As TextBox
 		obj = CType(sender, TextBox)
 		obj.Text = CStr(e.Data.GetData(System.Windows.Forms.DataFormats.FileDrop)(0))
 	End Sub
 	
-	Private Sub OnDroppedFileDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles DropTextBox.DragEnter
+	Private Sub OnDroppedFileDragEnter(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles _hbFolderTextBox.DragEnter
 		
 		If e.Data.GetDataPresent(DataFormats.FileDrop) = True Then
 			e.Effect = DragDropEffects.Copy
 		End If
 	End Sub
 	
-	Private Sub OnDecryptClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnDecrypt.Click
+	Private Sub OnDecryptClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _hbDecryptButton.Click
 		
 		Dim strUnpackFolder As String
 		Dim decodedFiles() As String, joinedFiles() As String
@@ -709,24 +709,24 @@ Partial Public Class MainForm2
 		Dim chunks() As FileSplitter.FileChunk = New FileSplitter.FileChunk(-1) {}
 		Dim strWorkFolder As String
 		Dim splitter As FileSplitter
-		Dim storageIndex As Integer = ThirdCombo.SelectedIndex
+		Dim storageIndex As Integer = _hbBarcodeComboBox.SelectedIndex
 		Dim strPassword As String, strCertificate As String, strFolder As String
-		Dim strUserName As String = FourthInfoBox.Text.Trim
-		strPassword = ThirdInfoBox.Text.Trim
-		strCertificate = SecondInfoBox.Text.Trim
-		strFolder = DropTextBox.Text.Trim
+		Dim strUserName As String = _hbUserPassWdTextBox.Text.Trim
+		strPassword = _hbCopPassWdTextBox.Text.Trim
+		strCertificate = _hbFilePassWordTextBox.Text.Trim
+		strFolder = _hbFolderTextBox.Text.Trim
 		Dim strTempFolder As String
 		Dim joinMode As Integer
 		Dim FileCount As Integer = 0
 		
-		ThirteenthInfoLabel.Text = ""
+		_hbWorkStepLabel.Text = ""
 		
 		If strFolder = "" Then
 			Call MessageBox.Show("フォルダが指定されていません。", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
 			Exit Sub
 		End If
 		
-		splitter = New FileSplitter(storageIndex, strUserName, strPassword, strCertificate, LabelOne)
+		splitter = New FileSplitter(storageIndex, strUserName, strPassword, strCertificate, _statusBarLabel)
 		
 		strWorkFolder = splitter.DecodeFolderNames(strFolder)
 		' An empty work folder means folder-name decoding failed, so nothing further runs.
@@ -737,7 +737,7 @@ Partial Public Class MainForm2
 		' File names are decrypted only when a certificate is given. A negative count exits
 		' without a message; zero shows a notice.
 		If strCertificate <> "" Then
-			ThirteenthInfoLabel.Text = "ファイル名 復号化中。。"
+			_hbWorkStepLabel.Text = "ファイル名 復号化中。。"
 			FileCount = splitter.DecryptFileNames(strWorkFolder)
 			If FileCount < 1 Then
 				If FileCount = 0 Then
@@ -747,24 +747,24 @@ Partial Public Class MainForm2
 			End If
 		End If
 		
-		ThirteenthInfoLabel.Text = "ファイル名 解析中。。"
+		_hbWorkStepLabel.Text = "ファイル名 解析中。。"
 		FileCount = splitter.ListSplitFiles(strWorkFolder, chunks)
 		If FileCount < 1 Then
 			Call MessageBox.Show("対象のファイルがありませんでした。【ファイル名の解析】", "", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
 			Exit Sub
 		End If
 		
-		ThirteenthInfoLabel.Text = "ファイル 結合中。。"
+		_hbWorkStepLabel.Text = "ファイル 結合中。。"
 		joinMode = 0
 		joinedFiles = New String(-1) {}
 		' FileCount is replaced at each step, so the final figure is the DecodeFiles count.
 		FileCount = splitter.CollectJoinTargets(strWorkFolder, chunks, joinMode, joinedFiles)
 		
-		ThirteenthInfoLabel.Text = "ファイル 復号化中。。"
+		_hbWorkStepLabel.Text = "ファイル 復号化中。。"
 		decodedFiles = New String(-1) {}
 		FileCount = splitter.DecodeFiles(strWorkFolder, joinedFiles, decodedFiles)
 		
-		strTempFolder = _fileCollector.ResolvePath(strWorkFolder & "\_Work")
+		strTempFolder = _fileCollector.NormalizePath(strWorkFolder & "\_Work")
 		' Failure to remove the _Work folder, for example because it is missing, is ignored so the
 		' result folder still opens.
 		Try
@@ -772,17 +772,17 @@ Partial Public Class MainForm2
 		Catch ex As Exception
 		End Try
 		
-		strUnpackFolder = _fileCollector.ResolvePath(strWorkFolder & "\_解凍")
+		strUnpackFolder = _fileCollector.NormalizePath(strWorkFolder & "\_解凍")
 		' Passing a folder path to Process.Start opens it in the shell.
 		Process.Start(strUnpackFolder)
 		
-		ThirteenthInfoLabel.Text = "作業完了 件数=" & CStr(FileCount)
+		_hbWorkStepLabel.Text = "作業完了 件数=" & CStr(FileCount)
 		
 	End Sub
 	
-	Private Sub OnOpenSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnOpenSettings.Click
+	Private Sub OnOpenSettingsClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _testButton.Click
 		
-		Startup.AppServices.Forms.SettingsForm.ShowDialog()
+		My.Forms.TestForm.ShowDialog()
 		
 	End Sub
 	

@@ -79,7 +79,7 @@ Partial Public Class OdbcDataAccess
     Protected OutputMode As Integer = 1
     Protected LastMessageText As String = ""
     '-- コンストラクタ
-    Protected SqlHelper As New SqlTextHelper
+    Protected SqlHelper As New BackupSettings
     ''' <summary>
     ''' A String argument opens two owned connections. Any other non-Nothing object is cast to
     ''' OdbcConnection. Nothing shows a message and returns before InitializeCommand, so Command

@@ -223,6 +223,20 @@ Partial Public Class OdbcDataAccess
 
 #Region "_トランザクション"
     ''' <summary>
+    ''' Returns 0 when a transaction is already open. The transaction is on the write connection.
+    ''' </summary>
+    Protected Function BeginTransactionCore() As Integer
+        If InTransaction = True Then Return 0
+        Try
+            Transaction = SecondaryConnection.BeginTransaction()
+            Command.Transaction = Transaction
+            InTransaction = True
+            Return 1
+        Catch ex As Exception
+            Return FailureCode
+        End Try
+    End Function
+    ''' <summary>
     ''' Returns 0 when no transaction is open. On failure InTransaction stays True.
     ''' </summary>
     Protected Function TryCommit() As Integer
@@ -592,7 +606,7 @@ myERR:
         End If
         ' delfg is added without a comma, so only a comma from an earlier field can remain at the
         ' end.
-        buf = SqlHelper.RemoveTrailing(buf, CommaMark)
+        buf = SqlHelper.RemoveSuffix(buf, CommaMark)
         '
         If buf = "" Then Return 0
         '

@@ -7,13 +7,13 @@ Partial Public Class OdbcDataAccess
     ''' the assembly name.
     ''' </summary>
     Protected Function ReadMacAddressLimit() As String
-        Return CStr(StartupModule.Sync.GetSetting(DbioSectionName, Startup.AppServices.Application.Info.AssemblyName, MacAddressKey, "0"))
+        Return CStr(StartupModule.Sync.GetSetting(DbioSectionName, My.Application.Info.AssemblyName, MacAddressKey, "0"))
     End Function
 #End Region
 #Region "_サイズ最大"
     Protected Function WriteMacAddressLimit(ByVal limitValue As String) As Integer
         Dim rtn As Integer = 0
-        rtn = StartupModule.Sync.SaveSetting(DbioSectionName, Startup.AppServices.Application.Info.AssemblyName, MacAddressKey, limitValue)
+        rtn = StartupModule.Sync.SaveSetting(DbioSectionName, My.Application.Info.AssemblyName, MacAddressKey, limitValue)
         Return rtn
     End Function
 #End Region

@@ -26,8 +26,8 @@ Public Class OdbcLogViewerForm
     '『  フラグ 』
     Dim mブーブー As Boolean = True
     '                                                                               '
-    Dim m一覧表示_エクセル_Output As SqlTextHelper = New SqlTextHelper
-    Dim mエクセル_Input As FileHelper = New FileHelper
+    Dim m一覧表示_エクセル_Output As BackupSettings = New BackupSettings
+    Dim mエクセル_Input As FileCollector = New FileCollector
     Dim m一覧表示_Log_Output_Excel As ConnectionManager = New ConnectionManager
     Dim m一覧表示_DataSet_Select As GridLoader = New GridLoader
     Dim m一覧表示ODBC_エクセル_Output_詳細 As ExcelConverter = New ExcelConverter
@@ -90,11 +90,11 @@ Public Class OdbcLogViewerForm
         End If
         Me.TopMost = True
         '== 画面位置設定 =====================================================================================
-        StartupModule.Sync.Read(Me, AppName, cstrテーブル名, 380, 500, 0, 0)
+        StartupModule.Sync.LoadFormSettings(Me, AppName, cstrテーブル名, 380, 500, 0, 0)
 
         ' Restores the last period from the ini settings. Setting Text can raise
         ' SelectedIndexChanged, which the mブーブー flag ignores until the first load below has run.
-        PeriodComboBox.Text = StartupModule.Ini.ClientInfo.I送受信ログDAVフォルダ整理_期間.ToString()
+        PeriodComboBox.Text = StartupModule.Ini.Settings.LogDisplayPeriod.ToString()
         期間表示(CInt(Val(PeriodComboBox.Text)))
         ' From here on, period changes reload the grid.
         mブーブー = False
@@ -114,9 +114,9 @@ Public Class OdbcLogViewerForm
     Private Sub Frm一覧選択ODBC_Log_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         '********************************************************************************
-        StartupModule.Sync.Write(Me, AppName, cstrテーブル名)
+        StartupModule.Sync.SaveFormSettings(Me, AppName, cstrテーブル名)
         '-------- 個別部 --------
-        StartupModule.Ini.ClientInfo.I送受信ログDAVフォルダ整理_期間 = CInt(Val(PeriodComboBox.Text))
+        StartupModule.Ini.Settings.LogDisplayPeriod = CInt(Val(PeriodComboBox.Text))
     End Sub
 
     '------------------------------------------------------------------------------------------------------------------------
@@ -124,7 +124,7 @@ Public Class OdbcLogViewerForm
     '   機能:   Form Location 
     '------------------------------------------------------------------------------------------------------------------------
     Private Sub 画面位置()
-        Call m一覧表示_エクセル_Output.Form一覧表示_位置データ登録(Me, PositionMode)
+        Call m一覧表示_エクセル_Output.CenterForm(Me, PositionMode)
         Me.Width = FormWidth
         Me.Height = FormHeight
 
@@ -149,7 +149,7 @@ Public Class OdbcLogViewerForm
         If int表示結果 >= 0 Then
             ' The period is saved only when the load succeeded, so a failed query keeps the
             ' previous setting.
-            StartupModule.Ini.ClientInfo.I送受信ログDAVフォルダ整理_期間 = CInt(Val(PeriodComboBox.Text))
+            StartupModule.Ini.Settings.LogDisplayPeriod = CInt(Val(PeriodComboBox.Text))
         End If
     End Sub
 
@@ -201,7 +201,7 @@ Public Class OdbcLogViewerForm
 
         Me.LogGrid.ReadOnly = True
         Me.LogGrid.AllowUserToDeleteRows = False
-        Me.LogGrid.Font = New Drawing.Font(StartupModule.Ini.ClientInfo.sysDefFont, CSng(StartupModule.Ini.ClientInfo.sysDefFontSize))
+        Me.LogGrid.Font = New Drawing.Font(StartupModule.Ini.Settings.FontType, CSng(StartupModule.Ini.Settings.FontSize))
         LogGrid.AutoResizeColumns()
         Me.LogGrid.ResumeLayout()
         Me.LogGrid.Refresh()
@@ -264,7 +264,7 @@ Public Class OdbcLogViewerForm
 
         Me.LogGrid.ReadOnly = True
         Me.LogGrid.AllowUserToDeleteRows = False
-        Me.LogGrid.Font = New Drawing.Font(StartupModule.Ini.ClientInfo.sysDefFont, CSng(StartupModule.Ini.ClientInfo.sysDefFontSize))
+        Me.LogGrid.Font = New Drawing.Font(StartupModule.Ini.Settings.FontType, CSng(StartupModule.Ini.Settings.FontSize))
         LogGrid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
         LogGrid.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
 
@@ -352,7 +352,7 @@ Public Class OdbcLogViewerForm
         Dim intOutputCNT As Integer = 0
         Dim IntReturn As Integer = 0
         Dim strLOT As String = ""
-        Dim strOUT_FILE As String = AppState.cTaskFolder & "\送受信ログ.xls"
+        Dim strOUT_FILE As String = AppGlobals.WorkFolder & "\送受信ログ.xls"
         '*====================================================================================================
         'エクセル出力
         'エクセル出力フォルダ=作業フォルダ
@@ -361,7 +361,7 @@ Public Class OdbcLogViewerForm
         ' When the log view has rows, the grid itself is exported, including any filter set by
         ' clicking cells. Otherwise the data is queried again. And evaluates both sides here.
         If int件数 > 0 And DisplayTypeComboBox.SelectedIndex = 0 Then
-            strOUT_FILE = AppState.cTaskFolder & "\絞込ログ.xls"
+            strOUT_FILE = AppGlobals.WorkFolder & "\絞込ログ.xls"
             StatusLabel.Text = "出力開始  " & strOUT_FILE
 
             ' 汎用エクセルオープン  
@@ -392,7 +392,7 @@ Public Class OdbcLogViewerForm
             ' Stops the grid export from falling through into the query export.
             Return
         ElseIf DisplayTypeComboBox.SelectedIndex = 0 Then
-            strOUT_FILE = AppState.cTaskFolder & "\送受信ログ.xls"
+            strOUT_FILE = AppGlobals.WorkFolder & "\送受信ログ.xls"
             ' An empty log view re-queries with BuildLogSelectQuery, not the Plain variant used
             ' for display.
             SqlText = TransferLogQueries.BuildLogSelectQuery(CInt(Val(PeriodComboBox.Text)))
@@ -402,7 +402,7 @@ Public Class OdbcLogViewerForm
             '-------------------------------------
         Else     ' 代替
             ' The summary export always re-queries with the numeric SQL, whatever the grid shows.
-            strOUT_FILE = AppState.cTaskFolder & "\送受信集計.xls"
+            strOUT_FILE = AppGlobals.WorkFolder & "\送受信集計.xls"
             SqlText = DAV012TableSearch_送受信ログ集計_数値()
         End If
         '============================================================
@@ -415,8 +415,8 @@ Public Class OdbcLogViewerForm
             StatusLabel.Text = ""
             Return
         End If
-        ' Runs on AppState.Cn, not on the connection passed to ShowLog.
-        IntReturn = m一覧表示_Log_Output_Excel.Excel出力_Log_検索結果(AppState.Cn, SqlText, strOUT_FILE, strLOT, Nothing)
+        ' Runs on AppGlobals.LogConnection, not on the connection passed to ShowLog.
+        IntReturn = m一覧表示_Log_Output_Excel.Excel出力_Log_検索結果(AppGlobals.LogConnection, SqlText, strOUT_FILE, strLOT, Nothing)
         ' Only a positive row count leads to formatting and opening the file.
         If IntReturn > 0 Then
             Try    ' Runtime Error  等の原因の可能性が有る場合

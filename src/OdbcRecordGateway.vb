@@ -123,7 +123,7 @@ Partial Public Class OdbcRecordGateway
     Protected QuoteLevel As Integer = 1
 
     Protected LastError As String = ""
-    Protected SqlHelper As SqlTextHelper = New SqlTextHelper
+    Protected SqlHelper As BackupSettings = New BackupSettings
 
     Protected Const SettingSection As String = "DBIO_ODBC"
     Protected Const MacAddressKey As String = "MaxMacAddress"
@@ -815,7 +815,7 @@ Partial Public Class OdbcRecordGateway
     Protected Function ReadMacAddressLimit() As String
         Dim value As String
 
-        value = CStr(StartupModule.Sync.dgw(SettingSection, Startup.AppServices.fzr.Info.AssemblyName, MacAddressKey, "0"))
+        value = CStr(StartupModule.Sync.GetSetting(SettingSection, My.Application.Info.AssemblyName, MacAddressKey, "0"))
 
         Return value
 
@@ -830,7 +830,7 @@ Partial Public Class OdbcRecordGateway
     Protected Function WriteMacAddressLimit(ByVal as_newVal As String) As Integer
         Dim result As Integer = 0
 
-        result = StartupModule.Sync.dgr(SettingSection, Startup.AppServices.fzr.Info.AssemblyName, MacAddressKey, as_newVal)
+        result = StartupModule.Sync.SaveSetting(SettingSection, My.Application.Info.AssemblyName, MacAddressKey, as_newVal)
 
         Return result
 
@@ -843,12 +843,12 @@ Partial Public Class OdbcRecordGateway
         ' FieldLimits.
         If by_strlen < TruncateThreshold Then
             If UseAltEscaping Then
-                Return SqlHelper.blh(SqlHelper.bim(as_str, by_strlen, Nothing), QuoteEscapeFlag)
+                Return SqlHelper.EscapeQuotes(SqlHelper.TrimByBytes(as_str, by_strlen, Nothing), QuoteEscapeFlag)
             Else
-                Return SqlHelper.blh(SqlHelper.bjo(as_str, by_strlen), QuoteEscapeFlag)
+                Return SqlHelper.EscapeQuotes(SqlHelper.TrimToLength(as_str, by_strlen), QuoteEscapeFlag)
             End If
         Else
-            Return SqlHelper.blh(as_str, QuoteEscapeFlag)
+            Return SqlHelper.EscapeQuotes(as_str, QuoteEscapeFlag)
         End If
 
     End Function
@@ -862,11 +862,11 @@ Partial Public Class OdbcRecordGateway
         Dim partSql2 As String = ""   ' 部分SQL
         sql = ""
         Try
-            SqlHelper.boh(as_where, dbName, partSql1, partSql2)
+            SqlHelper.SplitCondition(as_where, dbName, partSql1, partSql2)
 
             sql = "Select count(*) " & _
             " from " & Table & " " & _
-           SqlHelper.boj(partSql2)
+           SqlHelper.BuildWhere(partSql2)
 
             Me.WriteCommand.CommandText = sql
             scalar = Me.WriteCommand.ExecuteScalar()
@@ -917,7 +917,7 @@ Partial Public Class OdbcRecordGateway
             ' OriginalRecord and resets IsLoaded.
             closeResult = CloseReaderAndClear()
             ' LastSql keeps the statement so that a failure message can show it.
-            LastSql = SqlHelper.boi(as_Where, Table)
+            LastSql = SqlHelper.BuildReaderSql(as_Where, Table)
             ' データリーダーを生成
             ReadCommand = New OdbcCommand(LastSql, ReadConnectionHandle)
             DataReader = ReadCommand.ExecuteReader
@@ -1159,6 +1159,21 @@ Partial Public Class OdbcRecordGateway
         End If
         Me.IsLoaded = False    ' まだ次の DB の read をしてないカレントは不正
         Return count
+    End Function
+    Protected Function BeginTransactionCore() As Integer
+        ' Returns 0 when a transaction is already open. Only WriteCommand joins it.
+        If InTransaction Then
+            Return 0
+        End If
+        Try
+            Me.Transaction = Me.WriteConnectionHandle.BeginTransaction()
+            WriteCommand.Transaction = Me.Transaction
+            InTransaction = True
+            Return 1
+        Catch ex As Exception
+            Return ErrorCodeException
+        End Try
+
     End Function
     Protected Function CommitTransactionCore() As Integer
         ' Returns 0 when no transaction is open, so Dispose and repeated commits do nothing.
@@ -1576,19 +1591,19 @@ L0:
         ' Every column, keys included, is set from cl_wk, and the where clause uses cl_wk's own
         ' keys, so keys never change here. If no row matches, 0 is returned and nothing is
         ' inserted.
-        sql = sql & "s_name= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Name, 50, False), QuoteEscapeFlag) & "',"
-        sql = sql & "p_code= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Code, 20, False), QuoteEscapeFlag) & "',"
-        sql = sql & "QinTime= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.QinTime, 15, False), QuoteEscapeFlag) & "',"
-        sql = sql & "fullfname= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.FullFileName, 255, False), QuoteEscapeFlag) & "',"
-        sql = sql & "tmpfname= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.TmpFileName, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "s_name= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Name, 50, False), QuoteEscapeFlag) & "',"
+        sql = sql & "p_code= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Code, 20, False), QuoteEscapeFlag) & "',"
+        sql = sql & "QinTime= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.QinTime, 15, False), QuoteEscapeFlag) & "',"
+        sql = sql & "fullfname= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.FullFileName, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "tmpfname= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.TmpFileName, 255, False), QuoteEscapeFlag) & "',"
         sql = sql & "WkFg= " & "" & CStr(cl_wk.WkFlag) & ","
         sql = sql & "FileFolderFG= " & "" & CStr(cl_wk.FileFolderFlag) & ","
-        sql = sql & "StartTime= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.StartTime, 15, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo01= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Extra01, 100, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo02= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Extra02, 100, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo03= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Extra03, 255, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo04= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Extra04, 255, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo05= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_wk.Extra05, 255, False), QuoteEscapeFlag) & "'"
+        sql = sql & "StartTime= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.StartTime, 15, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo01= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Extra01, 100, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo02= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Extra02, 100, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo03= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Extra03, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo04= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Extra04, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo05= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_wk.Extra05, 255, False), QuoteEscapeFlag) & "'"
 
         ' where
         sql = sql & " where s_name" & " = '" & _
@@ -1636,23 +1651,23 @@ L0:
 
         sql = ""
         If cl_WkRec.Name <> by_DbRec.Name Then
-            sql = sql & "s_name= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Name, 50, False), QuoteEscapeFlag) & "',"
+            sql = sql & "s_name= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Name, 50, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.Code <> by_DbRec.Code Then
-            sql = sql & "p_code= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Code, 20, False), QuoteEscapeFlag) & "',"
+            sql = sql & "p_code= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Code, 20, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.QinTime <> by_DbRec.QinTime Then
-            sql = sql & "QinTime= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.QinTime, 15, False), QuoteEscapeFlag) & "',"
+            sql = sql & "QinTime= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.QinTime, 15, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.FullFileName <> by_DbRec.FullFileName Then
-            sql = sql & "fullfname= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.FullFileName, 255, False), QuoteEscapeFlag) & "',"
+            sql = sql & "fullfname= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.FullFileName, 255, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.TmpFileName <> by_DbRec.TmpFileName Then
-            sql = sql & "tmpfname= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.TmpFileName, 255, False), QuoteEscapeFlag) & "',"
+            sql = sql & "tmpfname= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.TmpFileName, 255, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.WkFlag <> by_DbRec.WkFlag Then
@@ -1664,30 +1679,30 @@ L0:
         End If
 
         If cl_WkRec.StartTime <> by_DbRec.StartTime Then
-            sql = sql & "StartTime= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.StartTime, 15, False), QuoteEscapeFlag) & "',"
+            sql = sql & "StartTime= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.StartTime, 15, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.Extra01 <> by_DbRec.Extra01 Then
-            sql = sql & "dav011_yo01= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Extra01, 100, False), QuoteEscapeFlag) & "',"
+            sql = sql & "dav011_yo01= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Extra01, 100, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.Extra02 <> by_DbRec.Extra02 Then
-            sql = sql & "dav011_yo02= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Extra02, 100, False), QuoteEscapeFlag) & "',"
+            sql = sql & "dav011_yo02= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Extra02, 100, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.Extra03 <> by_DbRec.Extra03 Then
-            sql = sql & "dav011_yo03= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Extra03, 255, False), QuoteEscapeFlag) & "',"
+            sql = sql & "dav011_yo03= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Extra03, 255, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.Extra04 <> by_DbRec.Extra04 Then
-            sql = sql & "dav011_yo04= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Extra04, 255, False), QuoteEscapeFlag) & "',"
+            sql = sql & "dav011_yo04= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Extra04, 255, False), QuoteEscapeFlag) & "',"
         End If
 
         If cl_WkRec.Extra05 <> by_DbRec.Extra05 Then
-            sql = sql & "dav011_yo05= " & "'" & SqlHelper.blh(SqlHelper.bin(cl_WkRec.Extra05, 255, False), QuoteEscapeFlag) & "'"
+            sql = sql & "dav011_yo05= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(cl_WkRec.Extra05, 255, False), QuoteEscapeFlag) & "'"
         End If
 
-        sql = SqlHelper.bkc(sql, ",")
+        sql = SqlHelper.RemoveSuffix(sql, ",")
 
         ' With no differing fields no statement runs and 0 is returned.
         If sql = "" Then
@@ -1731,19 +1746,19 @@ L0:
         sql = sql & "Update " & Table & " " & "Set "
 
         ' Writes every column from CurrentRecord and finds the row by CurrentRecord's own keys.
-        sql = sql & "s_name= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Name, 50, False), QuoteEscapeFlag) & "',"
-        sql = sql & "p_code= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Code, 20, False), QuoteEscapeFlag) & "',"
-        sql = sql & "QinTime= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.QinTime, 15, False), QuoteEscapeFlag) & "',"
-        sql = sql & "fullfname= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.FullFileName, 255, False), QuoteEscapeFlag) & "',"
-        sql = sql & "tmpfname= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.TmpFileName, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "s_name= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Name, 50, False), QuoteEscapeFlag) & "',"
+        sql = sql & "p_code= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Code, 20, False), QuoteEscapeFlag) & "',"
+        sql = sql & "QinTime= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.QinTime, 15, False), QuoteEscapeFlag) & "',"
+        sql = sql & "fullfname= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.FullFileName, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "tmpfname= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.TmpFileName, 255, False), QuoteEscapeFlag) & "',"
         sql = sql & "WkFg= " & "" & CStr(CurrentRecord.WkFlag) & ","
         sql = sql & "FileFolderFG= " & "" & CStr(CurrentRecord.FileFolderFlag) & ","
-        sql = sql & "StartTime= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.StartTime, 15, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo01= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Extra01, 100, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo02= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Extra02, 100, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo03= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Extra03, 255, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo04= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Extra04, 255, False), QuoteEscapeFlag) & "',"
-        sql = sql & "dav011_yo05= " & "'" & SqlHelper.blh(SqlHelper.bin(CurrentRecord.Extra05, 255, False), QuoteEscapeFlag) & "'"
+        sql = sql & "StartTime= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.StartTime, 15, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo01= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Extra01, 100, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo02= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Extra02, 100, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo03= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Extra03, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo04= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Extra04, 255, False), QuoteEscapeFlag) & "',"
+        sql = sql & "dav011_yo05= " & "'" & SqlHelper.EscapeQuotes(SqlHelper.bin(CurrentRecord.Extra05, 255, False), QuoteEscapeFlag) & "'"
 
         ' where
         sql = sql & " where s_name" & " = '" & _
@@ -2014,19 +2029,19 @@ L0:
         ' QuoteMode is 0; the two number fields are wrapped only when QuoteMode is 3. Str puts a
         ' space before non-negative numbers. Example: WkFlag 5 with QuoteMode 1 gives a space then
         ' 5; with QuoteMode 3 the same two characters are wrapped in double quotes.
-        result = result & textQuote & SqlHelper.bql(capiData.Name, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.Code, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.QinTime, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.FullFileName, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.TmpFileName, EscapeLevel) & textQuote & "," & _
+        result = result & textQuote & SqlHelper.FormatOutputText(capiData.Name, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.Code, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.QinTime, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.FullFileName, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.TmpFileName, EscapeLevel) & textQuote & "," & _
                         numQuote & Str(capiData.WkFlag) & numQuote & "," & _
                         numQuote & Str(capiData.FileFolderFlag) & numQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.StartTime, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.Extra01, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.Extra02, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.Extra03, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.Extra04, EscapeLevel) & textQuote & "," & _
-                        textQuote & SqlHelper.bql(capiData.Extra05, EscapeLevel) & textQuote
+                        textQuote & SqlHelper.FormatOutputText(capiData.StartTime, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.Extra01, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.Extra02, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.Extra03, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.Extra04, EscapeLevel) & textQuote & "," & _
+                        textQuote & SqlHelper.FormatOutputText(capiData.Extra05, EscapeLevel) & textQuote
 
         Return result
     End Function
@@ -2037,9 +2052,9 @@ L0:
 
         ' A bot result of 1 runs the Access DDL (text and long columns) and 2 runs the SQL Server
         ' DDL (varchar and int). Anything else returns a message without running anything.
-        If SqlHelper.bot(Me.WriteConnectionHandle.ConnectionString) = 1 Then
+        If SqlHelper.GetDbType(Me.WriteConnectionHandle.ConnectionString) = 1 Then
             result = ExecuteNonQuerySql(BuildAccessCreateSql(), errMsg)
-        ElseIf SqlHelper.bot(Me.WriteConnectionHandle.ConnectionString) = 2 Then
+        ElseIf SqlHelper.GetDbType(Me.WriteConnectionHandle.ConnectionString) = 2 Then
             result = ExecuteNonQuerySql(BuildSqlServerCreateSql(), errMsg)
         Else
             Return "DB が、SQLServer でも Access でもない。"
@@ -2126,7 +2141,7 @@ L0:
     Protected Function OpenConnection(ByRef capiCn As OdbcConnection, _
                             ByVal as_cnStr As String, _
                             Optional ByRef by_ErrMsg As String = Nothing) As Integer
-        as_cnStr = SqlHelper.bpc(as_cnStr)
+        as_cnStr = SqlHelper.NormalizeConnectionString(as_cnStr)
 
         If Not by_ErrMsg Is Nothing Then by_ErrMsg = ""
 
@@ -2148,13 +2163,13 @@ L0:
                 by_ErrMsg = "DBのオープンに失敗しました。" & _
                              "on ClsODBC_dav011.DBOpen" & _
                              ControlChars.CrLf & _
-                             SqlHelper.bow(as_cnStr) & ControlChars.CrLf & _
+                             SqlHelper.MaskConnectionString(as_cnStr) & ControlChars.CrLf & _
                              ex.Message
             Else
                 MsgBox("DBのオープンに失敗しました。" & _
                              "on ClsODBC_dav011.DBOpen" & _
                              ControlChars.CrLf & _
-                             SqlHelper.bow(as_cnStr) & ControlChars.CrLf & _
+                             SqlHelper.MaskConnectionString(as_cnStr) & ControlChars.CrLf & _
                              ex.Message)
             End If
             Return ErrorCodeException

@@ -76,7 +76,7 @@ Public Class OdbcRecordStore
     Protected _quoteMode As Integer = 1        'CSV出力の引用符区分: 0=引用符なし, 3=数値項目も二重引用符で囲む
     Protected _lockOwnerId As String = ""
 
-    Protected _sqlFormatter As New SqlTextHelper     'テーブル共通処理クラス
+    Protected _sqlFormatter As New BackupSettings     'テーブル共通処理クラス
 
     Protected Const SettingsSectionName As String = "DBIO_ODBC"
     Protected Const MaxMacAddressKey As String = "MaxMacAddress"
@@ -727,7 +727,7 @@ NeedUpd:
     Protected Function GetMacAddressMode() As String
         Dim uModelC As Object
 
-        uModelC = StartupModule.Sync.dgw(SettingsSectionName, Startup.AppServices.fzr.Info.AssemblyName, MaxMacAddressKey, "0")
+        uModelC = StartupModule.Sync.GetSetting(SettingsSectionName, My.Application.Info.AssemblyName, MaxMacAddressKey, "0")
 
         Return CStr(uModelC)
 
@@ -735,7 +735,7 @@ NeedUpd:
 
     Protected Function ReadSetting(ByVal pLimit As String) As Integer
         Dim uModelC As Integer = 0
-        uModelC = StartupModule.Sync.dgr(SettingsSectionName, Startup.AppServices.fzr.Info.AssemblyName, MaxMacAddressKey, pLimit)
+        uModelC = StartupModule.Sync.SaveSetting(SettingsSectionName, My.Application.Info.AssemblyName, MaxMacAddressKey, pLimit)
         Return uModelC
 
     End Function
@@ -745,12 +745,12 @@ NeedUpd:
 
         If piPLen < MaxFieldLength Then
             If TruncateByChars Then
-                returnStr = _sqlFormatter.blh(_sqlFormatter.bim(pValue, piPLen, Nothing), WrapWithQuotes)
+                returnStr = _sqlFormatter.EscapeQuotes(_sqlFormatter.TrimByBytes(pValue, piPLen, Nothing), WrapWithQuotes)
             Else
-                returnStr = _sqlFormatter.blh(_sqlFormatter.bjo(pValue, piPLen), WrapWithQuotes)
+                returnStr = _sqlFormatter.EscapeQuotes(_sqlFormatter.TrimToLength(pValue, piPLen), WrapWithQuotes)
             End If
         Else
-            returnStr = _sqlFormatter.blh(pValue, WrapWithQuotes)
+            returnStr = _sqlFormatter.EscapeQuotes(pValue, WrapWithQuotes)
         End If
 
         FormatValue = returnStr
@@ -772,8 +772,8 @@ NeedUpd:
 
         Try
 
-            _sqlFormatter.boh(_SQL, DBName, Tblname, WhereString)
-            lw_cntSQL = "Select count(*) " & " from " & _tableName & " " & _sqlFormatter.boj(WhereString)
+            _sqlFormatter.SplitCondition(_SQL, DBName, Tblname, WhereString)
+            lw_cntSQL = "Select count(*) " & " from " & _tableName & " " & _sqlFormatter.BuildWhere(WhereString)
 
             'Commandオブジェクトの作成
             _writeCommand.CommandText = lw_cntSQL
@@ -815,7 +815,7 @@ NeedUpd:
 
             lw_module = CloseDataReader()    'データオープン前に、一度前のdrをクローズさせておく
 
-            _readSql = _sqlFormatter.boi(pSQLstring, _tableName)
+            _readSql = _sqlFormatter.BuildReaderSql(pSQLstring, _tableName)
 
             _readCommand = New OdbcCommand(_readSql, _primaryConnection)
             _dataReader = _readCommand.ExecuteReader()        'データリーダーの生成
@@ -1649,7 +1649,7 @@ ValError:
         Dim iRtn As Integer = 0
         Dim lw_msg As String = ""
 
-        pCk.LastUpdate = CInt(_sqlFormatter.bnt(Now))         'lastupdate
+        pCk.LastUpdate = CInt(_sqlFormatter.bntGetSecondsNo(Now))         'lastupdate
         pCk.LockFlag = ""                        'lockfg
 
         'SQL文の生成（INSERT)
@@ -1704,7 +1704,7 @@ ValError:
     Protected Function UpsertRecord(ByRef pCk As FileRecord, ByRef pMk As FileRecord) As Integer
         Dim iRtn As Integer = 0
 
-        pCk.LastUpdate = CInt(_sqlFormatter.bnt(Now))         'lastupdate
+        pCk.LastUpdate = CInt(_sqlFormatter.bntGetSecondsNo(Now))         'lastupdate
         pCk.LockFlag = ""                        'lockfg
 
         'キー項目の存在チェック処理
@@ -1763,7 +1763,7 @@ ValError:
         End If
 
         'SQL文の生成（UPDATE)
-        pCk.LastUpdate = CInt(_sqlFormatter.bnt(Now))         'lastupdate
+        pCk.LastUpdate = CInt(_sqlFormatter.bntGetSecondsNo(Now))         'lastupdate
         pCk.LockFlag = ""                        'lockfg
 
         dBackup = pMk.LockFlag
@@ -1854,7 +1854,7 @@ ValError:
 
         pMk.LockFlag = dBackup
 
-        setStr = _sqlFormatter.bkc(setStr, ",")
+        setStr = _sqlFormatter.RemoveSuffix(setStr, ",")
         '　データに変化なしの時、ここでstop
 
         If setStr = "" Then
@@ -1898,7 +1898,7 @@ ValError:
         Dim reStr As String = ""
 
         oldLastUpdate = pCk.LastUpdate
-        pCk.LastUpdate = CInt(_sqlFormatter.bnt(Now))         'lastupdate
+        pCk.LastUpdate = CInt(_sqlFormatter.bntGetSecondsNo(Now))         'lastupdate
 
         pCk.LockFlag = ""            'lockfg
 
@@ -1969,7 +1969,7 @@ ValError:
         Dim lw_lockfg As String = ""
         lw_chk = ""
 
-        CurrentRecord.LastUpdate = CInt(_sqlFormatter.bnt(Now))         'lastupdate
+        CurrentRecord.LastUpdate = CInt(_sqlFormatter.bntGetSecondsNo(Now))         'lastupdate
         CurrentRecord.LockFlag = ""                        'lockfg
 
         'SQL文の生成（UPDATE)
@@ -2313,32 +2313,32 @@ ValError:
             FieldMark = """"
         End If
 
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.SiteName, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Code, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.SiteName, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Code, _escapeMode) & FieldMark & ","
         lw_Strs = lw_Strs & DecorationMark & Str(pmk.WorkNo) & DecorationMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.FullFileName, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.WebFileName, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.FileUpdated, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.FullFileName, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.WebFileName, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.FileUpdated, _escapeMode) & FieldMark & ","
         lw_Strs = lw_Strs & DecorationMark & Str(pmk.FileSize) & DecorationMark & ","
         lw_Strs = lw_Strs & DecorationMark & Str(pmk.WebSize) & DecorationMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.BaseFolder, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.OriginalFileName, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.BaseFolder, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.OriginalFileName, _escapeMode) & FieldMark & ","
         lw_Strs = lw_Strs & DecorationMark & Str(pmk.WorkFlag) & DecorationMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Lot, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.ClientName, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.History, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.ErrorMessage, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.ReferenceUpdated, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.ReferenceWebDate, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra01, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra02, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra03, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra04, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra05, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra06, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.Extra07, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.LockFlag, _escapeMode) & FieldMark & ","
-        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.bql(pmk.IsEnabled, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Lot, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.ClientName, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.History, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.ErrorMessage, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.ReferenceUpdated, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.ReferenceWebDate, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra01, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra02, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra03, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra04, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra05, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra06, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.Extra07, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.LockFlag, _escapeMode) & FieldMark & ","
+        lw_Strs = lw_Strs & FieldMark & _sqlFormatter.FormatOutputText(pmk.IsEnabled, _escapeMode) & FieldMark & ","
         lw_Strs = lw_Strs & DecorationMark & Str(pmk.LastUpdate) & DecorationMark
 
         Return lw_Strs
@@ -2350,9 +2350,9 @@ ValError:
         Dim iRtn As Integer
         Dim lw_SQLstring As String = ""
 
-        If _sqlFormatter.bot(_secondaryConnection.ConnectionString) = 1 Then
+        If _sqlFormatter.GetDbType(_secondaryConnection.ConnectionString) = 1 Then
             iRtn = ExecuteNonQuery(CreateTableSqlAccess(), lw_SQLstring)
-        ElseIf _sqlFormatter.bot(_secondaryConnection.ConnectionString) = 2 Then
+        ElseIf _sqlFormatter.GetDbType(_secondaryConnection.ConnectionString) = 2 Then
             iRtn = ExecuteNonQuery(CreateTableSqlServer(), lw_SQLstring)
         Else
             Return "DB が、SQLServer でも Access でもない。"
@@ -2486,7 +2486,7 @@ ValError:
     Protected Function OpenConnection(ByRef padCon As OdbcConnection, ByVal pOdbcCon As String, Optional ByRef p_str As String = Nothing) As Integer
         Dim iRtn As Integer
 
-        pOdbcCon = _sqlFormatter.bpc(pOdbcCon)
+        pOdbcCon = _sqlFormatter.NormalizeConnectionString(pOdbcCon)
 
         If p_str IsNot Nothing Then
             p_str = ""
@@ -2505,11 +2505,11 @@ ValError:
             End If
             If p_str IsNot Nothing Then
                 p_str = "DBのオープンに失敗しました。on ClsODBC_dav010.DBOpen" & vbCrLf _
-                & _sqlFormatter.bow(pOdbcCon) & vbCrLf _
+                & _sqlFormatter.MaskConnectionString(pOdbcCon) & vbCrLf _
                 & ex.Message
             Else
                 MsgBox("DBのオープンに失敗しました。on ClsODBC_dav010.DBOpen" & vbCrLf _
-                & _sqlFormatter.bow(pOdbcCon) & vbCrLf _
+                & _sqlFormatter.MaskConnectionString(pOdbcCon) & vbCrLf _
                 & ex.Message)
             End If
             Return GeneralErrorCode

@@ -99,7 +99,7 @@ Public Class OdbcTableAccess
     Protected LastMessageText As String = ""
 
     '   文字ユーティリティー（クラス)
-    Protected SqlText As New SqlTextHelper                       '文字ユーティリティー（クラス)
+    Protected SqlText As New BackupSettings                       '文字ユーティリティー（クラス)
     Protected Const DbioSectionKey As String = "DBIO_ODBC"       'レジストリーTopKey
     Protected Const MaxMacAddressKey As String = "MaxMacAddress" '保存するレジストリーサブNode
 
@@ -802,13 +802,13 @@ Public Class OdbcTableAccess
 
     <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining Or Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Protected Function GetMaxMacAddress() As String
-        Return CStr(StartupModule.Sync.GetRegValue(DbioSectionKey, My.Application.Info.AssemblyName, MaxMacAddressKey, "0"))
+        Return CStr(StartupModule.Sync.GetSetting(DbioSectionKey, My.Application.Info.AssemblyName, MaxMacAddressKey, "0"))
     End Function
 
     <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining Or Runtime.CompilerServices.MethodImplOptions.NoOptimization)>
     Protected Function SetMaxMacAddress(ByVal pAddress As String) As Integer
         Dim rtn As Integer = 0
-        rtn = StartupModule.Sync.SetRegValue(DbioSectionKey, My.Application.Info.AssemblyName, MaxMacAddressKey, pAddress)
+        rtn = StartupModule.Sync.SaveSetting(DbioSectionKey, My.Application.Info.AssemblyName, MaxMacAddressKey, pAddress)
         Return rtn
     End Function
 
@@ -818,11 +818,11 @@ Public Class OdbcTableAccess
     Protected Function EscapeValue(ByVal pValue As String, ByVal pLength As Integer) As String
         If pLength < MaxFieldLength Then
             If TruncateWithEllipsis Then
-                Return SqlText.blh(SqlText.bim(pValue, pLength), AddQuotes)
+                Return SqlText.EscapeQuotes(SqlText.TrimByBytes(pValue, pLength), AddQuotes)
             End If
-            Return SqlText.blh(SqlText.bjo(pValue, pLength), AddQuotes)
+            Return SqlText.EscapeQuotes(SqlText.TrimToLength(pValue, pLength), AddQuotes)
         End If
-        Return SqlText.blh(pValue, AddQuotes)
+        Return SqlText.EscapeQuotes(pValue, AddQuotes)
     End Function
 
     '-------------------------------------------------------------------
@@ -835,9 +835,9 @@ Public Class OdbcTableAccess
         If pValue Is Nothing Then pValue = ""
         If pLength < MaxFieldLength Then
             If TruncateWithEllipsis Then
-                Return SqlText.bim(pValue, pLength)
+                Return SqlText.TrimByBytes(pValue, pLength)
             End If
-            Return SqlText.bjo(pValue, pLength)
+            Return SqlText.TrimToLength(pValue, pLength)
         End If
         Return pValue
     End Function
@@ -897,8 +897,8 @@ Public Class OdbcTableAccess
 
         sqlmsg = ""
         Try
-            Call SqlText.boh(wheresql, ErrMsg, rtnMsg, tmpSQL)
-            sqlmsg = "Select count(*)  from " & TableName & " " & SqlText.boj(tmpSQL)
+            Call SqlText.SplitCondition(wheresql, ErrMsg, rtnMsg, tmpSQL)
+            sqlmsg = "Select count(*)  from " & TableName & " " & SqlText.BuildWhere(tmpSQL)
 
             PrepareWriteCommand(sqlmsg, Nothing)
             dbrtn = WriteCommand.ExecuteScalar()
@@ -935,7 +935,7 @@ Public Class OdbcTableAccess
             'カレント選択項目をクリアする
             retErr = CloseDataReader()
 
-            LastReadSql = SqlText.boi(pstrSQL, TableName)
+            LastReadSql = SqlText.BuildReaderSql(pstrSQL, TableName)
 
             'リーダーオープン
             ReadCommand = New OdbcCommand(LastReadSql, ReadDbConnection)
@@ -1804,7 +1804,7 @@ ErrSetData:
         If pRecord.Yo06 <> pBaseRecord.Yo06 Then AppendSet(sqlrec, "dav012_yo06", FitValue(pRecord.Yo06, 5000), values)
         If pRecord.Yo07 <> pBaseRecord.Yo07 Then AppendSet(sqlrec, "dav012_yo07", FitValue(pRecord.Yo07, 5000), values)
 
-        sqlrec = SqlText.bkc(sqlrec, ",")
+        sqlrec = SqlText.RemoveSuffix(sqlrec, ",")
         If sqlrec = "" Then Return 0   '書き込み項目がなかった場合のリターン
 
         sqlrec = sqlhead & sqlrec
@@ -2102,36 +2102,36 @@ ErrSetData:
             strSharp = DoubleQuote
         End If
 
-        rtn = rtn & strSharp & SqlText.bql(pvar.SName, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.PCode, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.FullFileName, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.SendDate, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.WkDevStr, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Results, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.SName, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.PCode, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.FullFileName, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.SendDate, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.WkDevStr, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Results, TextFormatMode) & strSharp & ","
         ' Str always reserves a sign position, so non-negative numbers get a leading space.
         ' For example, Str(5) is " 5", and with QuoteMode 3 the field is written as " 5"
         ' inside double quotes.
         rtn = rtn & strDelimiter & Str(pvar.WkDev) & strDelimiter & ","
         rtn = rtn & strDelimiter & Str(pvar.Status) & strDelimiter & ","
         rtn = rtn & strDelimiter & Str(pvar.TimeRequired) & strDelimiter & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.FileName, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.FileUpdate, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.FileName, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.FileUpdate, TextFormatMode) & strSharp & ","
         rtn = rtn & strDelimiter & Str(pvar.FileSize) & strDelimiter & ","
         rtn = rtn & strDelimiter & Str(pvar.SendSize) & strDelimiter & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Lot, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.CallProgram, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.CName, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.ErrMsg, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.RefUpdate, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.RefWebDate, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo01, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo02, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo03, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo04, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo05, TextFormatMode) & strSharp & ","
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo06, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Lot, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.CallProgram, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.CName, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.ErrMsg, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.RefUpdate, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.RefWebDate, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo01, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo02, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo03, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo04, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo05, TextFormatMode) & strSharp & ","
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo06, TextFormatMode) & strSharp & ","
         ' The line holds 26 fields joined by 25 commas; the last field has no trailing comma.
-        rtn = rtn & strSharp & SqlText.bql(pvar.Yo07, TextFormatMode) & strSharp
+        rtn = rtn & strSharp & SqlText.FormatOutputText(pvar.Yo07, TextFormatMode) & strSharp
 
         Return rtn
     End Function
@@ -2146,9 +2146,9 @@ ErrSetData:
         Dim rtnstr As String = ""
         ' A result of 1 selects the Access DDL and 2 the SQL Server DDL. Any other result
         ' returns the message without running any SQL.
-        If SqlText.bot(WriteDbConnection.ConnectionString) = 1 Then
+        If SqlText.GetDbType(WriteDbConnection.ConnectionString) = 1 Then
             rtn = ExecuteNonQuerySql(BuildAccessCreateSql(), rtnstr)
-        ElseIf SqlText.bot(WriteDbConnection.ConnectionString) = 2 Then
+        ElseIf SqlText.GetDbType(WriteDbConnection.ConnectionString) = 2 Then
             rtn = ExecuteNonQuerySql(BuildSqlServerCreateSql(), rtnstr)
         Else
             Return "DB が、SQLServer でも Access でもない。"
@@ -2277,7 +2277,7 @@ ErrSetData:
     Protected Function OpenConnection(ByRef pDBObj As OdbcConnection, ByVal pstrConnect As String, Optional ByRef prstrErr As String = Nothing) As Integer
 
         '接続文字列の変換
-        pstrConnect = SqlText.bpc(pstrConnect)
+        pstrConnect = SqlText.NormalizeConnectionString(pstrConnect)
         ' When prstrErr is Nothing the message goes to a box; any string, even "", receives it
         ' instead.
         If prstrErr Is Nothing = False Then
@@ -2297,9 +2297,9 @@ ErrSetData:
                 pDBObj.Dispose()
             End If
             If prstrErr Is Nothing = False Then
-                prstrErr = "DBのオープンに失敗しました。on ClsODBC_dav012.DBOpen" & vbCrLf & SqlText.bow(pstrConnect) & vbCrLf & ex.Message
+                prstrErr = "DBのオープンに失敗しました。on ClsODBC_dav012.DBOpen" & vbCrLf & SqlText.MaskConnectionString(pstrConnect) & vbCrLf & ex.Message
             Else
-                MsgBox("DBのオープンに失敗しました。on ClsODBC_dav012.DBOpen" & vbCrLf & SqlText.bow(pstrConnect) & vbCrLf & ex.Message)
+                MsgBox("DBのオープンに失敗しました。on ClsODBC_dav012.DBOpen" & vbCrLf & SqlText.MaskConnectionString(pstrConnect) & vbCrLf & ex.Message)
             End If
             Return ErrorGenericCode      'データベースオープン失敗
         End Try

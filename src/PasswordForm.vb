@@ -8,7 +8,7 @@ Partial Public Class PasswordForm
     ''' </summary>
     Public IsConfirmed As Integer = 0
 
-    Private DF1 As New SqlTextHelper()
+    Private DF1 As New BackupSettings()
 
     Sub New()
 
@@ -21,7 +21,7 @@ Partial Public Class PasswordForm
 
     Private Sub PasswordForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        Call DF1.bsf(Me, 1)
+        Call DF1.CenterForm(Me, 1)
 
         Me.Text = "パスワード入力"
         DescriptionLabel1.Text = FirstDescription
@@ -37,6 +37,13 @@ Partial Public Class PasswordForm
         EnteredPassword = PasswordTextBox.Text.Trim()
         IsConfirmed = 1
 
+        Close()
+
+    End Sub
+
+    Private Sub CancelButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+
+        ' IsConfirmed stays 0.
         Close()
 
     End Sub

@@ -97,6 +97,15 @@ Partial Public Class PasswordValidator
     End Sub
 
     ''' <summary>
+    ''' 制限無し 判定
+    ''' </summary>
+    Public Function ValidateBasicPassword(ByVal prm_str As String, ByRef prm_msgNote As String) As Boolean
+        ' 桁数、使用文字種 の制限がないので、常に通る。
+        prm_msgNote = ""
+        Return True
+    End Function
+
+    ''' <summary>
     ''' 1.小文字、数字、アンダーバー 条件設定
     ''' </summary>
     Public Sub GetLowerDigitRuleText(ByRef prm_msg As String, ByRef prm_msgNote As String, ByVal prm_len As Integer, Optional ByVal prm_flg2 As Boolean = False)

@@ -82,7 +82,7 @@ Partial Public Class PathCipher
 
         startsWithSlash = False
         endsWithSlash = False
-        If helper.bjo(path, 1) = "/" Then
+        If helper.TrimToLength(path, 1) = "/" Then
             startsWithSlash = True
         End If
         If helper.bjn(path, 1) = "/" Then
@@ -115,13 +115,13 @@ Partial Public Class PathCipher
         If startsWithSlash Then
             result = helper.bke(result, "/")
         Else
-            result = helper.bkd(result, "/")
+            result = helper.RemovePrefix(result, "/")
         End If
 
         If endsWithSlash Then
-            result = helper.bkf(result, "/")
+            result = helper.EnsureEnding(result, "/")
         Else
-            result = helper.bkc(result, "/")
+            result = helper.RemoveSuffix(result, "/")
         End If
 
         Return result
@@ -187,13 +187,13 @@ Partial Public Class PathCipher
 
         currentMarker = markerValue
         If currentMarker = "!-^-" Then
-            text = helper.bkj(text, "+", "^")
-            text = helper.bkj(text, "/", "_")
-            text = helper.bkj(text, "=", "-")
+            text = helper.ReplaceText(text, "+", "^")
+            text = helper.ReplaceText(text, "/", "_")
+            text = helper.ReplaceText(text, "=", "-")
         Else
-            text = helper.bkj(text, "+", "^")
-            text = helper.bkj(text, "/", "_")
-            text = helper.bkj(text, "=", "-")
+            text = helper.ReplaceText(text, "+", "^")
+            text = helper.ReplaceText(text, "/", "_")
+            text = helper.ReplaceText(text, "=", "-")
         End If
         Return text
     End Function
@@ -202,15 +202,49 @@ Partial Public Class PathCipher
 
         currentMarker = markerValue
         If currentMarker = "!-^-" Then
-            text = helper.bkj(text, "^", "+")
-            text = helper.bkj(text, "_", "/")
-            text = helper.bkj(text, "-", "=")
+            text = helper.ReplaceText(text, "^", "+")
+            text = helper.ReplaceText(text, "_", "/")
+            text = helper.ReplaceText(text, "-", "=")
         Else
-            text = helper.bkj(text, "^", "+")
-            text = helper.bkj(text, "_", "/")
-            text = helper.bkj(text, "-", "=")
+            text = helper.ReplaceText(text, "^", "+")
+            text = helper.ReplaceText(text, "_", "/")
+            text = helper.ReplaceText(text, "-", "=")
         End If
         Return text
+    End Function
+
+
+    ''' <summary>
+    ''' DecodePath's body. Each segment that starts with the marker is decoded; every other
+    ''' segment and every separator ("/" or "\") stays where it is, so "http://host/..." and local
+    ''' paths keep their shape and their segment count.
+    ''' </summary>
+    Private Function cas(ByVal path As String) As String
+        Dim result As New System.Text.StringBuilder
+        Dim segment As New System.Text.StringBuilder
+        Dim i As Integer
+
+        If path Is Nothing Then Return ""
+
+        For i = 0 To path.Length - 1
+            If path.Chars(i) = "/"c Or path.Chars(i) = "\"c Then
+                result.Append(DecodeMarkedSegment(segment.ToString()))
+                result.Append(path.Chars(i))
+                segment.Length = 0
+            Else
+                segment.Append(path.Chars(i))
+            End If
+        Next
+        result.Append(DecodeMarkedSegment(segment.ToString()))
+
+        Return result.ToString()
+    End Function
+
+    Private Function DecodeMarkedSegment(ByVal segment As String) As String
+        If segment.IndexOf(markerValue) <> 0 Then
+            Return segment
+        End If
+        Return DecodeSegment(segment.Substring(markerValue.Length), keyBytes)
     End Function
 
 End Class

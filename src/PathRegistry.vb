@@ -26,7 +26,7 @@ Public Module PathRegistry
         Folder = string_.RemoveSuffix(Folder, "\")
 
         '先頭２つの \ だった場合は UNC とする。
-        If string_.LeftPart(Folder, 2) = "\\" Then
+        If string_.TrimToLength(Folder, 2) = "\\" Then
 
             UNC = True
             Folder = string_.RemovePrefix(Folder, "\\")
@@ -93,7 +93,7 @@ Public Module PathRegistry
         Fullname = string_.RemoveSuffix(Fullname, "\")
 
         '先頭２つの \ だった場合は UNC とする。
-        If string_.LeftPart(Fullname, 2) = "\\" Then
+        If string_.TrimToLength(Fullname, 2) = "\\" Then
 
             UNC = True
             Fullname = string_.RemovePrefix(Fullname, "\\")
@@ -258,7 +258,7 @@ Public Module PathRegistry
         ' Returns 0 when dav010 still has a row under the folder, leaving dav013 alone.
         ' Otherwise it removes the folder and its subfolders from dav013 and returns that
         ' delete's result. The store is closed on every path.
-        Dim Connect As OdbcRecordStore = New OdbcRecordStore(AppGlobals.DavConnection)
+        Dim Connect As OdbcRecordStore = New OdbcRecordStore(AppGlobals.MainConnection)
 
         Dim SQL As String = ""
         Dim Folder As String
@@ -278,18 +278,18 @@ Public Module PathRegistry
         RC = Connect.ExistsBySql(SQL)
 
         If RC > 0 Then
-            Connect.Close(False)
+            Connect.Dispose(False)
             Return 0
         End If
 
         If RC < 0 Then
-            Connect.Close(False)
+            Connect.Dispose(False)
             Return RC
         End If
 
         RC = DeleteFolderRecords(S_Name, P_Code, Folder)
 
-        Connect.Close(False)
+        Connect.Dispose(False)
 
         Return RC
 
@@ -303,13 +303,13 @@ Public Module PathRegistry
         ' Empties dav013 and refills it from every dav010 row. Returns -1 on a reader error, 0
         ' when dav010 is empty, and otherwise the number of rows read, also after an
         ' exception.
-        Dim Connect As OdbcRecordStore = New OdbcRecordStore(AppGlobals.DavConnection)
+        Dim Connect As OdbcRecordStore = New OdbcRecordStore(AppGlobals.MainConnection)
 
         Dim L_RecCnt As Integer
         Dim SQL As String = ""
         Dim RC As Integer = 0
 
-        string_.ShowStatus("dav013 削除中。。。", LB)
+        string_.SetLabelText("dav013 削除中。。。", LB)
 
         SQL = ""
         SQL = SQL & "delete from dav013 "
@@ -332,7 +332,7 @@ Public Module PathRegistry
         RC = Connect.OpenReader(SQL)
 
         If RC < 0 Then
-            string_.ShowStatus("", LB)
+            string_.SetLabelText("", LB)
 
             MsgBox("ClsODBC_dav010.データリーダ 作成エラー")
             Return -1
@@ -340,9 +340,9 @@ Public Module PathRegistry
 
         If RC = 0 Then
             RC = Connect.CloseReader()
-            Connect.Close(False)
+            Connect.Dispose(False)
 
-            string_.ShowStatus("", LB)
+            string_.SetLabelText("", LB)
             Return 0
 
         End If
@@ -364,7 +364,7 @@ Public Module PathRegistry
 
                 L_RecCnt = L_RecCnt + 1
                 '
-                string_.ShowStatus(L_RecCnt & "：" & Connect.CurrentRecord.SiteName & " " & Connect.CurrentRecord.FullFileName, LB)
+                string_.SetLabelText(L_RecCnt & "：" & Connect.CurrentRecord.SiteName & " " & Connect.CurrentRecord.FullFileName, LB)
 
                 L_Filename = System.IO.Path.GetDirectoryName(Connect.CurrentRecord.FullFileName)
 
@@ -374,21 +374,21 @@ Public Module PathRegistry
 
                 If RC < 0 Then
                     RC = Connect.CloseReader()
-                    Connect.Close(False)
+                    Connect.Dispose(False)
                     Return -1
                 End If
 
             End While
             '
             RC = Connect.CloseReader()
-            Connect.Close(False)
+            Connect.Dispose(False)
             '
             '     Index 作成
             '
-            string_.ShowStatus("インデックス作成中。。", LB)
+            string_.SetLabelText("インデックス作成中。。", LB)
             RC = RefreshIndexFile(True)
             '
-            string_.ShowStatus("", LB)
+            string_.SetLabelText("", LB)
 
             Return L_RecCnt
 
@@ -402,9 +402,9 @@ Public Module PathRegistry
 
         End Try
 
-        Connect.Close(False)
+        Connect.Dispose(False)
 
-        string_.ShowStatus("", LB)
+        string_.SetLabelText("", LB)
 
         Return L_RecCnt
 

@@ -2,7 +2,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Server-side helpers. Each call builds a new client for server index Si in
-''' AppGlobals.DavClient, replacing the one any earlier call left there.
+''' AppGlobals.WebClient, replacing the one any earlier call left there.
 ''' </summary>
 Module RemoteFileOps
   '############################################################################################################################################################
@@ -45,30 +45,30 @@ Module RemoteFileOps
   '----------------------------------------------------
   Public Function UploadSingleFile(ByVal kind As Integer, ByVal Si As Integer, ByVal remotePath As String, ByVal localPath As String, Optional ByVal transferOption As Integer = 0, Optional ByRef err_msg As Object = Nothing, Optional ByRef lab As Windows.Forms.Label = Nothing) As Integer
 
-    AppGlobals.DavClient = New WebDavClient(StartupModule.Ini.ClientInfo.Servers(Si), "", "", "", False)
-    WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
-    AppGlobals.DavClient.LogFilePath = AppGlobals.DavLogPath
+    AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(Si), "", "", "", False)
+    WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+    AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
     Dim num As Integer
     Dim fileName As String
     Dim dirName As String = Path.GetDirectoryName(remotePath)
     fileName = Path.GetFileName(remotePath)
-    ' Joining with "/" on both sides doubles separators when RootFolder is empty or has its own
+    ' Joining with "/" on both sides doubles separators when BackupSuffix is empty or has its own
     ' slashes. The result goes through CollapseSeparators with "/".
-    Dim folder As String = pathTool.CollapseSeparators("/" + StartupModule.Ini.ClientInfo.Servers(Si).RootFolder.Trim + "/" + AppGlobals.DavClient.NormalizePath(dirName), "/")
+    Dim folder As String = pathTool.CollapseSeparators("/" + StartupModule.Ini.Settings.Servers(Si).BackupSuffix.Trim + "/" + AppGlobals.WebClient.NormalizePath(dirName), "/")
 
     num = 0
     ' Any result of 0 or above counts as success.
-    num = StorageSync.DownloadFile(Si, folder, localPath, fileName, AppGlobals.WorkDirectory, transferOption, err_msg, lab)
+    num = StorageSync.DownloadFile(Si, folder, localPath, fileName, AppGlobals.WorkFolder, transferOption, err_msg, lab)
     If num >= 0 Then
       ' Both outcomes use logKind 0, so they go to the error log file, with the server name in
       ' the file column.
-      FileTransferModule.WriteLogEntry(1, StartupModule.Ini.ClientInfo.Servers(Si).ServerName, fileName, 0)
+      FileTransferModule.WriteLogEntry(1, StartupModule.Ini.Settings.Servers(Si).BasePath, fileName, 0)
       Return num
     End If
 
     ' err_msg follows the file name after four spaces. A Nothing err_msg adds nothing.
-    FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.ClientInfo.Servers(Si).ServerName, CStr(fileName + "    " & err_msg), 0)
+    FileTransferModule.WriteLogEntry(-1, StartupModule.Ini.Settings.Servers(Si).BasePath, CStr(fileName + "    " & err_msg), 0)
     Return num
 
   End Function
@@ -79,9 +79,9 @@ Module RemoteFileOps
   '----------------------------------------------------
   Public Function ListRemoteFiles(ByVal Si As Integer, ByVal remotePath As String, Optional ByRef lab As Windows.Forms.Label = Nothing) As RemoteFileInfo()
 
-    AppGlobals.DavClient = New WebDavClient(StartupModule.Ini.ClientInfo.Servers(Si), "", "", "", False)
-    WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
-    AppGlobals.DavClient.LogFilePath = AppGlobals.DavLogPath
+    AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(Si), "", "", "", False)
+    WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+    AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
     Dim fileList() As RemoteFileInfo
     Dim count As Integer
@@ -90,11 +90,11 @@ Module RemoteFileOps
     Dim entries() As WebDavClient.RemoteEntry
     Dim dirName As String = Path.GetDirectoryName(remotePath)
     fileName = Path.GetFileName(remotePath)
-    Dim folder As String = pathTool.CollapseSeparators("/" + StartupModule.Ini.ClientInfo.Servers(Si).RootFolder.Trim + "/" + AppGlobals.DavClient.NormalizePath(dirName), "/")
+    Dim folder As String = pathTool.CollapseSeparators("/" + StartupModule.Ini.Settings.Servers(Si).BackupSuffix.Trim + "/" + AppGlobals.WebClient.NormalizePath(dirName), "/")
 
     num = 0
     entries = New WebDavClient.RemoteEntry() {}
-    num = AppGlobals.DavClient.FetchEntries(folder, entries, lab, False)
+    num = AppGlobals.WebClient.FetchEntries(folder, entries, lab, False)
 
     Dim ext As String
     Dim i As Integer
@@ -107,7 +107,7 @@ Module RemoteFileOps
     ' Failure returns Nothing after a dialog, while a folder with no versions returns an empty
     ' array. Callers must tell the two apart.
     If num < 0 Then
-      MessageBox.Show("ファイルリストの取得に失敗しました。" + vbCrLf + remotePath + vbCrLf + CStr(CInt(AppGlobals.DavClient.StatusCode)) + vbCrLf + AppGlobals.DavClient.LastErrorMessage + vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      MessageBox.Show("ファイルリストの取得に失敗しました。" + vbCrLf + remotePath + vbCrLf + CStr(CInt(AppGlobals.WebClient.StatusCode)) + vbCrLf + AppGlobals.WebClient.LastErrorMessage + vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
       Return Nothing
     End If
 
@@ -115,7 +115,7 @@ Module RemoteFileOps
     fileList = New RemoteFileInfo() {}
     ext = ""
     ' Example: "report.doc" in mode 2 only matches server names beginning "report.doc.zip".
-    ext = FileTransferModule.GetExtensionByMode(StartupModule.Ini.ClientInfo.ArchiveMode)
+    ext = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
 
     For i = 0 To entries.Length - 1
       ' Only entries whose Kind is 1 are considered.
@@ -163,7 +163,7 @@ Module RemoteFileOps
 
     ' With no server name configured, the method returns 0 without touching the database or the
     ' server.
-    If StartupModule.Ini.ClientInfo.Servers(Si).ServerName.Trim = "" Then
+    If StartupModule.Ini.Settings.Servers(Si).BasePath.Trim = "" Then
       Return 0
     End If
 
@@ -180,7 +180,7 @@ Module RemoteFileOps
 
     num = 0
     Dim time As Integer
-    Dim file_para As String = pathTool.ShortName(StartupModule.Ini.ClientInfo.Servers(Si).ServerName)
+    Dim file_para As String = pathTool.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Si).BasePath)
 
     ' The file name is lowercased and trimmed. Rows are found only if they were stored in the
     ' same form.
@@ -190,7 +190,7 @@ Module RemoteFileOps
     ' the caller's previous text appended. Otherwise a dialog is shown.
     If num = 0 Then
       err_m = "削除処理エラー(dav010) 該当するファイルは、DBにありませんでした。" + vbCrLf
-      err_m += "Server=" + StartupModule.Ini.ClientInfo.Servers(Si).ServerName + vbCrLf
+      err_m += "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
       err_m += F_name + vbCrLf
       err_m = CStr(err_m & err_msg)
 
@@ -205,7 +205,7 @@ Module RemoteFileOps
 
     If num < 0 Then
       err_m = "削除処理エラー dav010読込エラー" + vbCrLf
-      err_m += "Server=" + StartupModule.Ini.ClientInfo.Servers(Si).ServerName + vbCrLf
+      err_m += "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
       err_m += F_name + vbCrLf
       err_m = CStr(err_m & err_msg)
       StartupModule.Log.Write(2, "Delete_OneFile Error" + vbCrLf + err_m, "")
@@ -220,23 +220,23 @@ Module RemoteFileOps
     '***********************************
     '   サーバ上の対象ファイルの削除
     '***********************************
-    AppGlobals.DavClient = New WebDavClient(StartupModule.Ini.ClientInfo.Servers(Si), "", "", "", False)
-    WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
+    AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(Si), "", "", "", False)
+    WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
 
-    AppGlobals.DavClient.LogFilePath = AppGlobals.DavLogPath
+    AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
     ' Masking keeps the tick value non-negative. The elapsed milliseconds turn negative if the
     ' masked counter wraps during the call, which happens about every 24.9 days.
     Dim start_t As Integer = Environment.TickCount And Integer.MaxValue
 
-    num = AppGlobals.DavClient.DeleteSplitParts(rec.WebFileName, lab, True)
+    num = AppGlobals.WebClient.DeleteSplitParts(rec.WebFileName, lab, True)
     time = (Environment.TickCount And Integer.MaxValue) - start_t
     file_size = 0
     ' A result of 0 (no file on the server) is also treated as failure. The database row is then
     ' kept and -1 returned.
     If num < 1 Then
       '0:fileがない、１:削除した、-1:Error
-      err_m = "削除処理エラー" + "  " + "Server=" + StartupModule.Ini.ClientInfo.Servers(Si).ServerName + vbCrLf
+      err_m = "削除処理エラー" + "  " + "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
       err_m += F_name + vbCrLf
 
       StartupModule.Log.Write(2, "Delete_OneFile Error" + vbCrLf + err_m, "")
@@ -274,7 +274,7 @@ Module RemoteFileOps
       End If
 
     End If
-    store.Release(False)
+    store.Dispose(False)
 
     '------------------------------------------------------------------------------
     '   複数サーバ削除時

@@ -52,7 +52,7 @@ Public Class ReservationDeleteForm
     Private Sub Load_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         '初期サイズを保持
-        Call StartupModule.Sync.InitFormSet(Me, AssemblyName, CON_FORMID, 380, 500, 0, 0)
+        Call StartupModule.Sync.LoadFormSettings(Me, AssemblyName, CON_FORMID, 380, 500, 0, 0)
 
         Call Form_Load_Disp()
 
@@ -96,7 +96,7 @@ Public Class ReservationDeleteForm
 
         For X = 0 To ResultGrid.Rows.Count - 1
             ' The empty セット日時 column is filled here from the hidden QinTime value in column 5.
-            ResultGrid.Item(DGVcセット日時, X).Value = Formatter.ConvertDateText(CStr(ResultGrid.Item(DGVc伝票インデックス, X).Value))
+            ResultGrid.Item(DGVcセット日時, X).Value = Formatter.ToDateText(CStr(ResultGrid.Item(DGVc伝票インデックス, X).Value))
         Next
 
         ResultGrid.Columns(DGVc伝票番号).Visible = False
@@ -117,7 +117,7 @@ Public Class ReservationDeleteForm
     ''' <param name="e">イベントデータ</param>
     Private Sub Form_Closing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         '初期サイズをレジストリー
-        Call StartupModule.Sync.InitFormGet(Me, AssemblyName, CON_FORMID)
+        Call StartupModule.Sync.SaveFormSettings(Me, AssemblyName, CON_FORMID)
     End Sub
 
 #End Region
@@ -161,7 +161,7 @@ Public Class ReservationDeleteForm
 
         ' The backup mode is reset even when nothing was deleted. The count was already shown, so
         ' iCounter can be reused.
-        iCounter = StartupModule.Ini.WriteValue(AppGlobals.MyIniFile, "BackMode", "0")
+        iCounter = StartupModule.Ini.WriteValue(AppGlobals.IniFilePath, "BackMode", "0")
 
         ' This is set on every confirmed delete, including a count of zero.
         DeleteState = 1                                  '再表示が必要
@@ -216,7 +216,7 @@ Public Class ReservationDeleteForm
                 DeleteSql = DeleteSql & "  and  QinTime   ='" & Replace(Zen004, "'", "''") & "' "
 
                 Try
-                    sgn = QDelete.executeDB(Connection, DeleteSql, Nothing)
+                    sgn = QDelete.ExecuteSql(Connection, DeleteSql, Nothing)
                 Catch ex As Exception
                     MessageBox.Show("予約テーブル削除 エラー" & vbCrLf _
                                          & vbCrLf _

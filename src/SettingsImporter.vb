@@ -88,7 +88,7 @@ Public Class SettingsImporter
             Return 0
         End If
 
-        sDec = ConfigSerializer.cgq(StartupModule.CryptKey, stParam(1), False, False)
+        sDec = ConfigSerializer.DecryptString128Bit(StartupModule.CryptKey, stParam(1), False, False)
         stColValues = Split(sDec, "`^|~")
 
         If stColValues.Length <> 4 Then
@@ -96,8 +96,8 @@ Public Class SettingsImporter
             Return 0
         End If
 
-        buf = ConfigSerializer.cgq(StartupModule.CryptKey, stColValues(3), False, False).Trim
-        iTo = CInt(_helper.bip(buf, 100000))
+        buf = ConfigSerializer.DecryptString128Bit(StartupModule.CryptKey, stColValues(3), False, False).Trim
+        iTo = CInt(_helper.HashToNumber(buf, 100000))
 
         'パスワードの入力
         idkey = ""
@@ -114,9 +114,9 @@ Public Class SettingsImporter
 
                 If ioCnt >= 3 Then
                     If cpLabel IsNot Nothing Then
-                        cpLabel.ForeColor = _helper.bgd
+                        cpLabel.ForeColor = _helper.WarningColor
                     End If
-                    Call _helper.bsk(cpLabel, "設定ファイル取込  終了処理中。。。暫くお待ち下さい。")
+                    Call _helper.SetLabelText(cpLabel, "設定ファイル取込  終了処理中。。。暫くお待ち下さい。")
 
                     System.Threading.Thread.Sleep(60000)
 
@@ -138,10 +138,10 @@ Public Class SettingsImporter
         iCount = 0
         For iLine = 0 To stLine.Length - 1
             stLine(iLine) = stLine(iLine).Trim
-            If stLine(iLine) <> "" AndAlso _helper.bjo(stLine(iLine), 2) <> "//" Then
+            If stLine(iLine) <> "" AndAlso _helper.TrimToLength(stLine(iLine), 2) <> "//" Then
                 stCols = Split(stLine(iLine), ",")
                 If stCols.Length = 2 Then
-                    sLine = ConfigSerializer.cgq(StartupModule.CryptKey, stCols(1), False, False)
+                    sLine = ConfigSerializer.DecryptString128Bit(StartupModule.CryptKey, stCols(1), False, False)
                     iRet = ReadSettingValue(sLine)
                     If iRet > 0 Then
                         iCount += 1
@@ -167,7 +167,7 @@ Public Class SettingsImporter
             Dim sHead As String = _helper.bkz(cpSection, MaxLength, " "c)
             Dim sLine As String
             sLine = cpGroup & FieldDelimiter & cpKey & FieldDelimiter & cpCols & FieldDelimiter & cpValue
-            _logBuffer &= sHead & "," & ConfigSerializer.cgp(StartupModule.CryptKey, sLine) & vbCrLf
+            _logBuffer &= sHead & "," & ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, sLine) & vbCrLf
         End If
 
     End Sub

@@ -15,11 +15,11 @@ Module SettingsReport
         Dim wPw As String
         Dim ret As Integer = 0
 
-        fn = AppGlobals.cwy & "\" & "Fonline.dat"
+        fn = AppGlobals.WorkFolder & "\" & "Fonline.dat"
         wPw = cwgetInfoFilePW()
         ' The sheet text is the second argument. The target is always Fonline.dat under
-        ' AppGlobals.cwy, and eyd's return value is passed back unchanged.
-        ret = FileUtil.eyd(fn, wPw, AppGlobals.cvu)
+        ' AppGlobals.WorkFolder, and eyd's return value is passed back unchanged.
+        ret = FileUtil.eyd(fn, wPw, AppGlobals.KeySeed)
 
         SaveSettingsReport = ret
 
@@ -28,7 +28,7 @@ Module SettingsReport
     ''' <summary>
     ''' This builds the whole recovery sheet text, which SaveSettingsReport hands to FileUtil.eyd.
     ''' Fields are printed straight from ClientInfo and FolderSlots, except Password 1, which goes
-    ''' through cwAgent.bkc with AppGlobals.cyd first.
+    ''' through cwAgent.RemoveSuffix with AppGlobals.cyd first.
     ''' </summary>
     Private Function cwgetInfoFilePW() As String
 
@@ -38,7 +38,7 @@ Module SettingsReport
 
         ' A value outside 0 to 2 leaves wstr1 empty, so the sheet shows only the raw number with
         ' no label.
-        Select Case StartupModule.Ini.ClientInfo.ckl
+        Select Case StartupModule.Ini.Settings.ProxyFlag
             Case 0
                 wstr1 = " (使用しない)"
             Case 1
@@ -50,7 +50,7 @@ Module SettingsReport
         End Select
 
         ' A value outside 0 to 3 leaves wstr2 empty, so only the raw number is printed.
-        Select Case StartupModule.Ini.ClientInfo.ckd
+        Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
             Case 0
                 wstr2 = " (しない)"
             Case 1
@@ -77,35 +77,35 @@ Module SettingsReport
         wstr = wstr & "************************************************************" & vbNewLine
         wstr = wstr & "" & vbNewLine
 
-        wstr = wstr & "Password 1   = " & cwAgent.bkc(StartupModule.Ini.ClientInfo.cjz, AppGlobals.cyd) & vbNewLine
-        ' When cka equals AppGlobals.cye, nothing is printed after the equals sign.
-        If StartupModule.Ini.ClientInfo.cka = AppGlobals.cye Then
+        wstr = wstr & "Password 1   = " & cwAgent.RemoveSuffix(StartupModule.Ini.Settings.UserPassword, AppGlobals.cyd) & vbNewLine
+        ' When cka equals AppGlobals.CONCopy操作パスワード初期値, nothing is printed after the equals sign.
+        If StartupModule.Ini.Settings.CopPassword = AppGlobals.CONCopy操作パスワード初期値 Then
             wstr = wstr & "Password 2   = " & vbNewLine
         Else
-            wstr = wstr & "Password 2   = " & StartupModule.Ini.ClientInfo.cka & vbNewLine
+            wstr = wstr & "Password 2   = " & StartupModule.Ini.Settings.CopPassword & vbNewLine
         End If
 
         ' プロキシ設定
-        wstr = wstr & "proxy_URL    = " & StartupModule.Ini.ClientInfo.ckm & vbNewLine
-        wstr = wstr & "proxy_ID     = " & StartupModule.Ini.ClientInfo.ckn & vbNewLine
-        wstr = wstr & "proxy_PW     = " & StartupModule.Ini.ClientInfo.cko & vbNewLine
-        wstr = wstr & "プロキシ設定 = " & StartupModule.Ini.ClientInfo.ckl & wstr1 & vbNewLine
+        wstr = wstr & "proxy_URL    = " & StartupModule.Ini.Settings.ProxyUrl & vbNewLine
+        wstr = wstr & "proxy_ID     = " & StartupModule.Ini.Settings.ProxyId & vbNewLine
+        wstr = wstr & "proxy_PW     = " & StartupModule.Ini.Settings.ProxyPassword & vbNewLine
+        wstr = wstr & "プロキシ設定 = " & StartupModule.Ini.Settings.ProxyFlag & wstr1 & vbNewLine
 
         ' 暗号コード
-        wstr = wstr & "圧縮暗号化   = " & StartupModule.Ini.ClientInfo.ckd & wstr2 & vbNewLine
+        wstr = wstr & "圧縮暗号化   = " & StartupModule.Ini.Settings.CompareBarcodeFlag & wstr2 & vbNewLine
         wstr = wstr & "" & vbNewLine
 
         ' 接続設定
-        For ii As Integer = 0 To AppGlobals.cvk - 1
-            wstr = wstr & "-- 接続設定" & (ii + 1).ToString & "：" & StartupModule.Ini.ClientInfo.cjo(ii).cud & "   -------" & vbNewLine
-            wstr = wstr & "WebDAV URL   = " & StartupModule.Ini.ClientInfo.cjo(ii).cue & vbNewLine
-            wstr = wstr & "BaseFolder   = " & StartupModule.Ini.ClientInfo.cjo(ii).cui & vbNewLine
-            wstr = wstr & "Login_ID     = " & StartupModule.Ini.ClientInfo.cjo(ii).cug & vbNewLine
-            wstr = wstr & "Login_PW     = " & StartupModule.Ini.ClientInfo.cjo(ii).cuh & vbNewLine
+        For ii As Integer = 0 To AppGlobals.ServerCount - 1
+            wstr = wstr & "-- 接続設定" & (ii + 1).ToString & "：" & StartupModule.Ini.Settings.Servers(ii).DisplayName & "   -------" & vbNewLine
+            wstr = wstr & "WebDAV URL   = " & StartupModule.Ini.Settings.Servers(ii).BasePath & vbNewLine
+            wstr = wstr & "BaseFolder   = " & StartupModule.Ini.Settings.Servers(ii).RootFolder & vbNewLine
+            wstr = wstr & "Login_ID     = " & StartupModule.Ini.Settings.Servers(ii).UserName & vbNewLine
+            wstr = wstr & "Login_PW     = " & StartupModule.Ini.Settings.Servers(ii).Password & vbNewLine
 
-            wstr = wstr & "FileCutSize  = " & StartupModule.Ini.ClientInfo.cjo(ii).cus.ToString() & vbNewLine
-            wstr = wstr & "FileBcodeFg  = " & StartupModule.Ini.ClientInfo.cjo(ii).cuz.ToString() & vbNewLine
-            wstr = wstr & "FilePassWord = " & StartupModule.Ini.ClientInfo.cjo(ii).cva & vbNewLine
+            wstr = wstr & "FileCutSize  = " & StartupModule.Ini.Settings.Servers(ii).SplitSizeMb.ToString() & vbNewLine
+            wstr = wstr & "FileBcodeFg  = " & StartupModule.Ini.Settings.Servers(ii).PathCodecEnabled.ToString() & vbNewLine
+            wstr = wstr & "FilePassWord = " & StartupModule.Ini.Settings.Servers(ii).CodecKey & vbNewLine
             wstr = wstr & "Login HP     =  メモ" & vbNewLine
         Next ii
         wstr = wstr & "" & vbNewLine
@@ -113,38 +113,38 @@ Module SettingsReport
         ' Access バックアップ設定
         If StartupModule.IsLicensed Then
             wstr = wstr & "-- Access バックアップ設定 -------" & vbNewLine
-            wstr = wstr & "AccessMdb_1  = " & StartupModule.Ini.ClientInfo.ckx & vbNewLine
-            wstr = wstr & "AccessMdb_2  = " & StartupModule.Ini.ClientInfo.cky & vbNewLine
-            wstr = wstr & "AccessMdb_3  = " & StartupModule.Ini.ClientInfo.ckz & vbNewLine
-            wstr = wstr & "AccessPw_1   = " & StartupModule.Ini.ClientInfo.cla & vbNewLine
-            wstr = wstr & "AccessPw_2   = " & StartupModule.Ini.ClientInfo.clb & vbNewLine
-            wstr = wstr & "AccessPw_3   = " & StartupModule.Ini.ClientInfo.clc & vbNewLine
+            wstr = wstr & "AccessMdb_1  = " & StartupModule.Ini.Settings.AccessDb1 & vbNewLine
+            wstr = wstr & "AccessMdb_2  = " & StartupModule.Ini.Settings.AccessDb2 & vbNewLine
+            wstr = wstr & "AccessMdb_3  = " & StartupModule.Ini.Settings.AccessDb3 & vbNewLine
+            wstr = wstr & "AccessPw_1   = " & StartupModule.Ini.Settings.AccessPassword1 & vbNewLine
+            wstr = wstr & "AccessPw_2   = " & StartupModule.Ini.Settings.AccessPassword2 & vbNewLine
+            wstr = wstr & "AccessPw_3   = " & StartupModule.Ini.Settings.AccessPassword3 & vbNewLine
             ' データーベースバックアップ設定
             wstr = wstr & "-- データベース バックアップ設定 -------" & vbNewLine
-            wstr = wstr & "DB BatFile_1 = " & StartupModule.Ini.ClientInfo.cld & vbNewLine
-            wstr = wstr & "DB BatFile_2 = " & StartupModule.Ini.ClientInfo.cle & vbNewLine
-            wstr = wstr & "DB BatFile_3 = " & StartupModule.Ini.ClientInfo.clf & vbNewLine
-            wstr = wstr & "DB bkupFile_1= " & StartupModule.Ini.ClientInfo.clg & vbNewLine
-            wstr = wstr & "DB bkupFile_2= " & StartupModule.Ini.ClientInfo.clh & vbNewLine
-            wstr = wstr & "DB bkupFile_3= " & StartupModule.Ini.ClientInfo.cli & vbNewLine
-            wstr = wstr & "DB ID_1      = " & StartupModule.Ini.ClientInfo.clj & vbNewLine
-            wstr = wstr & "DB ID_2      = " & StartupModule.Ini.ClientInfo.clk & vbNewLine
-            wstr = wstr & "DB ID_3      = " & StartupModule.Ini.ClientInfo.cll & vbNewLine
-            wstr = wstr & "DB PW_1      = " & StartupModule.Ini.ClientInfo.clm & vbNewLine
-            wstr = wstr & "DB PW_2      = " & StartupModule.Ini.ClientInfo.cln & vbNewLine
-            wstr = wstr & "DB PW_3      = " & StartupModule.Ini.ClientInfo.clo & vbNewLine
+            wstr = wstr & "DB BatFile_1 = " & StartupModule.Ini.Settings.SqlBatchFile1 & vbNewLine
+            wstr = wstr & "DB BatFile_2 = " & StartupModule.Ini.Settings.SqlBatchFile2 & vbNewLine
+            wstr = wstr & "DB BatFile_3 = " & StartupModule.Ini.Settings.SqlBatchFile3 & vbNewLine
+            wstr = wstr & "DB bkupFile_1= " & StartupModule.Ini.Settings.SqlBackupFile1 & vbNewLine
+            wstr = wstr & "DB bkupFile_2= " & StartupModule.Ini.Settings.SqlBackupFile2 & vbNewLine
+            wstr = wstr & "DB bkupFile_3= " & StartupModule.Ini.Settings.SqlBackupFile3 & vbNewLine
+            wstr = wstr & "DB ID_1      = " & StartupModule.Ini.Settings.SqlId1 & vbNewLine
+            wstr = wstr & "DB ID_2      = " & StartupModule.Ini.Settings.SqlId2 & vbNewLine
+            wstr = wstr & "DB ID_3      = " & StartupModule.Ini.Settings.SqlId3 & vbNewLine
+            wstr = wstr & "DB PW_1      = " & StartupModule.Ini.Settings.SqlPassword1 & vbNewLine
+            wstr = wstr & "DB PW_2      = " & StartupModule.Ini.Settings.SqlPassword2 & vbNewLine
+            wstr = wstr & "DB PW_3      = " & StartupModule.Ini.Settings.SqlPassword3 & vbNewLine
             wstr = wstr & "" & vbNewLine
         End If
 
         '** フォルダバックアップ設定１〜３
         For ii As Integer = 0 To 2
             wstr = wstr & "-- フォルダ バックアップ設定 " & (ii + 1).ToString & " -------" & vbNewLine
-            wstr = wstr & " FBp_Folder   =" & FolderSettings.FolderSlots(ii).eku & vbNewLine
-            wstr = wstr & " FBp_ExcMask  =" & FolderSettings.FolderSlots(ii).ekv & vbNewLine
-            wstr = wstr & " FBp_MatchMask=" & FolderSettings.FolderSlots(ii).ekw & vbNewLine
-            wstr = wstr & " FBp_BatFile  =" & FolderSettings.FolderSlots(ii).ekr & vbNewLine
-            wstr = wstr & " FBp_number   =" & FolderSettings.FolderSlots(ii).ekx & vbNewLine
-            wstr = wstr & " FBp_Size     =" & FolderSettings.FolderSlots(ii).eky & vbNewLine
+            wstr = wstr & " FBp_Folder   =" & FolderSettings.FolderSlots(ii).FolderPath & vbNewLine
+            wstr = wstr & " FBp_ExcMask  =" & FolderSettings.FolderSlots(ii).ExcludeMask & vbNewLine
+            wstr = wstr & " FBp_MatchMask=" & FolderSettings.FolderSlots(ii).IncludeMask & vbNewLine
+            wstr = wstr & " FBp_BatFile  =" & FolderSettings.FolderSlots(ii).BatchFile & vbNewLine
+            wstr = wstr & " FBp_number   =" & FolderSettings.FolderSlots(ii).Number & vbNewLine
+            wstr = wstr & " FBp_Size     =" & FolderSettings.FolderSlots(ii).Size & vbNewLine
         Next
 
         wstr = wstr & "" & vbNewLine

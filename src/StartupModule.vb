@@ -147,7 +147,7 @@ Module StartupModule
             dropCount = 0
 
             For argIndex = 1 To args.Length - 1
-                If Common.LeftText(args(argIndex), 1) <> "/" Then
+                If Common.TrimToLength(args(argIndex), 1) <> "/" Then
                     ReDim Preserve dropFiles(dropCount)
 
                     dropFiles(dropCount) = Common.RemoveChars(args(argIndex), """")
@@ -294,7 +294,7 @@ ModeSelect:
 
         Ini.Settings.ReservedNumber2 = spanMode
 
-        If AppGlobals.FolderSetCount > 0 Then
+        If FolderSettings.FolderSlotCount > 0 Then
             result = FolderSettings.LoadAllFolders(AppGlobals.IniFilePath)
             Call CleanupHelper.CleanupOldFiles()
         End If
@@ -343,13 +343,13 @@ ModeSelect:
         AppGlobals.LogFolder = FileOps.NormalizePath(AppGlobals.WorkFolder + "BkOnLog\")
         AppGlobals.BatchFolder = FileOps.NormalizePath(AppGlobals.WorkFolder + "BkOnBat\")
 
-        dateSuffix = "_" + Common.TodayText()
+        dateSuffix = "_" + Common.bmfGetTimeStamp()
 
         AppGlobals.SysLogFile = AppGlobals.LogFolder + "SysLog" + dateSuffix + ".txt"
-        AppGlobals.DebugLogFile = AppGlobals.LogFolder + "__DebugLog" + dateSuffix + ".txt"
+        AppGlobals.WebLogFilePath = AppGlobals.LogFolder + "__DebugLog" + dateSuffix + ".txt"
         AppGlobals.UploadLogFile = AppGlobals.LogFolder + "_UpLoadLog_" + dateSuffix + ".txt"
         AppGlobals.DownloadLogFile = AppGlobals.LogFolder + "_DownLoadLog_" + dateSuffix + ".txt"
-        AppGlobals.UploadErrorCount = 0
+        AppGlobals.ErrorCount = 0
 
         If Ini.Settings.Servers(0).BasePath.Trim = "" Then
             ' // エラー時の戻り場所をスタートモードにする
@@ -462,13 +462,13 @@ ModeSelect:
                 FolderSettings.FolderSlots(slotIndex).BatchFile = ""
             Next slotIndex
 
-            Ini.Settings.Servers(0).BackupGenerations = 1
+            Ini.Settings.Servers(0).RetryCount = 1
             Ini.Settings.Servers(0).SplitSizeMb = 100000
             Ini.Settings.Servers(0).PathCodecEnabled = False
 
             For serverIndex = 1 To AppGlobals.ServerCount - 1
                 Ini.Settings.Servers(serverIndex).BasePath = ""
-                Ini.Settings.Servers(serverIndex).BackupGenerations = 1
+                Ini.Settings.Servers(serverIndex).RetryCount = 1
                 Ini.Settings.Servers(serverIndex).SplitSizeMb = 100000
                 Ini.Settings.Servers(serverIndex).PathCodecEnabled = False
             Next serverIndex
@@ -525,8 +525,8 @@ ModeSelect:
             Log.WriteLine("Folder_tmp    =" + AppGlobals.TempFolder)
             Log.WriteLine("Folder_bat    =" + AppGlobals.BatchFolder)
             Log.WriteLine("SysLogFile    =" + AppGlobals.SysLogFile)
-            Log.WriteLine("DavLogFile    =" + AppGlobals.DebugLogFile)
-            Log.WriteLine("SysPassWord   =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SysPassword)))
+            Log.WriteLine("DavLogFile    =" + AppGlobals.WebLogFilePath)
+            Log.WriteLine("SysPassWord   =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SysPassword)))
             Log.WriteLine("SyncFg        =" + Ini.Settings.SyncEnabled.ToString)
             Log.WriteLine("FontType      =" + Ini.Settings.FontType)
             Log.WriteLine("FontSize      =" + Ini.Settings.FontSize.ToString)
@@ -536,8 +536,8 @@ ModeSelect:
             Log.WriteLine("DownLdOverWtFG=" + Ini.Settings.DownloadOverwrite.ToString)
             Log.WriteLine("DownLdShiftCnt=" + Ini.Settings.DownloadShiftCount.ToString)
             Log.WriteLine("FileShare     =" + Ini.Settings.FileShareEnabled.ToString)
-            Log.WriteLine("UserPassWd    =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.UserPassword)))
-            Log.WriteLine("CopPassWd     =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.CopPassword)))
+            Log.WriteLine("UserPassWd    =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.UserPassword)))
+            Log.WriteLine("CopPassWd     =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.CopPassword)))
             Log.WriteLine("WeightTime    =" & Ini.Settings.WeightTime & " 秒")
             Log.WriteLine("ProsessDisp   =" + Ini.Settings.ProcessDisplay)
             Log.WriteLine("CmpBcodeFG    =" + Ini.Settings.CompareBarcodeFlag.ToString)
@@ -555,24 +555,24 @@ ModeSelect:
                 Log.WriteLine("s_name          =" + Ini.Settings.Servers(serverIndex).DisplayName)
                 Log.WriteLine("URL             =" + Ini.Settings.Servers(serverIndex).BasePath)
                 Log.WriteLine("BaseFolder      =" + Ini.Settings.Servers(serverIndex).RootFolder)
-                Log.WriteLine("Basic_ID        =" + ConfigSerializer.Decrypt(CryptKey, Ini.Settings.Servers(serverIndex).UserName))
-                Log.WriteLine("Basic_PW        =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.Servers(serverIndex).Password)))
+                Log.WriteLine("Basic_ID        =" + ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.Servers(serverIndex).UserName))
+                Log.WriteLine("Basic_PW        =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.Servers(serverIndex).Password)))
                 Log.WriteLine("UpLoadMaxSixe   =" + Ini.Settings.Servers(serverIndex).MaxUploadMb.ToString)
                 Log.WriteLine("ErrorTryMax     =" + Ini.Settings.Servers(serverIndex).PauseSeconds.ToString)
                 Log.WriteLine("ErrorSleep      =" + Ini.Settings.Servers(serverIndex).RetryWaitMs.ToString)
                 Log.WriteLine("TimeOut         =" + Ini.Settings.Servers(serverIndex).TimeoutMs.ToString)
                 Log.WriteLine("FileNameEncodeFG=" + Ini.Settings.Servers(serverIndex).ConnectionMode.ToString)
-                Log.WriteLine("FileBkUpNumber  =" + Ini.Settings.Servers(serverIndex).BackupGenerations.ToString)
+                Log.WriteLine("FileBkUpNumber  =" + Ini.Settings.Servers(serverIndex).RetryCount.ToString)
                 Log.WriteLine("FileCutSize     =" + Ini.Settings.Servers(serverIndex).SplitSizeMb.ToString)
                 Log.WriteLine("DAV_BaseFolder  =" + Ini.Settings.Servers(serverIndex).BackupSuffix)
                 Log.WriteLine("FileBcodeFg   =" + Ini.Settings.Servers(serverIndex).PathCodecEnabled.ToString)
-                Log.WriteLine("FilePassWord  =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.Servers(serverIndex).CodecKey)))
+                Log.WriteLine("FilePassWord  =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.Servers(serverIndex).CodecKey)))
             Next serverIndex
 
             Log.WriteLine("proxyFG         =" + Ini.Settings.ProxyFlag.ToString)
             Log.WriteLine("proxy_URL       =" + Ini.Settings.ProxyUrl)
-            Log.WriteLine("proxy_ID        =" + ConfigSerializer.Decrypt(CryptKey, Ini.Settings.ProxyId))
-            Log.WriteLine("proxy_PW        =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.ProxyPassword)))
+            Log.WriteLine("proxy_ID        =" + ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.ProxyId))
+            Log.WriteLine("proxy_PW        =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.ProxyPassword)))
             Log.WriteLine("proxy_Bypass    =" + Ini.Settings.ProxyBypass)
 
             Log.WriteLine("IconExcMask    =" + Ini.Settings.IconExcludeMask)
@@ -582,29 +582,29 @@ ModeSelect:
                 For slotIndex = 0 To 2
                     Log.WriteLine(slotIndex.ToString + " FBp_Folder   =" + FolderSettings.FolderSlots(slotIndex).FolderPath)
                     Log.WriteLine(slotIndex.ToString + " FBp_ExcMask  =" + FolderSettings.FolderSlots(slotIndex).ExcludeMask)
-                    Log.WriteLine(slotIndex.ToString + " FBp_MatchMask=" + FolderSettings.FolderSlots(slotIndex).MatchMask)
+                    Log.WriteLine(slotIndex.ToString + " FBp_MatchMask=" + FolderSettings.FolderSlots(slotIndex).IncludeMask)
                     Log.WriteLine(slotIndex.ToString + " FBp_BatFile  =" + FolderSettings.FolderSlots(slotIndex).BatchFile)
-                    Log.WriteLine(slotIndex.ToString + " FBp_number   =" & FolderSettings.FolderSlots(slotIndex).Generations)
-                    Log.WriteLine(slotIndex.ToString + " FBp_Size     =" & FolderSettings.FolderSlots(slotIndex).SizeLimit)
+                    Log.WriteLine(slotIndex.ToString + " FBp_number   =" & FolderSettings.FolderSlots(slotIndex).Number)
+                    Log.WriteLine(slotIndex.ToString + " FBp_Size     =" & FolderSettings.FolderSlots(slotIndex).Size)
                 Next slotIndex
                 Log.WriteLine("AccessMdb_1   =" + Ini.Settings.AccessDb1)
                 Log.WriteLine("AccessMdb_2   =" + Ini.Settings.AccessDb2)
                 Log.WriteLine("AccessMdb_3   =" + Ini.Settings.AccessDb3)
-                Log.WriteLine("AccessPw_1    =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.AccessPassword1)))
-                Log.WriteLine("AccessPw_2    =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.AccessPassword2)))
-                Log.WriteLine("AccessPw_3    =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.AccessPassword3)))
+                Log.WriteLine("AccessPw_1    =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.AccessPassword1)))
+                Log.WriteLine("AccessPw_2    =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.AccessPassword2)))
+                Log.WriteLine("AccessPw_3    =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.AccessPassword3)))
                 Log.WriteLine("SQLBatFile_1  =" + Ini.Settings.SqlBatchFile1)
                 Log.WriteLine("SQLBatFile_2  =" + Ini.Settings.SqlBatchFile2)
                 Log.WriteLine("SQLBatFile_3  =" + Ini.Settings.SqlBatchFile3)
                 Log.WriteLine("SQLbackupFile_1=" + Ini.Settings.SqlBackupFile1)
                 Log.WriteLine("SQLbackupFile_2=" + Ini.Settings.SqlBackupFile2)
                 Log.WriteLine("SQLbackupFile_3=" + Ini.Settings.SqlBackupFile3)
-                Log.WriteLine("SQLID_1        =" + ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SqlId1))
-                Log.WriteLine("SQLID_2        =" + ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SqlId2))
-                Log.WriteLine("SQLID_3        =" + ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SqlId3))
-                Log.WriteLine("SQLPW_1        =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SqlPassword1)))
-                Log.WriteLine("SQLPW_2        =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SqlPassword2)))
-                Log.WriteLine("SQLPW_3        =" + MaskSecret(ConfigSerializer.Decrypt(CryptKey, Ini.Settings.SqlPassword3)))
+                Log.WriteLine("SQLID_1        =" + ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SqlId1))
+                Log.WriteLine("SQLID_2        =" + ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SqlId2))
+                Log.WriteLine("SQLID_3        =" + ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SqlId3))
+                Log.WriteLine("SQLPW_1        =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SqlPassword1)))
+                Log.WriteLine("SQLPW_2        =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SqlPassword2)))
+                Log.WriteLine("SQLPW_3        =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.SqlPassword3)))
             End If
         End If
         ' //////////////////////////////////////////////////////////////////////////////////
@@ -620,7 +620,7 @@ ModeSelect:
                 Ini.Settings.ReservedText4 = "Form"
 
                 ' // 環境更新処理
-                Sync.ApplyProxy(Ini.Settings.ProxyFlag, Ini.Settings.ProxyUrl, Ini.Settings.ProxyId, Ini.Settings.ProxyPassword, Common.ToBypassList(Ini.Settings.ProxyBypass))
+                Sync.ApplyProxy(Ini.Settings.ProxyFlag, Ini.Settings.ProxyUrl, Ini.Settings.ProxyId, Ini.Settings.ProxyPassword, Common.文字列分離取得(Ini.Settings.ProxyBypass))
 
                 If Ini.Settings.SpSetting.Trim = "" Then
                     ' // 何もしない
@@ -761,14 +761,14 @@ ModeSelect:
 
                 ' // 処理時間の設定
                 startTick = System.Environment.TickCount() And &H7FFFFFFF
-                AppGlobals.CurrentUploadText = ""
+                AppGlobals.CurrentUploadName = ""
                 AppGlobals.UploadedCount = 0
                 AppGlobals.HostPrefix = ""
 
                 For serverIndex = 0 To AppGlobals.ServerCount - 1
-                    hostName = PathOps.GetHostFromUrl(Ini.Settings.Servers(serverIndex).BasePath).Trim
+                    hostName = PathOps.bzuMakeServerKey(Ini.Settings.Servers(serverIndex).BasePath).Trim
                     AppGlobals.UploadedCount = 0
-                    AppGlobals.HostPrefix = Common.LeftText(hostName, 2)
+                    AppGlobals.HostPrefix = Common.TrimToLength(hostName, 2)
 
                     If hostName <> "" Then
                         elapsed = (System.Environment.TickCount() And &H7FFFFFFF) - startTick
@@ -793,10 +793,10 @@ ModeSelect:
 
                 totalElapsed = (System.Environment.TickCount() And &H7FFFFFFF) - startTick
 
-                Call FileTransferModule.WriteLogEntry(0, "", "--- End ------- " & CInt(totalElapsed / 1000) & " s/ UP=" & AppGlobals.UploadedCount & "  Err=" & AppGlobals.UploadErrorCount, 1)
-                If AppGlobals.UploadErrorCount > 0 Then
+                Call FileTransferModule.WriteLogEntry(0, "", "--- End ------- " & CInt(totalElapsed / 1000) & " s/ UP=" & AppGlobals.UploadedCount & "  Err=" & AppGlobals.ErrorCount, 1)
+                If AppGlobals.ErrorCount > 0 Then
                     System.Diagnostics.Process.Start("""" & AppGlobals.UploadLogFile & """")
-                    MessageBox.Show("<< エラー >>" & Ini.Settings.Servers(0).DisplayName & vbCrLf & vbCrLf & "アップデートでエラーが発生しました。" & vbCrLf & vbCrLf & "件数=" & AppGlobals.UploadErrorCount & vbCrLf & vbCrLf & "注）再度、実行すると、エラーを起したファイルのみ" & vbCrLf & "    アップデートを試みます。", "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                    MessageBox.Show("<< エラー >>" & Ini.Settings.Servers(0).DisplayName & vbCrLf & vbCrLf & "アップデートでエラーが発生しました。" & vbCrLf & vbCrLf & "件数=" & AppGlobals.ErrorCount & vbCrLf & vbCrLf & "注）再度、実行すると、エラーを起したファイルのみ" & vbCrLf & "    アップデートを試みます。", "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 ElseIf Ini.Settings.CopyEndMessage = True Then
                     System.Diagnostics.Process.Start("""" & AppGlobals.UploadLogFile & """")
                 End If
@@ -907,7 +907,7 @@ ModeSelect:
         Common.Sleep(10000)
 
         Log.SetMarker("*")
-        Call Log.WriteEvent(0, "バックグラウンド バックアップ開始。。", "")
+        Call Log.WriteEvent("バックグラウンド バックアップ開始。。", "", 0)
 
         startTick = System.Environment.TickCount() And &H7FFFFFFF
 
@@ -918,13 +918,13 @@ ModeSelect:
         For serverIndex = 0 To AppGlobals.ServerCount - 1
             If Ini.Settings.Servers(serverIndex).BasePath.Trim = "" Then
             Else
-                Ini.Settings.ReservedText1 = PathOps.GetHostFromUrl(Ini.Settings.Servers(serverIndex).BasePath.Trim)
+                Ini.Settings.ReservedText1 = PathOps.bzuMakeServerKey(Ini.Settings.Servers(serverIndex).BasePath.Trim)
                 Ini.Settings.ReservedText3 = "9999"
                 Ini.Settings.ReservedNumber1 = 1
-                Ini.Settings.ReservedText2 = Common.TodayText()
+                Ini.Settings.ReservedText2 = Common.bmfGetTimeStamp()
 
                 ' //　ログインテスト
-                result = WebSettingsHelper.TestLogin(Ini.Settings.Servers(serverIndex), loginMessage, AppGlobals.DebugLogFile, False)
+                result = WebSettingsHelper.TestLogin(Ini.Settings.Servers(serverIndex), loginMessage, AppGlobals.WebLogFilePath, False)
                 If result < 0 Then
                     message = "＊＊＊＊ Backup OnLine （ＤＢを、オンラインストレージにバックアップ）  ＊＊＊＊" + vbCrLf
                     message = message + "◆★ ログインテスト 失敗 ★◆ URL=" + Ini.Settings.Servers(serverIndex).BasePath.Trim + vbCrLf
@@ -936,7 +936,7 @@ ModeSelect:
                     Exit For
                 End If
 
-                Ini.Settings.ReservedText1 = PathOps.GetHostFromUrl(Ini.Settings.Servers(serverIndex).BasePath.Trim)
+                Ini.Settings.ReservedText1 = PathOps.bzuMakeServerKey(Ini.Settings.Servers(serverIndex).BasePath.Trim)
                 Ini.Settings.ReservedText3 = "0101"
                 Ini.Settings.ReservedNumber1 = 1
 
@@ -954,7 +954,7 @@ ModeSelect:
                     uploadCount += result
                 End If
 
-                Ini.Settings.ReservedText1 = PathOps.GetHostFromUrl(Ini.Settings.Servers(serverIndex).BasePath.Trim)
+                Ini.Settings.ReservedText1 = PathOps.bzuMakeServerKey(Ini.Settings.Servers(serverIndex).BasePath.Trim)
                 Ini.Settings.ReservedText3 = "0102"
                 Ini.Settings.ReservedNumber1 = 1
                 sizePart = 0
@@ -971,7 +971,7 @@ ModeSelect:
                     uploadCount += result
                 End If
 
-                Ini.Settings.ReservedText1 = PathOps.GetHostFromUrl(Ini.Settings.Servers(serverIndex).BasePath.Trim)
+                Ini.Settings.ReservedText1 = PathOps.bzuMakeServerKey(Ini.Settings.Servers(serverIndex).BasePath.Trim)
                 Ini.Settings.ReservedText3 = "0001"
                 Ini.Settings.ReservedNumber1 = 1
                 folderCount = 0
@@ -995,18 +995,18 @@ ModeSelect:
                 dbMessage = ""
                 If Ini.Settings.Servers(serverIndex).BasePath.Trim = "" Then
                 Else
-                    AppGlobals.DavClient = New WebDavClient(Ini.Settings.Servers(serverIndex), "", "", "", False)
-                    Call WebSettingsHelper.ConfigureWebSettings(AppGlobals.DavClient)
-                    AppGlobals.DavClient.LogFilePath = AppGlobals.DebugLogFile
+                    AppGlobals.WebClient = New WebDavClient(Ini.Settings.Servers(serverIndex), "", "", "", False)
+                    Call WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+                    AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
-                    AppGlobals.DavClient.ShowProgress = showProgress
+                    AppGlobals.WebClient.ShowProgress = showProgress
                     remotePath = PathOps.CollapseSeparators("/" + Ini.Settings.Servers(serverIndex).BackupSuffix.Trim + "/^~!ac", "/")
                     localPath = AppGlobals.WorkFolder + "Fonline.mdb"
                     sizePart = 0
                     errorPart = 0
                     result = AccessBackup.UploadDatabaseFile(serverIndex, 0, remotePath, localPath, AppGlobals.MainDbPassword, dbMessage, Nothing)
-                    totalBytes += AppGlobals.DavClient.BytesUploaded
-                    errorCount += AppGlobals.DavClient.ErrorCount
+                    totalBytes += AppGlobals.WebClient.BytesUploaded
+                    errorCount += AppGlobals.WebClient.ErrorCount
                     If result > 0 Then
                         uploadCount += result
                     End If
@@ -1155,8 +1155,8 @@ ModeSelect:
                 Catch ex As Exception
                 End Try
                 Dim exePath As String
-                exePath = Application.StartupPath + "\" + Startup.AppServices.AppInfo.Info.AssemblyName + ".exe"
-                Call FileOps.CreateShortcut(exePath, Startup.AppServices.AppInfo.Info.AssemblyName + "_.lnk", 1, "", "", "")
+                exePath = Application.StartupPath + "\" + My.Application.Info.AssemblyName + ".exe"
+                Call FileOps.CreateShortcut(exePath, My.Application.Info.AssemblyName + "_.lnk", 1, "", "", "")
             End If
         Catch ex As Exception
         End Try
@@ -1169,8 +1169,8 @@ ModeSelect:
                 Catch ex As Exception
                 End Try
                 Dim exePath As String
-                exePath = Application.StartupPath + "\" + Startup.AppServices.AppInfo.Info.AssemblyName + ".exe"
-                Call FileOps.CreateShortcut(exePath, Startup.AppServices.AppInfo.Info.AssemblyName + "_.lnk", 1, "", "", "")
+                exePath = Application.StartupPath + "\" + My.Application.Info.AssemblyName + ".exe"
+                Call FileOps.CreateShortcut(exePath, My.Application.Info.AssemblyName + "_.lnk", 1, "", "", "")
             End If
         Catch ex As Exception
         End Try

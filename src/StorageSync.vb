@@ -10,7 +10,7 @@ Module StorageSync
     Public Const NoMatchCode As String = "9"
 
     Dim backupSettings As New BackupSettings
-    Dim csvLoader As New CsvLoader
+    Dim csvLoader As New GridPopulator
 
     Dim pathBuilder As New PathBuilder
     Dim fileCollector As New FileCollector
@@ -42,16 +42,16 @@ Module StorageSync
         If localFolder = "" Or fileName = "" Then Return 0
 
         Dim extension As String = ""
-        extension = FileTransferModule.GetExtensionByMode(StartupModule.Ini.ClientInfo.ckd)
+        extension = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
 
         Dim stWebXmlPath As String
-        stWebXmlPath = AppGlobals.cwj.CollapseSlashes(webFolder & "/" & fileName & extension, "/")
+        stWebXmlPath = AppGlobals.WebClient.CollapseSlashes(webFolder & "/" & fileName & extension, "/")
 
         ' The first path takes the download with the mode extension, the second the unpacked file
         ' in the work folder, and the third the destination.
-        FullSrc_Opt = fileCollector.bue(workFolder & "\" & fileName & extension)
-        FullSrc = fileCollector.bue(workFolder & "\" & fileName)
-        FullDst = fileCollector.bue(localFolder & "\" & fileName)
+        FullSrc_Opt = fileCollector.NormalizePath(workFolder & "\" & fileName & extension)
+        FullSrc = fileCollector.NormalizePath(workFolder & "\" & fileName)
+        FullDst = fileCollector.NormalizePath(localFolder & "\" & fileName)
 
         Dim stFilename As String
 
@@ -74,17 +74,17 @@ Module StorageSync
         iHour = System.Environment.TickCount And Integer.MaxValue
         '-- WebFile存在チェック
         '      1=存在した/0=存在しない/-1=接続エラー
-        If StartupModule.Ini.ClientInfo.cjy And partIndex = 0 Then
-            result = AppGlobals.cwj.GetEntry(stWebXmlPath, entry, Nothing, False, Nothing)
+        If StartupModule.Ini.Settings.FileShareEnabled And partIndex = 0 Then
+            result = AppGlobals.WebClient.GetEntry(stWebXmlPath, entry, Nothing, False, Nothing)
             If result < 0 Then
-                errorMessage = AppGlobals.cwj.LastErrorMessage
-                StartupModule.Log.eoy(2, "Web DownLoad Error " & stWebXmlPath, "")
-                StartupModule.Log.eoz("WebFile存在確認エラー" & vbCrLf & vbCrLf & "Err=" & errorMessage)
-                StartupModule.Log.epe()
+                errorMessage = AppGlobals.WebClient.LastErrorMessage
+                StartupModule.Log.Write(2, "Web DownLoad Error " & stWebXmlPath, "")
+                StartupModule.Log.WriteDetail("WebFile存在確認エラー" & vbCrLf & vbCrLf & "Err=" & errorMessage)
+                StartupModule.Log.WriteEnd()
 
-                backupSettings.bsk(statusLabel, "")
+                backupSettings.SetLabelText(statusLabel, "")
                 '-- ログ追加
-                result = TransferLogQueries.InsertTransferLog(-1, fileCollector.bue(localFolder & "\" & fileName), 0, 0, "WebFile存在確認エラー   " & errorMessage, "")
+                result = TransferLogQueries.InsertTransferLog(-1, fileCollector.NormalizePath(localFolder & "\" & fileName), 0, 0, "WebFile存在確認エラー   " & errorMessage, "")
 
                 System.Windows.Forms.MessageBox.Show("Webファイル存在確認エラー" & vbCrLf & vbCrLf & _
                         "File=" & stWebXmlPath & vbCrLf & _
@@ -100,7 +100,7 @@ Module StorageSync
 
             If result = 0 Then
                 '-- ログ追加
-                result = TransferLogQueries.InsertTransferLog(-1, fileCollector.bue(localFolder & "\" & fileName), 0, 0, "WebFileが存在しない   ", "")
+                result = TransferLogQueries.InsertTransferLog(-1, fileCollector.NormalizePath(localFolder & "\" & fileName), 0, 0, "WebFileが存在しない   ", "")
 
                 System.Windows.Forms.MessageBox.Show("オンラインストレージに" & vbCrLf & _
                         "ファイルが存在しませんでした。" & vbCrLf & _
@@ -133,7 +133,7 @@ Module StorageSync
             End If
 
             '-- 接続完了したら、 
-            result = FolderSyncService.SyncFileEntry(entryId, AppGlobals.cxm, entry, "", 0)
+            result = FolderSyncService.SyncFileEntry(entryId, AppGlobals.MainConnection, entry, "", 0)
         End If
         Dim iTime2 As Integer
         iTime2 = 0
@@ -141,41 +141,41 @@ Module StorageSync
         Dim stXmlPath As String
         stXmlPath = ""
 
-        backupSettings.bsk(statusLabel, "Web DownLoad  中。。")
+        backupSettings.SetLabelText(statusLabel, "Web DownLoad  中。。")
 
-        StartupModule.Log.epd("=")
-        StartupModule.Log.eoz("WorkFolder=" & workFolder)
-        StartupModule.Log.eoz("LogicalFile=" & stWebXmlPath)
+        StartupModule.Log.WriteSeparator("=")
+        StartupModule.Log.WriteDetail("WorkFolder=" & workFolder)
+        StartupModule.Log.WriteDetail("LogicalFile=" & stWebXmlPath)
         Dim iHour2 As Integer
 
         '-- Webダウンロード --------------------------------------------
         iHour2 = System.Environment.TickCount And Integer.MaxValue
 
         ' Any result of zero or less counts as a failed download.
-        result = AppGlobals.cwj.DownloadInParts(stWebXmlPath, FullSrc_Opt, partIndex, errorMessage)
+        result = AppGlobals.WebClient.DownloadInParts(stWebXmlPath, FullSrc_Opt, partIndex, errorMessage)
 
         ' iTime covers the download alone and is the time logged with each transfer row.
         iTime = (System.Environment.TickCount And Integer.MaxValue) - iHour2
         ' The logged size is that of the downloaded file before unpacking.
-        fileSize = fileCollector.bvh(FullSrc_Opt)
+        fileSize = fileCollector.GetFileSize(FullSrc_Opt)
 
         '===============================================================
         If result <= 0 Then
-            StartupModule.Log.eoy(2, "Web DownLoad Error", "")
-            StartupModule.Log.eoz("ファイルダウンロード 失敗" & vbCrLf & _
+            StartupModule.Log.Write(2, "Web DownLoad Error", "")
+            StartupModule.Log.WriteDetail("ファイルダウンロード 失敗" & vbCrLf & _
                 vbCrLf & _
                 "Err=" & errorMessage)
-            StartupModule.Log.epe()
-            backupSettings.bsk(statusLabel, "")
+            StartupModule.Log.WriteEnd()
+            backupSettings.SetLabelText(statusLabel, "")
 
-            result = TransferLogQueries.InsertTransferLog(-1, fileCollector.bue(localFolder & "\" & fileName), iTime, fileSize, _
+            result = TransferLogQueries.InsertTransferLog(-1, fileCollector.NormalizePath(localFolder & "\" & fileName), iTime, fileSize, _
                 "受信失敗   " & errorMessage, "")
 
             Return -1
         End If
         '===================================================================
 
-        backupSettings.bsk(statusLabel, "ファイル解凍 中。。")
+        backupSettings.SetLabelText(statusLabel, "ファイル解凍 中。。")
 
         '-- 復号化・解凍 -------------------------------------
         result = FileTransferModule.CopyFileToTarget(FullSrc_Opt, FullSrc, errorMessage, statusLabel)
@@ -183,13 +183,13 @@ Module StorageSync
         If result < 0 Then
             Try
 
-                StartupModule.Log.epd("=")
-                StartupModule.Log.eoy(2, "File 復号化、解凍 Error", "")
-                StartupModule.Log.eoz(errorMessage)
-                StartupModule.Log.epe()
-                backupSettings.bsk(statusLabel, "")
+                StartupModule.Log.WriteSeparator("=")
+                StartupModule.Log.Write(2, "File 復号化、解凍 Error", "")
+                StartupModule.Log.WriteDetail(errorMessage)
+                StartupModule.Log.WriteEnd()
+                backupSettings.SetLabelText(statusLabel, "")
 
-                result = TransferLogQueries.InsertTransferLog(-1, fileCollector.bue(localFolder & "\" & fileName), _
+                result = TransferLogQueries.InsertTransferLog(-1, fileCollector.NormalizePath(localFolder & "\" & fileName), _
                 iTime, fileSize, "解凍失敗   " & errorMessage, "")
 
                 System.Windows.Forms.MessageBox.Show("ファイル解凍に失敗1" & vbCrLf & vbCrLf & _
@@ -213,22 +213,22 @@ Module StorageSync
             '-- 子フォルダーまで作成
             System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(FullDst))
             ' This runs only when cjw is False, before the copy replaces FullDst.
-            If StartupModule.Ini.ClientInfo.cjw = False Then
-                fileCollector.buu(FullDst, StartupModule.Ini.ClientInfo.cjx)
+            If StartupModule.Ini.Settings.DownloadOverwrite = False Then
+                fileCollector.RotateBackups(FullDst, StartupModule.Ini.Settings.DownloadShiftCount)
             End If
             ' With overwrite set, an existing destination file is replaced.
             System.IO.File.Copy(FullSrc, FullDst, True)
 
         Catch ex As Exception
-            StartupModule.Log.epd("=")
-            StartupModule.Log.eoy(2, "コピー失敗 Error", ex.Message)
-            StartupModule.Log.eoz("Src=" & FullSrc)
-            StartupModule.Log.eoz("Dst=" & FullDst)
-            StartupModule.Log.epe()
+            StartupModule.Log.WriteSeparator("=")
+            StartupModule.Log.Write(2, "コピー失敗 Error", ex.Message)
+            StartupModule.Log.WriteDetail("Src=" & FullSrc)
+            StartupModule.Log.WriteDetail("Dst=" & FullDst)
+            StartupModule.Log.WriteEnd()
 
-            backupSettings.bsk(statusLabel, "")
+            backupSettings.SetLabelText(statusLabel, "")
 
-            result = TransferLogQueries.InsertTransferLog(-1, fileCollector.bue(localFolder & "\" & fileName), iTime, fileSize, _
+            result = TransferLogQueries.InsertTransferLog(-1, fileCollector.NormalizePath(localFolder & "\" & fileName), iTime, fileSize, _
                 "コピー失敗   " & ex.Message, "")
 
             Return -1
@@ -239,12 +239,12 @@ Module StorageSync
 
         ' This time runs from iHour, so it includes the checks, unpacking and copy as well as the
         ' download.
-        StartupModule.Log.epa(0, "DownLoad 成功  File=" & stFilename & "  時間=" & iTime2 - iHour, "")
+        StartupModule.Log.WriteLog(0, "DownLoad 成功  File=" & stFilename & "  時間=" & iTime2 - iHour, "")
 
-        backupSettings.bsk(statusLabel, "")
+        backupSettings.SetLabelText(statusLabel, "")
 
         ' Status 2 marks success, and every failure row above uses -1.
-        result = TransferLogQueries.InsertTransferLog(2, fileCollector.bue(localFolder & "\" & fileName), iTime, fileSize, "", "")
+        result = TransferLogQueries.InsertTransferLog(2, fileCollector.NormalizePath(localFolder & "\" & fileName), iTime, fileSize, "", "")
 
         Return 1
 
@@ -266,7 +266,7 @@ Module StorageSync
         Dim found As Boolean
 
 
-        storageKey = pathBuilder.bzu(storagePath)
+        storageKey = pathBuilder.bzuMakeServerKey(storagePath)
         sFolder = ""
         sql = ""
         shist = ""
@@ -282,11 +282,11 @@ Module StorageSync
         projectCode = projectCode.Trim
         baseFolder = baseFolder.Trim
 
-        baseFolder = backupSettings.bkc(baseFolder, "\")
+        baseFolder = backupSettings.RemoveSuffix(baseFolder, "\")
 
         stFolder2 = baseFolder.ToLower.Trim
-        If backupSettings.bjo(stFolder2, 2) = "\\" Then
-            stFolder2 = backupSettings.bjq(stFolder2, 2)
+        If backupSettings.TrimToLength(stFolder2, 2) = "\\" Then
+            stFolder2 = backupSettings.RemoveLeft(stFolder2, 2)
         End If
         ' A bare "\" stands for the root and maps to an empty parent key.
         If stFolder2 = "\" Then
@@ -308,7 +308,7 @@ Module StorageSync
         sql += "   order by folder "
 
 
-        count = AppGlobals.cxp.GetRecordArray(sql, records, Nothing)
+        count = AppGlobals.DataAccess.GetRecordArray(sql, records, Nothing)
 
         ' On a query error the caller gets an empty string, not even the header.
         If count < 0 Then
@@ -326,8 +326,8 @@ Module StorageSync
         Dim i As Integer
         For i = 0 To records.Length - 1
             shist = ""
-            folderName = fileCollector.buj(records(i).Folder)
-            folderName = backupSettings.bkd(folderName, "\")
+            folderName = fileCollector.GetParentPath(records(i).Folder)
+            folderName = backupSettings.RemovePrefix(folderName, "\")
             shist = shist & folderName & ","
             shist = shist & ","
             shist = shist & ","
@@ -368,18 +368,18 @@ Module StorageSync
             Return NoMatchCode
         End If
 
-        relativePath = backupSettings.bkd(fullPath, basePath)
+        relativePath = backupSettings.RemovePrefix(fullPath, basePath)
 
         ' With an empty base, a leading "\\" is dropped so the first segment is not empty.
         If basePath.Trim = "" AndAlso relativePath.IndexOf("\\") = 0 Then
-            relativePath = backupSettings.bjq(relativePath, 2)
+            relativePath = backupSettings.RemoveLeft(relativePath, 2)
         End If
 
         position = relativePath.IndexOf("\"c)
         ' A separator after the first character means a folder comes first, so "sub\x.txt" gives 5
         ' and "x.txt" gives 6.
         If position > 0 Then
-            firstPart = backupSettings.bjo(relativePath, position)
+            firstPart = backupSettings.TrimToLength(relativePath, position)
             Return FolderCode
         Else
             firstPart = relativePath
@@ -390,7 +390,7 @@ Module StorageSync
     Public Function NormalizePath(ByVal path As String) As String
         path = path.Trim
 
-        path = backupSettings.bkf(path, "\")
+        path = backupSettings.EnsureEnding(path, "\")
         Return path
 
     End Function

@@ -21,7 +21,7 @@ Public Class TestForm
 #End Region 'Initialization ======================================================
 #Region "時間とパスワード" '==========================================================
     Private Sub ShowBusyButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ShowBusyButton.Click
-        My.Forms.AuxiliaryDialog.ShowDialog()
+        My.Forms.WaitForm.ShowDialog()
     End Sub
 #End Region ' ======================================================
 
@@ -40,6 +40,13 @@ Public Class TestForm
         fullPath = PathFileNameTextBox.Text.Trim
         basePath = BaseTextBox.Text.Trim
         AnsTextBox.Text = FileTransferModule.ResolveRemotePath(fullPath, basePath)
+    End Sub
+
+    Private Sub GetLastFolderButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim folders() As String
+        '最後のフォルダ名（"C:\a\b\c.txt" なら "b"）
+        folders = PathFileNameTextBox.Text.Trim.Split("\"c, "/"c)
+        AnsTextBox.Text = If(folders.Length > 1, folders(folders.Length - 2), "")
     End Sub
 
     Private Sub MdbUpButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MdbUpButton.Click
@@ -69,22 +76,22 @@ Public Class TestForm
         backupFolder = "/bkup"
 
         ret = 0
-        store = New OdbcRecordStore(AppGlobals.cxr)
+        store = New OdbcRecordStore(AppGlobals.MainConnection)
         ' The table is created before the delete runs, and every dav010 row is removed before
         ' SyncFolderTree refills it from backupFolder.
         store.CreateTable()
         sql = "Delete from dav010 "
         ret = store.ExecuteSql(sql)
-        StartupModule.Ini.ClientInfo.clw = pathBuilder.bzu(StartupModule.Ini.ClientInfo.cjo(0).cue)
-        StartupModule.Ini.ClientInfo.cly = "9999"
-        StartupModule.Ini.ClientInfo.clz = 9
-        AppGlobals.cwj = New WebDavClient(StartupModule.Ini.ClientInfo.cjo(0), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.cwj)
-        AppGlobals.cwj.LogFilePath = AppGlobals.cwk
-        ret = FolderSyncService.SyncFolderTree(0, store, backupFolder, Nothing, StatusLabel, 0, settings.bmf)
+        StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(0).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = "9999"
+        StartupModule.Ini.Settings.ReservedNumber1 = 9
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        ret = FolderSyncService.SyncFolderTree(0, store, backupFolder, Nothing, StatusLabel, 0, settings.bmfGetTimeStamp)
         ' dck runs whatever the result, but the completion message appears only when ret is 0 or
         ' more.
-        store.dck(False)
+        store.Dispose(False)
         If ret >= 0 Then
             System.Windows.Forms.MessageBox.Show("DAV010 戻し完了", "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If

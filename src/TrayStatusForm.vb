@@ -2,9 +2,29 @@ Public Class TrayStatusForm
 
     Private tickCount As Integer = 0
 
+    ''' <summary>点滅に使うアイコンの組（New でリソースから設定する）</summary>
+    Private ReadOnly f As New TrayIconHolder
+
+    Private Class TrayIconHolder
+        Public ReadOnly TrayIconSet As New TrayIconPair
+    End Class
+
+    Private Class TrayIconPair
+        Public IconNormal As Icon       '通常: リソースの NotifyIcon1.Icon
+        Public IconAlternate As Icon    '交互: リソースの $this.Icon
+    End Class
+
     Public Sub New()
         InitializeComponent()
         AddHandler Me.FormClosing, AddressOf TrayStatusForm_FormClosing
+        f.TrayIconSet.IconNormal = TrayIcon.Icon
+        f.TrayIconSet.IconAlternate = Me.Icon
+    End Sub
+
+    Private Sub TrayStatusForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs)
+        '閉じるときはトレイからアイコンを消す
+        PollTimer.Stop()
+        TrayIcon.Visible = False
     End Sub
 
     ''' <summary>
@@ -35,10 +55,10 @@ Public Class TrayStatusForm
         ShowInTaskbar = False
         ' NotifyIcon.Text rejects long strings, so text over 34 characters is cut to its first 30.
         ' Text of 31 to 34 characters passes unchanged.
-        If AppGlobals.StatusText.Length > 34 Then
-            TrayIcon.Text = AppGlobals.StatusText.Substring(0, 30)
+        If AppGlobals.CurrentUploadName.Length > 34 Then
+            TrayIcon.Text = AppGlobals.CurrentUploadName.Substring(0, 30)
         Else
-            TrayIcon.Text = AppGlobals.StatusText
+            TrayIcon.Text = AppGlobals.CurrentUploadName
         End If
         tickCount = tickCount + 1
         ' The counter goes back to 0 after passing 10000, which keeps it bounded.

@@ -8,7 +8,7 @@ Public Class WaitForm
     Dim ElapsedSec As Integer = 100
     Dim wEndCode As Integer = 0
 
-    Dim B_CONVERT As New SqlTextHelper()
+    Dim B_CONVERT As New BackupSettings()
 
     Sub New()
 
@@ -70,7 +70,7 @@ Public Class WaitForm
             ' Lets the form repaint and take input while this loop holds the UI thread.
             Application.DoEvents()
 
-            B_CONVERT.bil(1000)
+            B_CONVERT.Sleep(1000)
 
         Loop
 

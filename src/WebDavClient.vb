@@ -161,7 +161,7 @@ Public Class WebDavClient
 
             ' _serviceName comes from BasePath. It chooses the per-service branches in
             ' uploads, downloads and listing parsing.
-            _serviceName = _pathHelper.bzu(_settings.BasePath)
+            _serviceName = _pathHelper.bzuMakeServerKey(_settings.BasePath)
             _proxyModeSetting = settings.ProxyMode
             _maxUploadMb = settings.MaxUploadMb
             _attemptCount = settings.PauseSeconds
@@ -646,7 +646,7 @@ Public Class WebDavClient
         If root = "" Then
             relative = decoded
         Else
-            relative = _textUtil.bkd(decoded, root)
+            relative = _textUtil.RemovePrefix(decoded, root)
         End If
 
         Return ToLocalPath(relative, "")
@@ -740,14 +740,14 @@ Public Class WebDavClient
 
         Dim result As Integer
         Dim entries() As RemoteEntry
-        Dim localPath As String = _textUtil.bkj(path, "/", "\")
+        Dim localPath As String = _textUtil.ReplaceText(path, "/", "\")
         Dim extension As String
         Dim baseName As String
         Dim folder As String = System.IO.Path.GetDirectoryName(localPath)
 
         baseName = System.IO.Path.GetFileNameWithoutExtension(localPath)
         extension = System.IO.Path.GetExtension(localPath)
-        folder = _textUtil.bkj(folder, "\", "/")
+        folder = _textUtil.ReplaceText(folder, "\", "/")
 
         Application.DoEvents()
 
@@ -910,7 +910,7 @@ Public Class WebDavClient
             _tryCounter = _tryCounter + 1
 
             ReportProgress("再トライ  待機中。。 " & _serviceName, label)
-            _textUtil.bil(_retryWaitMs)
+            _textUtil.Sleep(_retryWaitMs)
             ReportProgress("", label)
 
             LogError("★再トライ FileMove cnt=" & CType((attempt + 1), String) & "  :rtExec=" & CType(result, String) & "  :StatusCode=" & _lastStatusCode & vbCrLf & _lastError)
@@ -997,7 +997,7 @@ Public Class WebDavClient
         source = NormalizePath(source)
         destination = NormalizePath(destination)
 
-        localPath = _textUtil.bkj(source, "/", "\")
+        localPath = _textUtil.ReplaceText(source, "/", "\")
 
         Dim destExtension As String
         Dim destName As String
@@ -1008,13 +1008,13 @@ Public Class WebDavClient
 
         sourceName = System.IO.Path.GetFileNameWithoutExtension(localPath)
         sourceExtension = System.IO.Path.GetExtension(localPath)
-        sourceFolder = _textUtil.bkj(sourceFolder, "\", "/").Trim
+        sourceFolder = _textUtil.ReplaceText(sourceFolder, "\", "/").Trim
 
-        localPath = _textUtil.bkj(destination, "/", "\")
+        localPath = _textUtil.ReplaceText(destination, "/", "\")
         destFolder = System.IO.Path.GetDirectoryName(localPath)
         destName = System.IO.Path.GetFileNameWithoutExtension(localPath)
         destExtension = System.IO.Path.GetExtension(localPath)
-        destFolder = _textUtil.bkj(destFolder, "\", "/").Trim
+        destFolder = _textUtil.ReplaceText(destFolder, "\", "/").Trim
 
         entries = New RemoteEntry() {}
 
@@ -1038,8 +1038,8 @@ Public Class WebDavClient
                 sourcePart = sourceFolder & "/" & sourceName & sourceExtension
                 destPart = destFolder & "/" & destName & destExtension
 
-                sourcePart = _pathHelper.bzr(sourcePart, entries(index).PartIndex, entries(index).PartCount, "", "")
-                destPart = _pathHelper.bzr(destPart, entries(index).PartIndex, entries(index).PartCount, "", "")
+                sourcePart = _pathHelper.BuildSplitName(sourcePart, entries(index).PartIndex, entries(index).PartCount, "", "")
+                destPart = _pathHelper.BuildSplitName(destPart, entries(index).PartIndex, entries(index).PartCount, "", "")
 
                 result = MoveOrCopyFile(sourcePart, destPart, label, showProgress, method)
 
@@ -1069,7 +1069,7 @@ Public Class WebDavClient
         Dim deletedCount As Integer = 0
         Dim result As Integer = 0
         Dim entries() As RemoteEntry
-        Dim localPath As String = _textUtil.bkj(path, "/", "\")
+        Dim localPath As String = _textUtil.ReplaceText(path, "/", "\")
         Dim fileName As String
         Dim extension As String
         Dim baseName As String
@@ -1077,7 +1077,7 @@ Public Class WebDavClient
 
         baseName = System.IO.Path.GetFileNameWithoutExtension(localPath)
         extension = System.IO.Path.GetExtension(localPath)
-        folder = _textUtil.bkj(folder, "\", "/").Trim
+        folder = _textUtil.ReplaceText(folder, "\", "/").Trim
 
         fileName = baseName & extension
         fileName = fileName.Trim
@@ -1296,12 +1296,12 @@ Public Class WebDavClient
         ' A leading RootFolder is removed so that levels are counted below it. BuildFullUrl
         ' puts RootFolder back on each request.
         If path.IndexOf(_settings.RootFolder) = 0 Then
-            path = _textUtil.bkd(path, _settings.RootFolder)
+            path = _textUtil.RemovePrefix(path, _settings.RootFolder)
         End If
 
         path = NormalizeFolderPath(path)
 
-        path = _textUtil.bkc(path, "/")
+        path = _textUtil.RemoveSuffix(path, "/")
 
         Dim result As Integer
         Dim current As String
@@ -1335,7 +1335,7 @@ Public Class WebDavClient
                 ' In slow mode each level waits a third of the retry wait, for example 1000 ms
                 ' for 3000.
                 If slowMode Then
-                    _textUtil.bil(CInt(_retryWaitMs / 3))
+                    _textUtil.Sleep(CInt(_retryWaitMs / 3))
                 End If
 
             End If
@@ -1698,7 +1698,7 @@ Public Class WebDavClient
             _tryCounter = _tryCounter + 1
 
             ReportProgress("再トライ  待機中。。 " & _serviceName, label)
-            _textUtil.bil(_retryWaitMs)
+            _textUtil.Sleep(_retryWaitMs)
             ReportProgress("", label)
 
             LogError("★再トライ FileOperation cnt=" & CType((attempt + 1), String) & "  :rtExec=" & CType(result, String) & "  :StatusCode=" & _lastStatusCode)
@@ -1799,7 +1799,7 @@ Public Class WebDavClient
             _tryCounter = _tryCounter + 1
 
             ReportProgress("再トライ  待機中。。", label)
-            _textUtil.bil(_retryWaitMs)
+            _textUtil.Sleep(_retryWaitMs)
             ReportProgress("", label)
 
             LogError("★再トライ GetFileList cnt=" & CType((attempt + 1), String) & "  :rtExec=" & CType(result, String) & "  :StatusCode=" & _lastStatusCode & vbCrLf & _lastError)
@@ -1832,14 +1832,14 @@ Public Class WebDavClient
         Dim localPart As String
         Dim remotePart As String
         Dim entries() As RemoteEntry
-        Dim remoteLocal As String = _textUtil.bkj(remotePath, "/", "\")
+        Dim remoteLocal As String = _textUtil.ReplaceText(remotePath, "/", "\")
         Dim extension As String
         Dim baseName As String
         Dim folder As String = System.IO.Path.GetDirectoryName(remoteLocal)
 
         baseName = System.IO.Path.GetFileNameWithoutExtension(remoteLocal)
         extension = System.IO.Path.GetExtension(remoteLocal)
-        folder = _textUtil.bkj(folder, "\", "/")
+        folder = _textUtil.ReplaceText(folder, "\", "/")
 
         entries = New RemoteEntry() {}
         remotePart = ""
@@ -1998,7 +1998,7 @@ Public Class WebDavClient
 
             ' The pause between parts is _pauseSeconds × 1000 ms, for example 10000 ms for 10.
             If _pauseSeconds > 0 Then
-                _textUtil.bil(_pauseSeconds * 1000)
+                _textUtil.Sleep(_pauseSeconds * 1000)
             End If
 
             '   分割したローカルファイルを削除
@@ -2022,7 +2022,7 @@ Public Class WebDavClient
     Public Function UploadToFolder(ByVal localRoot As String, ByVal localFile As String, ByVal remoteFolder As String, Optional ByRef label As System.Windows.Forms.Label = Nothing, Optional ByVal showProgress As Boolean = True) As Integer
         '   ローカルのフォルダ構成を保ってアップロードする
 
-        localRoot = _textUtil.bkc(localRoot, "\")
+        localRoot = _textUtil.RemoveSuffix(localRoot, "\")
 
         Dim result As Integer
         Dim remotePath As String
@@ -2132,7 +2132,7 @@ Public Class WebDavClient
             _tryCounter = _tryCounter + 1
             ReportProgress("再トライ  待機中。。", label)
 
-            _textUtil.bil(baseWait + (waitStep * attempt))
+            _textUtil.Sleep(baseWait + (waitStep * attempt))
 
             ReportProgress("", label)
 
@@ -2194,11 +2194,11 @@ Public Class WebDavClient
         localName = System.IO.Path.GetFileNameWithoutExtension(localPath)
         localExtension = System.IO.Path.GetExtension(localPath)
 
-        remoteLocal = _textUtil.bkj(remotePath, "/", "\")
+        remoteLocal = _textUtil.ReplaceText(remotePath, "/", "\")
         remoteFolder = System.IO.Path.GetDirectoryName(remoteLocal)
         remoteName = System.IO.Path.GetFileNameWithoutExtension(remoteLocal)
         remoteExtension = System.IO.Path.GetExtension(remoteLocal)
-        remoteFolder = _textUtil.bkj(remoteFolder, "\", "/")
+        remoteFolder = _textUtil.ReplaceText(remoteFolder, "\", "/")
 
         fileName = remoteName & remoteExtension
 
@@ -2289,7 +2289,7 @@ Public Class WebDavClient
             End If
 
             If _pauseSeconds > 0 Then
-                _textUtil.bil(_pauseSeconds * 1000)
+                _textUtil.Sleep(_pauseSeconds * 1000)
             End If
 
         Next
@@ -2307,7 +2307,7 @@ Public Class WebDavClient
 
         If joinedFile.Length < 1 Then
             LogError("FileDownLoad分割 エラー（結合サイズゼロ：再挑戦）  " & localPath)
-            _textUtil.bil(1000)
+            _textUtil.Sleep(1000)
             result = _fileHelper.btw(localPath, maxPart, message, "-s")
 
             If result < 0 Then
@@ -2337,7 +2337,7 @@ Public Class WebDavClient
         Dim relative As String = remotePath.Replace(remoteRoot, "")
         Dim localPath As String = localRoot & "\" & relative
 
-        localPath = _fileHelper.bue(localPath.Replace("/", "\"))
+        localPath = _fileHelper.NormalizePath(localPath.Replace("/", "\"))
 
         Dim folder As String = System.IO.Path.GetDirectoryName(localPath)
 
@@ -2415,7 +2415,7 @@ Public Class WebDavClient
             _tryCounter = _tryCounter + 1
 
             ReportProgress("再トライ  待機中。。", label)
-            _textUtil.bil(baseWait + (waitStep * attempt))
+            _textUtil.Sleep(baseWait + (waitStep * attempt))
             ReportProgress("", label)
 
             LogErrorQuiet("★再トライ FileDownload cnt=" & CType((attempt + 1), String) & "  :rtExec=" & CType(result, String) & "  :StatusCode=" & _lastStatusCode & vbCrLf & _lastError)
@@ -3141,14 +3141,14 @@ Public Class WebDavClient
             '   サービス毎の送信完了待ち
             Select Case _serviceName
                 Case "gmx", "mydisk", "goo", "yandex"
-                    _textUtil.bil(1000)
+                    _textUtil.Sleep(1000)
                 Case "4shared"
-                    _textUtil.bil(3000)
+                    _textUtil.Sleep(3000)
                 Case "t-online"
-                    _textUtil.bil(6000)
+                    _textUtil.Sleep(6000)
                 Case Else
                     If _settings.SlowDelayMs > 100 And _settings.SlowDelayMs < 10000 Then
-                        _textUtil.bil(_settings.SlowDelayMs)
+                        _textUtil.Sleep(_settings.SlowDelayMs)
                     End If
             End Select
 
@@ -3323,7 +3323,7 @@ Public Class WebDavClient
         Dim entryName As String
 
         folder = _textUtil.bjw(remotePath, "/")
-        folder = _textUtil.bkf(folder, "/")
+        folder = _textUtil.EnsureEnding(folder, "/")
         fileName = _textUtil.bjz(remotePath, "/")
 
         result = FetchEntries(folder, entries, Nothing, False)
@@ -3744,7 +3744,7 @@ Public Class WebDavClient
 
             If entries(index).Name.IndexOf(baseName) = 0 Then
 
-                partBaseName = _pathHelper.bzs(entries(index).Name, partNumber, partGeneration, "", "")
+                partBaseName = _pathHelper.ParseSplitName(entries(index).Name, partNumber, partGeneration, "", "")
 
                 If (partNumber > maxPart) And (partGeneration = generation) Then
                     maxPart = partNumber
@@ -3786,7 +3786,7 @@ Public Class WebDavClient
 
         Application.DoEvents()
 
-        _textUtil.bsk(text, label)
+        _textUtil.SetLabelText(text, label)
 
     End Sub
 
@@ -3801,7 +3801,7 @@ Public Class WebDavClient
 
         If _logFilePath.Trim <> "" Then
             ' Appended in Shift_JIS, with a header line that holds the service name.
-            _fileHelper.btn(_logFilePath, "★Err == " & _textUtil.bmf & " ==============================" & _serviceName & vbCrLf & text, True, "shift_jis")
+            _fileHelper.AppendText(_logFilePath, "★Err == " & _textUtil.bmfGetTimeStamp & " ==============================" & _serviceName & vbCrLf & text, True, "shift_jis")
         End If
 
         If _showErrorDialog Then
@@ -3816,7 +3816,7 @@ Public Class WebDavClient
         text = DecodeUrlPath(text)
 
         If _logFilePath.Trim <> "" Then
-            _fileHelper.btn(_logFilePath, "★Err == " & _textUtil.bmf & " ==============================" & _serviceName & vbCrLf & text, True, "shift_jis")
+            _fileHelper.AppendText(_logFilePath, "★Err == " & _textUtil.bmfGetTimeStamp & " ==============================" & _serviceName & vbCrLf & text, True, "shift_jis")
         End If
 
     End Sub
@@ -3832,7 +3832,7 @@ Public Class WebDavClient
         Dim message As String = ""
 
         If withStatus Then
-            message = message & "○" & _textUtil.bmf & " SatatusCode=" & CType(_lastStatusCode, Integer) & vbCrLf
+            message = message & "○" & _textUtil.bmfGetTimeStamp & " SatatusCode=" & CType(_lastStatusCode, Integer) & vbCrLf
 
             message = message & _lastError & vbCrLf
 
@@ -3841,7 +3841,7 @@ Public Class WebDavClient
         message = message & text
 
         If _logFilePath.Trim <> "" Then
-            _fileHelper.btn(_logFilePath, message, True, "shift_jis")
+            _fileHelper.AppendText(_logFilePath, message, True, "shift_jis")
         End If
 
     End Sub
@@ -3855,7 +3855,7 @@ Public Class WebDavClient
 
         Dim url As String
 
-        url = _textUtil.bkc(_settings.BasePath, "/")
+        url = _textUtil.RemoveSuffix(_settings.BasePath, "/")
 
         path = path.Replace("\", "/")
 
@@ -3911,8 +3911,8 @@ Public Class WebDavClient
 
         ' "\\server\share" is kept apart from a plain rooted path by the "^" mark. ToLocalPath
         ' turns "^" back into "\\".
-        If _textUtil.bjo(path, 2) = "\\" Then
-            path = "^" & _textUtil.bkd(path, "\\")
+        If _textUtil.TrimToLength(path, 2) = "\\" Then
+            path = "^" & _textUtil.RemovePrefix(path, "\\")
         End If
 
         path = path.Replace("\", "/")
@@ -3920,7 +3920,7 @@ Public Class WebDavClient
         ' name stays as it is.
         path = path.Replace(":/", DriveMarker & "/")
 
-        If _textUtil.bjo(path, 1) <> "/" Then
+        If _textUtil.TrimToLength(path, 1) <> "/" Then
             path = "/" & path
         End If
 
@@ -3947,8 +3947,8 @@ Public Class WebDavClient
 
         path = path.Trim
 
-        If _textUtil.bjo(path, 2) = "\\" Then
-            path = "^" & _textUtil.bkd(path, "\\")
+        If _textUtil.TrimToLength(path, 2) = "\\" Then
+            path = "^" & _textUtil.RemovePrefix(path, "\\")
         End If
 
         path = path.Replace("\", "/")
@@ -3960,7 +3960,7 @@ Public Class WebDavClient
             path = path & "/"
         End If
 
-        If _textUtil.bjo(path, 1) <> "/" Then
+        If _textUtil.TrimToLength(path, 1) <> "/" Then
             path = "/" & path
         End If
 
@@ -3989,30 +3989,30 @@ Public Class WebDavClient
 
         If root <> "" Then
 
-            If _textUtil.bjo(path, 1) <> "/" Then
+            If _textUtil.TrimToLength(path, 1) <> "/" Then
                 path = "/" & path
             End If
 
-            If _textUtil.bjo(root, 1) <> "/" Then
+            If _textUtil.TrimToLength(root, 1) <> "/" Then
                 root = "/" & root
             End If
 
-            path = _textUtil.bkd(path, root)
+            path = _textUtil.RemovePrefix(path, root)
 
         End If
 
-        path = _textUtil.bkd(path, "/")
+        path = _textUtil.RemovePrefix(path, "/")
 
         ' This must run before the separators are turned around, because the "^" mark stands
         ' for the two leading backslashes of a UNC path.
-        If _textUtil.bjo(path, 1) = "^" Then
-            path = "\\" & _textUtil.bkd(path, "^")
+        If _textUtil.TrimToLength(path, 1) = "^" Then
+            path = "\\" & _textUtil.RemovePrefix(path, "^")
         End If
 
         path = path.Replace(DriveMarker & "/", ":/")
         path = path.Replace("/", "\")
 
-        path = _fileHelper.bue(path).Trim
+        path = _fileHelper.NormalizePath(path).Trim
 
         Return path
 
@@ -4055,7 +4055,7 @@ Public Class WebDavClient
                 ' Text that does not start with the separator but contains one later gets a
                 ' separator put in front, so "a/b" comes out as "/a/b". Text with no separator
                 ' at all is left without one.
-                If _textUtil.bjo(text, 1) <> separator Then
+                If _textUtil.TrimToLength(text, 1) <> separator Then
                     position = text.IndexOf(separator)
 
                     If position > 0 Then
@@ -4068,9 +4068,9 @@ Public Class WebDavClient
             End If
         End If
 
-        head = _textUtil.bjo(text, startIndex)
+        head = _textUtil.TrimToLength(text, startIndex)
 
-        tail = _textUtil.bjq(text, startIndex)
+        tail = _textUtil.RemoveLeft(text, startIndex)
 
         tail = _textUtil.bkh(tail, doubled, separator)
 
@@ -4126,7 +4126,7 @@ Public Class WebDavClient
             folder = _pathCodec.DecodePath(folder)
         End If
 
-        If _textUtil.bjo(folder, 1) <> "/" Then
+        If _textUtil.TrimToLength(folder, 1) <> "/" Then
             folder = "/" & folder
         End If
 
@@ -4171,7 +4171,7 @@ Public Class WebDavClient
                 If folder.IndexOf(_settings.RootFolder) >= 0 Then
                     basePrefix = folder
                 Else
-                    basePrefix = _textUtil.bkc(_settings.RootFolder, "/") & folder
+                    basePrefix = _textUtil.RemoveSuffix(_settings.RootFolder, "/") & folder
                 End If
 
                 basePrefix = NormalizeFolderPath(basePrefix)
@@ -4180,7 +4180,7 @@ Public Class WebDavClient
 
             Case "efolder", "cloudvault"
 
-                basePrefix = _textUtil.bkc(_settings.RootFolder, "/") & folder
+                basePrefix = _textUtil.RemoveSuffix(_settings.RootFolder, "/") & folder
 
                 basePrefix = NormalizeFolderPath(basePrefix)
 
@@ -4188,7 +4188,7 @@ Public Class WebDavClient
 
             Case "cubby"
 
-                basePrefix = _textUtil.bkc(_settings.RootFolder, "/") & folder
+                basePrefix = _textUtil.RemoveSuffix(_settings.RootFolder, "/") & folder
 
                 basePrefix = NormalizeFolderPath(basePrefix)
 
@@ -4199,7 +4199,7 @@ Public Class WebDavClient
                 If folder.IndexOf(_settings.RootFolder) >= 0 Then
                     basePrefix = folder
                 Else
-                    basePrefix = _textUtil.bkc(_settings.RootFolder, "/") & folder
+                    basePrefix = _textUtil.RemoveSuffix(_settings.RootFolder, "/") & folder
                 End If
 
                 basePrefix = NormalizeFolderPath(basePrefix)
@@ -4390,19 +4390,19 @@ Public Class WebDavClient
 
                 ' Only Name loses basePrefix. FullPath keeps the full decoded href, except for
                 ' the services below that strip BasePath from it.
-                entries(count).Name = _textUtil.bkd(entries(count).Name, basePrefix)
+                entries(count).Name = _textUtil.RemovePrefix(entries(count).Name, basePrefix)
 
                 Select Case _serviceName
                     Case "drivehq"
 
                     Case "efolder", "cloudvault"
                         If entries(count).FullPath.IndexOf(_settings.BasePath) = 0 Then
-                            entries(count).FullPath = _textUtil.bkd(entries(count).FullPath, _settings.BasePath)
+                            entries(count).FullPath = _textUtil.RemovePrefix(entries(count).FullPath, _settings.BasePath)
                         End If
 
                     Case "cubby"
                         If entries(count).FullPath.IndexOf(_settings.BasePath) = 0 Then
-                            entries(count).FullPath = _textUtil.bkd(entries(count).FullPath, _settings.BasePath & ":443")
+                            entries(count).FullPath = _textUtil.RemovePrefix(entries(count).FullPath, _settings.BasePath & ":443")
                         End If
 
                 End Select
@@ -4410,17 +4410,17 @@ Public Class WebDavClient
                 ' For files, bzs fills BaseName, PartIndex and PartCount from the name.
                 ' Folders get empty split fields.
                 If entries(count).Kind = 1 Then
-                    entries(count).BaseName = _pathHelper.bzs(entries(count).Name, entries(count).PartIndex, entries(count).PartCount, "", "")
+                    entries(count).BaseName = _pathHelper.ParseSplitName(entries(count).Name, entries(count).PartIndex, entries(count).PartCount, "", "")
 
                     entries(count).RootRelativePath = _textUtil.bjv(entries(count).FullPath, entries(count).BaseName)
-                    entries(count).RootRelativePath = _textUtil.bkd(entries(count).RootRelativePath, _settings.RootFolder)
+                    entries(count).RootRelativePath = _textUtil.RemovePrefix(entries(count).RootRelativePath, _settings.RootFolder)
                 Else
 
                     entries(count).BaseName = ""
                     entries(count).PartIndex = 0
                     entries(count).PartCount = 0
 
-                    entries(count).RootRelativePath = _textUtil.bkd(entries(count).FullPath, _settings.RootFolder)
+                    entries(count).RootRelativePath = _textUtil.RemovePrefix(entries(count).FullPath, _settings.RootFolder)
                 End If
 
                 count = count + 1
@@ -4489,8 +4489,8 @@ Public Class WebDavClient
 
         Dim trimmed As String = path
 
-        trimmed = _textUtil.bkd(trimmed, "/")
-        trimmed = _textUtil.bkc(trimmed, "/")
+        trimmed = _textUtil.RemovePrefix(trimmed, "/")
+        trimmed = _textUtil.RemoveSuffix(trimmed, "/")
 
         Dim parts() As String = Split(trimmed, "/")
         Dim parent As String = ""
@@ -4539,8 +4539,8 @@ Public Class WebDavClient
 
         Dim trimmed As String = path
 
-        trimmed = _textUtil.bkd(trimmed, "/")
-        trimmed = _textUtil.bkc(trimmed, "/")
+        trimmed = _textUtil.RemovePrefix(trimmed, "/")
+        trimmed = _textUtil.RemoveSuffix(trimmed, "/")
 
         Dim parts() As String = Split(trimmed, "/")
         Dim parent As String = ""

@@ -33,18 +33,18 @@ Module WebFolderScanner
         Dim lintret As Integer = 0
 
         ' These values are written to the shared ClientInfo and stay set after the call returns.
-        StartupModule.Ini.ClientInfo.CurrentServerKey = m_clsEncode.strGetLocalServerKey(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_key)
-        StartupModule.Ini.ClientInfo.CurrentFolderCode = "9999"
-        StartupModule.Ini.ClientInfo.CurrentFolderLevel = 9
+        StartupModule.Ini.Settings.ReservedText1 = m_clsEncode.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(plMsqOrder).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = "9999"
+        StartupModule.Ini.Settings.ReservedNumber1 = 9
 
         'Web接続の準備
-        AppGlobals.gobjFTP_Options = New WebDavClient(StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.gobjFTP_Options)
-        AppGlobals.gobjFTP_Options.LogFilePath = AppGlobals.gstrWebLogFile
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(plMsqOrder), "", "", "", False)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
-        Dim lstrWebFolder As String = m_clsEncode.strSFTP_ExeFilePath("/" & StartupModule.Ini.ClientInfo.arrServer_Setting(plMsqOrder).s_server_start_folder.Trim & "/" & AppGlobals.gobjFTP_Options.NormalizePath(pstrStartFolder), "/")
+        Dim lstrWebFolder As String = m_clsEncode.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(plMsqOrder).BackupSuffix.Trim & "/" & AppGlobals.WebClient.NormalizePath(pstrStartFolder), "/")
 
-        m_cmnFunc.prStrMsg_disp(StartupModule.Ini.ClientInfo.CurrentServerKey, fpoMsgLbl)
+        m_cmnFunc.SetLabelText(StartupModule.Ini.Settings.ReservedText1, fpoMsgLbl)
 
         ' The totals are added to and never reset here, so the caller must zero them first. Depth
         ' starts at 0.
@@ -81,11 +81,11 @@ Module WebFolderScanner
         pintLevel = pintLevel + 1
 
         'Web のファイルリスト取得
-        lintRtn = AppGlobals.gobjFTP_Options.FetchEntries(pstrFolder, larrEntries, fpoMsgLbl1, False)
+        lintRtn = AppGlobals.WebClient.FetchEntries(pstrFolder, larrEntries, fpoMsgLbl1, False)
         If lintRtn < 0 Then
             MessageBox.Show("Web のファイルリストの取得に失敗しました。" & vbCrLf & vbCrLf & _
                             "Folder=" & pstrFolder & vbCrLf & vbCrLf & _
-                            AppGlobals.gobjFTP_Options.LastErrorMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            AppGlobals.WebClient.LastErrorMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return lintRtn
         End If
 

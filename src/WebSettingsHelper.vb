@@ -16,10 +16,10 @@ Public Module WebSettingsHelper
         ' ProgressDisplay is not.
         web.ErrorCount = 0
         web.BytesUploaded = 0
-        web.PauseSeconds = StartupModule.Ini.ClientInfo.WaitSeconds
-        web.VerboseLogging = string_.ToBoolean(StartupModule.Ini.ClientInfo.LogVerbose.Trim())
-        web.ShowErrorDialog = StartupModule.Ini.ClientInfo.ShowErrors
-        web.ShowProgress = string_.ToBoolean(StartupModule.Ini.ClientInfo.ProgressDisplay)
+        web.PauseSeconds = StartupModule.Ini.Settings.WeightTime
+        web.VerboseLogging = string_.ToBoolean(StartupModule.Ini.Settings.FtpSysLogFlag.Trim())
+        web.ShowErrorDialog = StartupModule.Ini.Settings.ReservedFlag1
+        web.ShowProgress = string_.ToBoolean(StartupModule.Ini.Settings.ProcessDisplay)
 
     End Sub
 

@@ -352,8 +352,8 @@ Public Class XmlSettingsStore
         Dim fileBackup As String
         Dim fLine As String = ""                    'ファイルに書き込む1行分の文字列
 
-        cpKey = _helper.bny(cpKey)
-        cpCols = _helper.bny(cpCols)
+        cpKey = _helper.半角変換(cpKey)
+        cpCols = _helper.半角変換(cpCols)
 
         cpValue = EscapeValue(cpValue)      '特殊文字の置き換え
 
@@ -454,8 +454,8 @@ Public Class XmlSettingsStore
         Dim doc As New XmlDocument()
         Dim fRet As String = ReadErrorToken          'メソッド戻り値
 
-        cpKey = _helper.bny(cpKey)
-        cpCols = _helper.bny(cpCols)
+        cpKey = _helper.半角変換(cpKey)
+        cpCols = _helper.半角変換(cpCols)
 
         If Not IO.File.Exists(_settingsPath) Then
             Return ReadErrorToken
@@ -487,7 +487,7 @@ Public Class XmlSettingsStore
         Dim fBackup As String          'バックアップファイル名称
         Dim x As String = ""
 
-        cpKey = _helper.bny(cpKey)
+        cpKey = _helper.半角変換(cpKey)
 
         If Not IO.File.Exists(_settingsPath) Then
             MessageBox.Show("設定ファイルが存在しません" & System.Environment.NewLine & Me._settingsPath, "設定保存", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -536,8 +536,8 @@ Public Class XmlSettingsStore
         Dim fBackup As String          'バックアップファイル名称
         Dim fLine As String = ""
 
-        cpKey = _helper.bny(cpKey)
-        cpCols = _helper.bny(cpCols)
+        cpKey = _helper.半角変換(cpKey)
+        cpCols = _helper.半角変換(cpCols)
 
         If Not IO.File.Exists(_settingsPath) Then
             MessageBox.Show("設定ファイルが存在しません" & System.Environment.NewLine & Me._settingsPath, "設定保存", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -338,7 +338,7 @@ Public Class ZipArchiver
                             '_________________________________________
                             '  圧縮しない拡張子
                             StrCompExt_toLowerSeikei = System.IO.Path.GetExtension(strFullPath)
-                            StrCompExt_toLowerSeikei = Me.DZip.bkd(StrCompExt_toLowerSeikei, ".").ToLower
+                            StrCompExt_toLowerSeikei = Me.DZip.RemovePrefix(StrCompExt_toLowerSeikei, ".").ToLower
                             ' strNoCompExt is wrapped in commas, so only a whole extension
                             ' matches: ",jpg,png," matches "jpg" but not "jp". An empty extension
                             ' never matches.
@@ -371,7 +371,7 @@ Public Class ZipArchiver
                             ' at the archive root.
                             strDirPath = System.IO.Path.GetDirectoryName(efiles(I).ezl)
                             FName = System.IO.Path.GetFileName(efiles(I).ezl)   '拡張子ありファイル名
-                            Call Me.DZip.bsk((I + 1).ToString("#,0") & "/" & efiles.Length.ToString("#,0") & " F:" & FName _
+                            Call Me.DZip.SetLabelText((I + 1).ToString("#,0") & "/" & efiles.Length.ToString("#,0") & " F:" & FName _
                                    , pLabelHakken)
                             Pt = 6
                             m_zip1.AddFile(strFullPath, strDirPath)
@@ -394,7 +394,7 @@ Public Class ZipArchiver
                     End If
                 Next I
 
-                Call Me.DZip.bsk("", pLabelHakken)
+                Call Me.DZip.SetLabelText("", pLabelHakken)
                 Pt = 8
 
                 If Me.pg_SonotaBar IsNot Nothing Then

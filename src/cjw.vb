@@ -42,22 +42,22 @@ Module FileUploader
 
         result = 0
         stopRequested = False
-        StartupModule.Log.epk("dav011_UpLoad in  " & CStr(clientNo))
+        StartupModule.Log.WriteTrace("dav011_UpLoad in  " & CStr(clientNo))
 
         ' The ClientInfo fields are set per run. cly "0001" is the same code used as p_code in
         ' every dav011 query and in UploadFile.
-        StartupModule.Ini.ClientInfo.clw = pathBuilder.bzu(StartupModule.Ini.ClientInfo.cjo(clientNo).cue)
-        StartupModule.Ini.ClientInfo.cly = "0001"
-        StartupModule.Ini.ClientInfo.clz = 1
-        StartupModule.Ini.ClientInfo.clx = backupSettings.bmf()
+        StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(clientNo).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = "0001"
+        StartupModule.Ini.Settings.ReservedNumber1 = 1
+        StartupModule.Ini.Settings.ReservedText2 = backupSettings.bmfGetTimeStamp()
 
-        ' Each run replaces the shared client in AppGlobals.cwj with a new one for this
+        ' Each run replaces the shared client in AppGlobals.WebClient with a new one for this
         ' connection.
-        AppGlobals.cwj = New WebDavClient(StartupModule.Ini.ClientInfo.cjo(clientNo), "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(clientNo), "", "", "", False)
 
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.cwj)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
 
-        AppGlobals.cwj.LogFilePath = AppGlobals.cwk
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
         'クローズ識別
         FileTransferModule.SetUpDnStopFlag(False)
@@ -118,7 +118,7 @@ Module FileUploader
         Dim fullPath As String = ""
 
         Dim kind As Integer = 0
-        Dim startTime As String = backupSettings.bmf()
+        Dim startTime As String = backupSettings.bmfGetTimeStamp()
         uploadCount = 0
         extraText = ""
 
@@ -131,7 +131,7 @@ Module FileUploader
 
         Dim succeeded As Boolean = True
 
-        StartupModule.Log.epk("dav011_UpLoad_sub in  " & CStr(clientNo) & ":" & StartupModule.Ini.ClientInfo.clw)
+        StartupModule.Log.WriteTrace("dav011_UpLoad_sub in  " & CStr(clientNo) & ":" & StartupModule.Ini.Settings.ReservedText1)
 
         ' The stop flag is checked before touching the queue. -99999 makes UploadWithRetry return
         ' at once without counting this pass.
@@ -186,11 +186,11 @@ Module FileUploader
             '           ファイル
             '
             'プログレスバー
-            StartupModule.Log.epk("dav011_UpLoad_sub ファイル  " & StartupModule.Ini.ClientInfo.clw & ":" & fullPath)
-            progressText = StartupModule.Ini.ClientInfo.clw & "：" & System.IO.Path.GetFileName(fullPath)
-            backupSettings.bsk(progressText, progressLabel)
+            StartupModule.Log.WriteTrace("dav011_UpLoad_sub ファイル  " & StartupModule.Ini.Settings.ReservedText1 & ":" & fullPath)
+            progressText = StartupModule.Ini.Settings.ReservedText1 & "：" & System.IO.Path.GetFileName(fullPath)
+            backupSettings.SetLabelText(progressText, progressLabel)
             'メッセージ
-            backupSettings.bsk("", messageLabel)
+            backupSettings.SetLabelText("", messageLabel)
             '   転送、DB登録
             result = BackupModule.CheckFileNameLength(fullPath, fullPath, checkPath, uploadCount, extraText, messageLabel, False)
             ' A failure here does not skip the DB update below. Both steps always run, and either
@@ -199,7 +199,7 @@ Module FileUploader
                 succeeded = False
             End If
             '   DB更新
-            If StartupModule.Ini.ClientInfo.cmc = 1 Then
+            If StartupModule.Ini.Settings.ReservedNumber2 = 1 Then
                 'イニシャルモードによる転送の時に、DBを最新とする場合
                 result = BackupModule.UploadFile(clientNo, fileName, fullPath, "0001", 0, "", startTime, uploadCount, Nothing, messageLabel)
             Else
@@ -209,14 +209,14 @@ Module FileUploader
                 succeeded = False
             End If
             'プログレスバー
-            backupSettings.bsk("", progressLabel)
+            backupSettings.SetLabelText("", progressLabel)
             'メッセージ
-            backupSettings.bsk("", messageLabel)
+            backupSettings.SetLabelText("", messageLabel)
         Else
             '
             '           フォルダ
             'プログレスバー
-            StartupModule.Log.epk("dav011_UpLoad_sub フォルダ  " & fullPath)
+            StartupModule.Log.WriteTrace("dav011_UpLoad_sub フォルダ  " & fullPath)
 
             '　　フォルダのバックアップ
             result = BackupModule.BackupFolderRows(clientNo, fileName, totalBytes, folderFileCount, 0, startTime, fullPath, checkPath, destFolder, "", uploadCount, extraText, folderRowCount, progressLabel, messageLabel, False)
@@ -224,9 +224,9 @@ Module FileUploader
                 succeeded = False
             End If
             'プログレスバー
-            backupSettings.bsk("", progressLabel)
+            backupSettings.SetLabelText("", progressLabel)
             'メッセージ
-            backupSettings.bsk("", messageLabel)
+            backupSettings.SetLabelText("", messageLabel)
 
         End If
 
@@ -248,7 +248,7 @@ Module FileUploader
                      "必要なら、再度、ドラッグドロップして下さい。" & vbCrLf &
                      fullPath
             End If
-            answer = MessageBox.Show("＜＜ 送信エラー ＞＞   ：" & StartupModule.Ini.ClientInfo.clw & vbCrLf & vbCrLf &
+            answer = MessageBox.Show("＜＜ 送信エラー ＞＞   ：" & StartupModule.Ini.Settings.ReservedText1 & vbCrLf & vbCrLf &
                                  logText & vbCrLf & vbCrLf &
                                  "中止しますか？" & vbCrLf,
                                  "",
@@ -286,14 +286,14 @@ Module FileUploader
         '//    1          正常終了 ある
         '//
 
-        Dim gateway As New OdbcRecordGateway(AppGlobals.cxr)
+        Dim gateway As New OdbcRecordGateway(AppGlobals.LogConnection)
         Dim record As OdbcRecordGateway.DataRecord
         record = Nothing
         Dim count As Integer
         Dim sql As String = ""
 
         count = 0
-        Dim storedName As String = pathBuilder.bzu(fileName)
+        Dim storedName As String = pathBuilder.bzuMakeServerKey(fileName)
 
         fullPath = ""
 
@@ -331,13 +331,13 @@ Module FileUploader
         '//      messageLabel    in/out    メッセージ
         '//
 
-        Dim gateway As New OdbcRecordGateway(AppGlobals.cxr)
+        Dim gateway As New OdbcRecordGateway(AppGlobals.LogConnection)
         Dim count As Integer
 
         Dim sql As String = ""
 
         count = 0
-        Dim storedName As String = pathBuilder.bzu(fileName)
+        Dim storedName As String = pathBuilder.bzuMakeServerKey(fileName)
 
         fullPath = fullPath.Trim
 
@@ -381,7 +381,7 @@ Module FileUploader
             Return (0)
         End If
 
-        Dim gateway As New OdbcRecordGateway(AppGlobals.cxr)
+        Dim gateway As New OdbcRecordGateway(AppGlobals.LogConnection)
         Dim record As OdbcRecordGateway.DataRecord
         record = Nothing
         Dim result As Integer = 0
@@ -413,7 +413,7 @@ Module FileUploader
 
         ' IndexOf = 0 means the path starts with the download folder. Such files are refused so
         ' downloaded copies are not uploaded back.
-        If fullPath.IndexOf(AppGlobals.cxe.Trim) = 0 Then
+        If fullPath.IndexOf(AppGlobals.DownloadFolder.Trim) = 0 Then
             If clientNo = 0 Then
                 MessageBox.Show("ダウンロードフォルダのファイルは" & vbCrLf & "アップロードできません。" & vbCrLf & vbCrLf & fullPath & vbCrLf, "",
                                     System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
@@ -422,7 +422,7 @@ Module FileUploader
         End If
 
         ' Files under the system work folder are refused by the same rule.
-        If fullPath.IndexOf(AppGlobals.cwy.Trim) = 0 Then
+        If fullPath.IndexOf(AppGlobals.WorkFolder.Trim) = 0 Then
             If clientNo = 0 Then
                 MessageBox.Show("システム作業フォルダのファイルは" & vbCrLf & "アップロードできません。" & vbCrLf & vbCrLf & fullPath & vbCrLf, "",
                                     System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
@@ -431,10 +431,10 @@ Module FileUploader
         End If
 
         gateway.ClearRecord(record)
-        record.Name = pathBuilder.bzu(fileName)
-        record.dns = "0001"
+        record.Name = pathBuilder.bzuMakeServerKey(fileName)
+        record.Code = "0001"
         ' QinTime is the sort key used by the queue search, so it decides upload order.
-        record.QinTime = backupSettings.bmf()
+        record.QinTime = backupSettings.bmfGetTimeStamp()
         record.FullFileName = fullPath.Trim
         record.TmpFileName = ""
         record.WkFlag = 0
@@ -443,7 +443,7 @@ Module FileUploader
         record.Extra01 = ""
         record.Extra02 = ""
         record.Extra03 = ""
-        record.doc = ""
+        record.Extra04 = ""
         record.Extra05 = ""
 
         result = gateway.InsertRecord(record)
@@ -452,7 +452,7 @@ Module FileUploader
         If result < 0 Then
             Dim errorText As String = ""
             errorText = "dav010.wkfg = 3.4（更新、新規） の挿入に失敗した。" & vbCrLf & "ファイル名=" & fullPath
-            StartupModule.Log.epq(2, "BkUp_UpLoad_File Error" & vbCrLf & errorText, "")
+            StartupModule.Log.WriteError(2, "BkUp_UpLoad_File Error" & vbCrLf & errorText, "")
             MessageBox.Show(errorText, "", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
             gateway.Dispose(False)
             Return (-1)
@@ -501,27 +501,27 @@ Module OnlineDbUploader
             Return (0)
         End If
 
-        AppGlobals.cwj = New WebDavClient(StartupModule.Ini.ClientInfo.cjo(clientNo), "", "", "", False)
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(clientNo), "", "", "", False)
 
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.cwj)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
 
-        AppGlobals.cwj.LogFilePath = AppGlobals.cwk
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
 
         'バックアップ
-        AppGlobals.cwj.ShowProgress = False
+        AppGlobals.WebClient.ShowProgress = False
 
-        StartupModule.Ini.ClientInfo.clw = pathBuilder.bzu(StartupModule.Ini.ClientInfo.cjo(clientNo).cue)
+        StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(clientNo).BasePath)
         ' This upload uses cly "0101", unlike the "0001" used for queued files.
-        StartupModule.Ini.ClientInfo.cly = "0101"
-        StartupModule.Ini.ClientInfo.clz = 1
-        StartupModule.Ini.ClientInfo.clx = backupSettings.bmf()
+        StartupModule.Ini.Settings.ReservedText3 = "0101"
+        StartupModule.Ini.Settings.ReservedNumber1 = 1
+        StartupModule.Ini.Settings.ReservedText2 = backupSettings.bmfGetTimeStamp()
 
         Dim localDbPath As String
-        Dim remotePath As String = pathBuilder.byk("/" & StartupModule.Ini.ClientInfo.cjo(clientNo).cuj.Trim & "/^~!ac", "/")
+        Dim remotePath As String = pathBuilder.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(clientNo).BackupSuffix.Trim & "/^~!ac", "/")
         ' The local database file is taken from the system work folder.
-        localDbPath = AppGlobals.cwy & "Fonline.mdb"
+        localDbPath = AppGlobals.WorkFolder & "Fonline.mdb"
         ' A negative result means failure, and errorText carries the reason shown to the user.
-        result = AccessBackup.etf(clientNo, 0, remotePath, localDbPath, AppGlobals.cvs, errorText, infoLabel)
+        result = AccessBackup.etf(clientNo, 0, remotePath, localDbPath, AppGlobals.MainDbPassword, errorText, infoLabel)
         If result < 0 Then
             MessageBox.Show("bakupOnline.mdb のバックアップに失敗しました。" & vbCrLf & errorText, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
