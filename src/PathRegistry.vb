@@ -410,4 +410,15 @@ Public Module PathRegistry
 
     End Function
 
+    ' *************************************************
+    ' dav013 の検索用インデックス　（False = 削除、True = 作成）
+    ' *************************************************
+    Private Function RefreshIndexFile(ByVal Create As Boolean) As Integer
+        Dim msg As String = ""
+        If Create Then
+            Return AppGlobals.DataAccess.ExecuteSql("create index dav013_parent on dav013 (s_name,p_code,parent)", msg)
+        End If
+        Return AppGlobals.DataAccess.ExecuteSql("drop index dav013_parent on dav013", msg)
+    End Function
+
 End Module

@@ -64,8 +64,3 @@ Partial Public Class FileSplitter
         Throw New NotImplementedException()
     End Function
 End Class
-Partial Module PathRegistry
-    Public Function RefreshIndexFile(ParamArray a() As Object) As Integer
-        Throw New NotImplementedException()
-    End Function
-End Module
