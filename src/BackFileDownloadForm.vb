@@ -152,7 +152,7 @@ Public Class BackFileDownloadForm
             Else
                 StatusBarLabel.Text = "○ ファイルダウンロード完了。。" & LocalFileName
                 ' The folder is quoted so a path with spaces reaches Explorer as one argument.
-                System.Diagnostics.Process.Start("EXPLORER.EXE", """" & LocalFolder & """")
+                System.Diagnostics.Process.Start("EXPLORER.EXE", """" & LocalFolder.TrimEnd("\"c) & """")
                 ' Cleared before Close so FormClosing does not ask for confirmation.
                 ' _downloadResult 1 tells the caller a file was fetched.
                 OkFlg = False

@@ -181,7 +181,7 @@ Module BackupModule
 
             Dim fnBaseMk As String = AppGlobals.WorkFolder & "Fonline.mdb"
 
-            nRtn = AccessBackup.BackupDatabase(ifolder, 0, sCurDir, fnBaseMk, AppGlobals.MainDbPassword, errMsg, lblSub)
+            nRtn = AccessBackup.UploadAccessFile(ifolder, 0, sCurDir, fnBaseMk, AppGlobals.MainDbPassword, errMsg, lblSub)
             If nRtn < 0 Then
                 MessageBox.Show("bakupOnline.mdb のバックアップに失敗しました。" & vbNewLine & errMsg, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If

@@ -85,6 +85,126 @@ Friend Module AccessBackup
         UploadAccessBackups = iCount
     End Function
 
+    '   Access DB ファイル１つをバックアップする（Access 設定１～３、Fonline.mdb）
+    '   DB を BkOnTmp に最適化コピーし、圧縮・暗号化して Local_DataBase_Dir/AppCode/ にアップロードする。
+    '   dav012 に転送ログ、dav010 に p_code "0101"・fullfname "\\~!ac\AppCode\ファイル名" の行を書く。
+    '   AppGlobals.WebClient を使う（呼出し側で作成済み）。
+    '   戻り値  1 = 成功、-1 = エラー（LocalBackUp_Body が Nothing でなければ、そこにエラー内容）
+    Public Function UploadAccessFile(ByVal FuncNo As Integer, ByVal AppCode As Integer, ByVal Local_DataBase_Dir As String, ByVal AccFileName As String, ByVal AccPassword As String, Optional ByRef LocalBackUp_Body As Object = Nothing, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing) As Integer
+        Dim FileName As String = Path.GetFileName(AccFileName.Trim())
+        Dim LocalFName As String = ObjCONV.NormalizePath(AppGlobals.TempFolder & "\" & FileName)
+        Dim extName As String = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+        Dim Local_ZipName As String = LocalFName & extName
+        Dim WebDir As String = ObjDAVUnit.CollapseSeparators(Local_DataBase_Dir & "/" & AppCode.ToString(), "/")
+        Dim WebPath As String = ObjDAVUnit.CollapseSeparators(WebDir & "/" & FileName.ToLower() & extName, "/")
+        Dim StartTime As Integer = System.Environment.TickCount And &H7FFFFFFF
+        Dim ElapsedTime As Integer
+        Dim SendBytes As Long
+        Dim rtn As Integer
+
+        StartupModule.Log.WriteSeparator("=")
+        StartupModule.Log.Write(0, "Access Up開始 " & AccFileName, "")
+
+        If Not File.Exists(AccFileName) Then
+            Return AccessUploadError("Accessファイルが、存在しません。" & vbCrLf & "ファイル名=" & AccFileName, AccFileName, LocalBackUp_Body, Labelfile)
+        End If
+
+        '使用中の DB でも壊れたコピーを送らないよう、最適化したコピーを送る
+        Call ObjFileTime.SetLabelText(Labelfile, "File=" & FileName & "  最適化コピー 中。。")
+        Call ObjCONV.DeleteFile(LocalFName, 3)
+        Call ObjCONV.DeleteFile(Local_ZipName, 3)
+        If AccessDbCompactor.CompactAccessDbWithPassword(AccFileName, LocalFName, AccPassword) < 1 Then
+            Return AccessUploadError("Accessファイルの最適化コピーに失敗" & vbCrLf & "ファイル名=" & AccFileName, AccFileName, LocalBackUp_Body, Labelfile)
+        End If
+
+        Call ObjFileTime.SetLabelText(Labelfile, "File=" & FileName & "  ファイル圧縮 中。。")
+        If FileTransferModule.UploadFile(LocalFName, Local_ZipName, LocalBackUp_Body, Labelfile) < 0 Then
+            Return AccessUploadError("圧縮暗号化失敗    " & CStr(LocalBackUp_Body), AccFileName, LocalBackUp_Body, Labelfile)
+        End If
+
+        Call ObjFileTime.SetLabelText(Labelfile, "File=" & FileName & "  Web UpLoad 中。。")
+        If AppGlobals.WebClient.CheckPathExists(WebDir, Nothing, False, True) < 0 Then
+            Return AccessUploadError("転送先フォルダ作成 失敗   " & WebDir & vbCrLf & AppGlobals.WebClient.LastErrorMessage, AccFileName, LocalBackUp_Body, Labelfile)
+        End If
+        StartupModule.Log.WriteDetail("Local  =" & Local_ZipName)
+        StartupModule.Log.WriteDetail("Logical=" & WebPath)
+        rtn = AppGlobals.WebClient.UploadInParts(WebPath, Local_ZipName, StartupModule.Ini.Settings.Servers(FuncNo).RetryCount, LocalBackUp_Body)
+        ElapsedTime = (System.Environment.TickCount And &H7FFFFFFF) - StartTime
+        SendBytes = ObjCONV.GetFileSize(Local_ZipName)
+        Call ObjCONV.DeleteFile(LocalFName, 3)
+        Call ObjCONV.DeleteFile(Local_ZipName, 3)
+        If rtn < 0 Then
+            'エラー件数は WebClient が数えている
+            Return AccessUploadError("送信失敗   " & AppGlobals.WebClient.LastErrorMessage, AccFileName, LocalBackUp_Body, Labelfile, ElapsedTime, SendBytes, False)
+        End If
+        rtn = TransferLogQueries.InsertTransferLog(2, AccFileName, ElapsedTime, SendBytes, "", "")
+
+        'dav010 に登録（更新 wkfg 3、新規 wkfg 4）
+        Dim dav010 As New OdbcRecordStore(AppGlobals.MainConnection)
+        Dim SPara As OdbcRecordStore.FileRecord = Nothing
+        Dim sServer As String = ObjDAVUnit.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(FuncNo).BasePath)
+        Dim sKey As String = FileTransferModule.BuildAcPath(AppCode, FileName.ToLower())
+        Dim sNow As String = Now.ToString("yyMMddHHmmss")
+        rtn = dav010.GetRecordByKey(sServer, "0101", sKey, SPara)
+        If rtn < 0 Then
+            dav010.Dispose(False)
+            Return AccessUploadError("dav010の 検索に失敗した。" & vbCrLf & "WebServer=" & sServer & " ファイル名=" & AccFileName, "", LocalBackUp_Body, Labelfile)
+        End If
+        If rtn = 0 Then
+            dav010.ClearRecord(SPara)
+            SPara.SiteName = sServer
+            SPara.Code = "0101"
+            SPara.FullFileName = sKey
+            SPara.WebFileName = AppGlobals.WebClient.NormalizePath(WebPath)
+            SPara.BaseFolder = System.IO.Path.GetDirectoryName(sKey)
+            SPara.History = ""
+            SPara.Extra01 = "" : SPara.Extra02 = "" : SPara.Extra03 = "" : SPara.Extra04 = ""
+            SPara.Extra05 = "" : SPara.Extra06 = "" : SPara.Extra07 = "" : SPara.LockFlag = ""
+        End If
+        SPara.WorkNo = AppCode
+        SPara.WorkFlag = If(rtn > 0, 3, 4)
+        SPara.FileUpdated = sNow
+        SPara.FileSize = ObjCONV.GetFileSize(AccFileName)
+        SPara.WebSize = 0
+        SPara.Lot = sNow
+        SPara.ClientName = System.Environment.MachineName
+        SPara.History = If(rtn > 0, "U", "I") & sNow & "," & SPara.History
+        SPara.ErrorMessage = ""
+        SPara.ReferenceUpdated = Now.ToString("yy/MM/dd HH:mm:ss")
+        SPara.ReferenceWebDate = Now.ToString("yy/MM/dd HH:mm:ss")
+        SPara.IsEnabled = "1"
+        If rtn > 0 Then
+            rtn = dav010.UpdateRecord(SPara)
+        Else
+            rtn = dav010.Insert(SPara)
+            If rtn >= 0 Then Call PathRegistry.RegisterFolderPath(SPara.SiteName, SPara.Code, SPara.FullFileName)
+        End If
+        dav010.Dispose(False)
+        If rtn < 0 Then
+            Return AccessUploadError("dav010 の更新・挿入に失敗した。" & vbCrLf & "WebServer=" & sServer & " ファイル名=" & AccFileName, "", LocalBackUp_Body, Labelfile)
+        End If
+
+        StartupModule.Log.WriteLog(0, "UpLoad 成功 File=" & FileName & "  時間=" & ((System.Environment.TickCount And &H7FFFFFFF) - StartTime), "")
+        Call ObjFileTime.SetLabelText(Labelfile, "")
+        Return 1
+    End Function
+
+    '   UploadAccessFile のエラー処理：ログ、メッセージ、エラー件数、dav012（LogFileName が空なら書かない）
+    Private Function AccessUploadError(ByVal ErrMessage As String, ByVal LogFileName As String, ByRef LocalBackUp_Body As Object, ByRef Labelfile As System.Windows.Forms.Label, Optional ByVal ElapsedTime As Integer = 0, Optional ByVal SendBytes As Long = 0, Optional ByVal CountError As Boolean = True) As Integer
+        StartupModule.Log.WriteError(2, "BkUp_UpLoad_Access Error" & vbCrLf & ErrMessage, "")
+        If Not IsNothing(LocalBackUp_Body) Then
+            LocalBackUp_Body = ErrMessage
+        Else
+            MessageBox.Show(ErrMessage, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
+        If CountError Then AppGlobals.WebClient.ErrorCount = AppGlobals.WebClient.ErrorCount + 1
+        If LogFileName <> "" Then
+            Call TransferLogQueries.InsertTransferLog(-1, LogFileName, ElapsedTime, SendBytes, ErrMessage, "")
+        End If
+        Call ObjFileTime.SetLabelText(Labelfile, "")
+        Return -1
+    End Function
+
 End Module
 
 Friend Module SqlServerBackup
@@ -94,6 +214,63 @@ Friend Module SqlServerBackup
 
     Private ObjDB2 As New DbCommandRunner
     Private ObjDAVUnit As New PathBuilder
+
+    '   SQL Server バックアップ（設定１～３）：バッチでバックアップファイルを作り、/DAV_BaseFolder/^~!db/番号/ にアップロードする。
+    '   戻り値  アップロードした件数、-1 = フォルダ作成失敗、-99999 = 中断
+    Public Function UploadSqlBackups(ByVal FuncNo As Integer, ByRef TotalSendByteCnt As Long, ByRef TotalCopyCnt As Long, ByRef TotalSendPacketCnt As Integer, ByRef ErrorCnt As Integer, ByRef LocalBackUp_Body As Object, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing, Optional ByRef LabelWebPath As System.Windows.Forms.Label = Nothing, Optional ByRef add As Boolean = True) As Integer
+        If StartupModule.Ini.Settings.Servers(FuncNo).BasePath.Trim = "" Then
+            Return 0
+        End If
+        Dim rtn As Integer = 0
+        Dim iCount As Integer = 0
+        Dim iNo As Integer
+        Dim BatFile() As String = {StartupModule.Ini.Settings.SqlBatchFile1, StartupModule.Ini.Settings.SqlBatchFile2, StartupModule.Ini.Settings.SqlBatchFile3}
+        Dim BakFile() As String = {StartupModule.Ini.Settings.SqlBackupFile1, StartupModule.Ini.Settings.SqlBackupFile2, StartupModule.Ini.Settings.SqlBackupFile3}
+        Dim SqlId() As String = {StartupModule.Ini.Settings.SqlId1, StartupModule.Ini.Settings.SqlId2, StartupModule.Ini.Settings.SqlId3}
+        Dim SqlPw() As String = {StartupModule.Ini.Settings.SqlPassword1, StartupModule.Ini.Settings.SqlPassword2, StartupModule.Ini.Settings.SqlPassword3}
+
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(FuncNo), "", "", "", False)
+        Call WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        AppGlobals.WebClient.ShowProgress = add
+
+        Dim WebPath As String = ObjDAVUnit.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(FuncNo).BackupSuffix.Trim() & "/^~!db", "/")
+
+        For iNo = 1 To 3
+            If BakFile(iNo - 1).Trim = "" Then Continue For
+            If FileTransferModule.IsUpDnStopEnabled() = True Then Return -99999
+            If iCount = 0 Then
+                Call ObjFileTime.SetLabelText(Labelfile, StartupModule.Ini.Settings.Servers(FuncNo).DisplayName & "：DB フォルダ作成中。。。")
+                rtn = AppGlobals.WebClient.CheckPathExists(WebPath, Nothing, True, False)
+                If rtn < 0 Then
+                    StartupModule.Log.Write(3, "DBバックアップ  転送先フォルダ作成 失敗", "")
+                    StartupModule.Log.WriteEnd()
+                    If Not IsNothing(LocalBackUp_Body) Then
+                        LocalBackUp_Body = "アップロード先 フォルダ作成失敗" & vbCrLf & vbCrLf & AppGlobals.WebClient.LastErrorMessage
+                    Else
+                        MessageBox.Show("アップロード先 フォルダ作成失敗" & vbCrLf & vbCrLf & AppGlobals.WebClient.LastErrorMessage & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    End If
+                    ErrorCnt = AppGlobals.WebClient.ErrorCount + 1
+                    AppGlobals.WebClient = Nothing
+                    Return -1
+                End If
+            End If
+            Call ObjFileTime.SetLabelText(Labelfile, StartupModule.Ini.Settings.Servers(FuncNo).DisplayName & "：DB 設定" & iNo & " アップロード中。。")
+            rtn = UploadSqlServerBackup(FuncNo, iNo, WebPath, BatFile(iNo - 1).Trim, BakFile(iNo - 1).Trim, SqlId(iNo - 1), SqlPw(iNo - 1), LocalBackUp_Body, LabelWebPath)
+            If rtn >= 0 Then
+                iCount = iCount + 1
+                TotalSendPacketCnt = TotalSendPacketCnt + 1
+                TotalCopyCnt = TotalCopyCnt + ObjCONV.GetFileSize(BakFile(iNo - 1).Trim)
+            End If
+        Next
+        Call ObjFileTime.SetLabelText(Labelfile, "")
+        Call ObjFileTime.SetLabelText(LabelWebPath, "")
+
+        TotalSendByteCnt = AppGlobals.WebClient.BytesUploaded
+        ErrorCnt = AppGlobals.WebClient.ErrorCount
+        AppGlobals.WebClient = Nothing
+        Return iCount
+    End Function
 
     Public Function UploadSqlServerBackup(ByVal FuncNo As Integer, ByVal AppCode As Integer, ByVal Local_DataBase_Dir As String, ByVal Local_Backup_BAT As String, ByVal BAKfname As String, ByVal UserDBName As String, ByVal Passwd As String, Optional ByRef LocalBackUp_Body As Object = Nothing, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing) As Integer
         Dim LocalFName As String

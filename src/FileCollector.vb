@@ -666,7 +666,7 @@ Public Class FileCollector
 
         Dim folder As String
         Dim body As New System.Text.StringBuilder
-        Dim command As String = """" & NormalizePath(targetPath) & """"
+        Dim command As String = """" & NormalizePath(targetPath).Replace("\"c, IO.Path.DirectorySeparatorChar) & """"
 
         If kind = 2 Then
             folder = Environment.GetFolderPath(Environment.SpecialFolder.Programs)

@@ -176,6 +176,42 @@ Public Class FileSplitter
 
   End Function
 
+  ''' <summary>ファイル名の Decode（フォルダ直下のファイル名を復号して付け替える）</summary>
+  ''' <param name="SorceDir">フォルダ</param>
+  ''' <returns>付け替えた件数、負 = エラー</returns>
+  Public Function DecryptFileNames(ByVal SorceDir As String) As Integer
+
+    Application.DoEvents()
+
+    Dim cnt As Integer = 0
+    Dim fn As String = ""
+    Dim new_fn As String = ""
+    Dim pc As New PathCipher(p_Atk3)
+
+    For Each filePath As String In System.IO.Directory.GetFiles(SorceDir, "*", System.IO.SearchOption.TopDirectoryOnly)
+      fn = System.IO.Path.GetFileName(filePath)
+      ' 暗号化されていない名前（マーカーで始まらない）は、そのまま。復号できない名前は ""（メッセージは DecodePath が出す）。
+      new_fn = pc.DecodePath(fn)
+      If new_fn = "" Then Return -1
+      If new_fn <> fn Then
+        cf.SetLabelText("ファイル名 復号化中 " + CStr(cnt) + "   " + new_fn, p_Lbl)
+        Try
+          System.IO.File.Move(filePath, cs.NormalizePath(SorceDir + "\" + new_fn))
+        Catch ex As Exception
+          MessageBox.Show("ファイル名復号化 失敗" + vbCrLf + vbCrLf _
+                          + "Src= " + filePath + vbCrLf _
+                          + "Dst= " + new_fn + vbCrLf + vbCrLf _
+                          + "Er= " + ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+          Return -1
+        End Try
+        cnt = cnt + 1
+      End If
+    Next
+
+    Return cnt
+
+  End Function
+
 #End Region
 
 #Region "　Zipファイル__取出し"
@@ -441,13 +477,13 @@ Public Class FileSplitter
         ' Modes 1 and 3 unpack into the folder containing fOutWork, while the Else branch passes
         ' fOutWork itself.
         Dim fFold As String = System.IO.Path.GetDirectoryName(fOutWork)
-        ret = ArchiveApi.UnpackFile(fFold, fInWork, p_Atk1, p_Atk2, p_Lbl, Nothing, Nothing, Nothing)
+        ret = ArchiveApi.UnpackFile(fFold, fInWork, p_Atk2, p_Atk1, p_Lbl, Nothing, Nothing, Nothing)
       Case 2
         ret = Move_Zip.RunArchive(fInWork, fOutWork, p_Atk1, False, True, foldPath, p_Lbl, True)
       Case 3
         Dim fIn As String = fInWork + ".tgz"
         Dim fFold As String = System.IO.Path.GetDirectoryName(fOutWork)
-        ret = ArchiveApi.UnpackFile(fFold, fInWork, p_Atk1, p_Atk2, p_Lbl, Nothing, Nothing, Nothing)
+        ret = ArchiveApi.UnpackFile(fFold, fInWork, p_Atk2, p_Atk1, p_Lbl, Nothing, Nothing, Nothing)
         'ファイルの削除
         Try
           ' Only the .tgz name beside the input is removed, and a failed delete is ignored.

@@ -473,6 +473,28 @@ Module FileTransferModule
     Return 1
   End Function
 
+  '----------------------------------------------------
+  '   データベース（Fonline.mdb、BakupLog.mdb）を最適化する
+  '   最適化はファイルを入れ替えるので、その間 接続を閉じて、後で開き直す。
+  '   戻り値  1 = 正常、-1 = 失敗
+  '----------------------------------------------------
+  Public Function OptimizeDatabase() As Integer
+
+    Dim ret As Integer = 1
+
+    AppGlobals.MainConnection.Close()
+    AppGlobals.LogConnection.Close()
+    Try
+      If JetDbCompactor.CompactMdbFile(AppGlobals.WorkFolder + "Fonline.mdb", AppGlobals.MainDbPassword, 3, Nothing) < 1 Then ret = -1
+      If JetDbCompactor.CompactMdbFile(AppGlobals.WorkFolder + "BakupLog.mdb", AppGlobals.LogDbPassword, 3, Nothing) < 1 Then ret = -1
+    Finally
+      AppGlobals.MainConnection.Open()
+      AppGlobals.LogConnection.Open()
+    End Try
+
+    Return ret
+  End Function
+
 #End Region
 
 

@@ -167,7 +167,7 @@ Module FolderActions
                 Else
                     lstrLocalPath_pre = m_clsFiles.strPrepareLocalFolder(AppGlobals.DownloadFolder & "\" & _
                                     FileTransferModule.ResolveRemotePath( _
-                                    Path.GetDirectoryName(lodbApplData.CurrentRecord.FullFileName), pstrStartFolder))
+                                    Path.GetDirectoryName(lodbApplData.CurrentRecord.FullFileName) & "\", pstrStartFolder))
                 End If
 
                 '戻し先へ取得
@@ -194,7 +194,7 @@ Module FolderActions
             Else
                 lopenFolderDIr = AppGlobals.DownloadFolder
             End If
-            Process.Start("EXPLORER.EXE", """" & lopenFolderDIr & """")
+            Process.Start("EXPLORER.EXE", """" & lopenFolderDIr.TrimEnd("\"c) & """")
 
         Catch lexcpErr As Exception
             ' After an exception the reader is closed and the run still writes the end log line
@@ -210,7 +210,7 @@ Module FolderActions
             "  Err=" & lintErrCnt, 0)
 
         '処理結果Log表示
-        Process.Start("""" & AppGlobals.DownloadLogFile & """")
+        Process.Start("EXPLORER.EXE", """" & AppGlobals.DownloadLogFile & """")
 
         If lbcolSbFlg Then
             m_cmnFunc.SetLabelText("強制停止 ", fpoMsgLbl)

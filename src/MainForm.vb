@@ -749,9 +749,9 @@ Partial Public Class MainForm
                         Case "5"                    'フォルダ
                             _dgv(0, j).Value = (My.Resources.folder)
                         Case "6"
-                            _dgv(0, j).Value = (My.Resources.List_Down)
+                            _dgv(0, j).Value = (My.Resources.List_Down.ToBitmap)
                         Case Else
-                            _dgv(0, j).Value = (My.Resources.List_Down)
+                            _dgv(0, j).Value = (My.Resources.List_Down.ToBitmap)
                     End Select
 
                     '   ステータス
@@ -1093,7 +1093,7 @@ Partial Public Class MainForm
                             System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
         Else
             LblStatusBar.Text = "○ ファイルダウンロード完了。。" + siFileName
-            System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & siSaveFolder & Chr(34))
+            System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & siSaveFolder.TrimEnd("\"c) & Chr(34))
             ' Blocks the UI thread for 2 s while Explorer opens.
             System.Threading.Thread.Sleep(2000)
         End If
@@ -1588,7 +1588,7 @@ Partial Public Class MainForm
             '----------------------------------
             'パス情報作成
             '----------------------------------
-            wksFPath = bueMakeUpConPath(shbButtonAreaInfo.Length - 1)
+            wksFPath = bueMakeUpFullPath(shbButtonAreaInfo.Length - 1)
             wsprotocol_Prj_Code_PIC = cgcGetScheme()
             siResult = 0
 
@@ -1757,7 +1757,7 @@ Partial Public Class MainForm
             Exit Sub
         End If
 
-        System.Diagnostics.Process.Start(Chr(34) & exePath & Chr(34), Argument)
+        System.Diagnostics.Process.Start(exePath, Argument)
         System.Threading.Thread.Sleep(2000)
 
     End Sub
@@ -2085,7 +2085,7 @@ Partial Public Class MainForm
         Dim openFile As String = Application.StartupPath + "\_FonlineDB_Manual.pdf"
 
         If System.IO.File.Exists(openFile) Then
-            System.Diagnostics.Process.Start(Chr(34) & openFile & Chr(34))
+            System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & openFile & Chr(34))
         Else
             MessageBox.Show("説明書のファイルがありません。" & vbCrLf & vbCrLf & openFile, _
                             "エラーメッセージ", _
@@ -2141,7 +2141,7 @@ Partial Public Class MainForm
     '   
     '================================================================================
     Private Sub TSMダウンロードフォルダ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSMダウンロードフォルダ.Click
-        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppGlobals.DownloadFolder & Chr(34))
+        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppGlobals.DownloadFolder.TrimEnd("\"c) & Chr(34))
 
         System.Threading.Thread.Sleep(2000)
 
@@ -2152,7 +2152,7 @@ Partial Public Class MainForm
     '================================================================================
     Private Sub 作業フォルダ_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TSM作業フォルダ.Click
         ' Opens the log folder with the shell's default handler.
-        System.Diagnostics.Process.Start(AppGlobals.LogFolder)
+        System.Diagnostics.Process.Start("EXPLORER.EXE", Chr(34) & AppGlobals.LogFolder.TrimEnd("\"c) & Chr(34))
 
         System.Threading.Thread.Sleep(2000)
 

@@ -230,12 +230,12 @@ Partial Public Class MainForm2
 
     Private Sub OpenLicensePage(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _dotNetZipLabel.Click
         'Lic
-        System.Diagnostics.Process.Start("http://dotnetzip.codeplex.com/license")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", "http://dotnetzip.codeplex.com/license")
     End Sub
 
     Private Sub OpenProjectPage(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _showDotNetZipSiteButton.Click
         'DotNETZip Click
-        System.Diagnostics.Process.Start("http://dotnetzip.codeplex.com/")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", "http://dotnetzip.codeplex.com/")
     End Sub
 
     Private Sub UpdateOptionStates(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles _fileShareCheckBox.CheckedChanged

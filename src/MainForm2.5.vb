@@ -93,7 +93,7 @@ Partial Public Class MainForm2
 
             ' Process.Start on an .htm path opens it with the associated program. Notepad shows
             ' the raw text.
-            System.Diagnostics.Process.Start(testFile)
+            System.Diagnostics.Process.Start("EXPLORER.EXE", """" + testFile + """")
 
             System.Diagnostics.Process.Start("notepad.exe", testFile)
 
@@ -265,7 +265,7 @@ Partial Public Class MainForm2
                          MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button1)
 
         ' Sleep blocks the UI thread for 2 seconds after starting Explorer.
-        System.Diagnostics.Process.Start("EXPLORER.EXE", AppGlobals.DownloadFolder)
+        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + AppGlobals.DownloadFolder.TrimEnd("\"c) + """")
 
         Thread.Sleep(2000)
 
@@ -878,7 +878,7 @@ Partial Public Class MainForm2
     ''' </summary>
     Private Sub OnIntelPasswordLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _passwordStrengthLabel.Click
         Dim url As String = "https://www-ssl.intel.com/content/www/us/en/forms/passwordwin.html"
-        System.Diagnostics.Process.Start(url)
+        System.Diagnostics.Process.Start("EXPLORER.EXE", url)
 
 
         MessageBox.Show("＜＜ 注意 ＞＞" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
@@ -904,7 +904,7 @@ Partial Public Class MainForm2
 
     Private Sub OnDitLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _encryptionStrengthLabel.Click
         Dim url As String = "http://www.dit.co.jp/service/report/security-threat_v3.html"
-        System.Diagnostics.Process.Start(url)
+        System.Diagnostics.Process.Start("EXPLORER.EXE", url)
     End Sub
 
     Private Sub OnDitLinkEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles _encryptionStrengthLabel.MouseHover
@@ -918,7 +918,7 @@ Partial Public Class MainForm2
 
     Private Sub OnVectorLinkClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _extractToolLabel.Click
         Dim url As String = "http://www.vector.co.jp/soft/dl/winnt/util/se433376.html"
-        System.Diagnostics.Process.Start(url)
+        System.Diagnostics.Process.Start("EXPLORER.EXE", url)
     End Sub
 
 
@@ -980,26 +980,26 @@ Partial Public Class MainForm2
 
     Private Sub OnOpenFirstPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openWorkFolderButton.Click
 
-        System.Diagnostics.Process.Start("""" + _workFolderTextBox.Text + """")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + _workFolderTextBox.Text.TrimEnd("\"c) + """")
 
     End Sub
 
     Private Sub OnOpenSecondPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openOutFolderButton.Click
 
-        System.Diagnostics.Process.Start("""" + _outFolderTextBox.Text + """")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + _outFolderTextBox.Text.TrimEnd("\"c) + """")
 
     End Sub
 
     Private Sub OnOpenStorageFolderClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openInFolderButton.Click
 
         ' The folder is wrapped in quotes so a path with spaces reaches Explorer as one argument.
-        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + AppGlobals.UploadFolder + """")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + AppGlobals.UploadFolder.TrimEnd("\"c) + """")
         Thread.Sleep(2000)
     End Sub
 
     Private Sub OnOpenThirdPathClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _openLogFolderButton.Click
 
-        System.Diagnostics.Process.Start("""" + _logFolderTextBox.Text + """")
+        System.Diagnostics.Process.Start("EXPLORER.EXE", """" + _logFolderTextBox.Text.TrimEnd("\"c) + """")
 
     End Sub
 

@@ -774,7 +774,7 @@ Partial Public Class MainForm2
 		
 		strUnpackFolder = _fileCollector.NormalizePath(strWorkFolder & "\_解凍")
 		' Passing a folder path to Process.Start opens it in the shell.
-		Process.Start(strUnpackFolder)
+		Process.Start("EXPLORER.EXE", """" & strUnpackFolder & """")
 		
 		_hbWorkStepLabel.Text = "作業完了 件数=" & CStr(FileCount)
 		

@@ -241,7 +241,7 @@ Public Class OdbcLogViewerForm
         StatusLabel.Text = "データ表示中"
         StatusLabel.Refresh()
 
-        LogGrid.DataSource = ""
+        LogGrid.DataSource = Nothing
         LogGrid.Columns.Clear()
 
         If IsNothing(Connection) = False Then
@@ -388,7 +388,7 @@ Public Class OdbcLogViewerForm
             End Try
 
             'Exel起動
-            System.Diagnostics.Process.Start("""" & strOUT_FILE & """")
+            System.Diagnostics.Process.Start("EXPLORER.EXE", """" & strOUT_FILE & """")
             ' Stops the grid export from falling through into the query export.
             Return
         ElseIf DisplayTypeComboBox.SelectedIndex = 0 Then
@@ -429,7 +429,7 @@ Public Class OdbcLogViewerForm
 
             End Try
             'Exel起動
-            System.Diagnostics.Process.Start("""" & strOUT_FILE & """")
+            System.Diagnostics.Process.Start("EXPLORER.EXE", """" & strOUT_FILE & """")
         End If
     End Sub
 

@@ -355,7 +355,6 @@ Public Module PathRegistry
 
         L_RecCnt = 0
 
-        Connect.BeginTransaction()
 
         ' ====================
         Try

@@ -290,5 +290,103 @@ Module RemoteFileOps
     Return 1
 
   End Function
+
+  '----------------------------------------------------
+  '   指定されたファイルをdav010で論理削除する（サーバには過去履歴として残す）
+  '   戻り値  0:レコードがなかった、1:削除した、-1:Error
+  '----------------------------------------------------
+  Public Function w_FileDelete(ByVal Si As Integer, ByVal F_name As String, Optional ByVal sik As Boolean = False, Optional ByRef err_msg As Object = Nothing, Optional ByRef lab As Windows.Forms.Label = Nothing) As Integer
+
+    If StartupModule.Ini.Settings.Servers(Si).BasePath.Trim = "" Then
+      Return 0
+    End If
+
+    Dim store As OdbcRecordStore = New OdbcRecordStore(AppGlobals.MainConnection)
+    Dim rec As OdbcRecordStore.FileRecord = Nothing
+    Dim err_m As String = ""
+    Dim num As Integer
+    Dim lot As String = stringTool.bmfGetTimeStamp()
+
+    num = store.GetRecordByKey(pathTool.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Si).BasePath), "0001", F_name.ToLower.Trim, rec)
+    If num <= 0 Then
+      err_m = "論理削除エラー(dav010) 該当するファイルは、DBにありませんでした。" + vbCrLf
+      err_m += "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
+      err_m += F_name + vbCrLf
+      StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
+      If Not IsNothing(err_msg) Then
+        err_msg = err_m
+      Else
+        MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      End If
+      store.Dispose(False)
+      Return Math.Sign(num)
+    End If
+
+    '***********************************
+    '   サーバ上のファイルは、過去履歴へ繰り下げて残す
+    '***********************************
+    AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(Si), "", "", "", False)
+    WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+    AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+
+    Dim start_t As Integer = Environment.TickCount And Integer.MaxValue
+    num = AppGlobals.WebClient.UploadSplitFile(rec.WebFileName, StartupModule.Ini.Settings.Servers(Si).RetryCount, Nothing)
+    Dim time As Integer = (Environment.TickCount And Integer.MaxValue) - start_t
+    If num < 0 Then
+      err_m = "論理削除エラー" + "  " + "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
+      err_m += F_name + vbCrLf + AppGlobals.WebClient.LastErrorMessage
+      StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
+      If Not IsNothing(err_msg) Then
+        err_msg = err_m
+      Else
+        MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      End If
+      num = TransferLogQueries.InsertTransferLog(-1, rec.FullFileName, time, 0, "ファイル削除失敗   " & AppGlobals.WebClient.LastErrorMessage, "")
+      store.Dispose(False)
+      Return -1
+    End If
+    num = TransferLogQueries.InsertTransferLog(2, rec.FullFileName, time, 0, "", "")
+
+    '******************************
+    '    dav010　論理削除としてレコードを更新
+    '******************************
+    rec.WorkNo = 0
+    rec.WorkFlag = 2
+    rec.FileUpdated = ""
+    rec.FileSize = 0
+    rec.WebSize = 0
+    rec.Lot = lot
+    rec.ClientName = Environment.MachineName
+    rec.History &= "D" & lot & ","
+    rec.ErrorMessage = ""
+    rec.IsEnabled = "0"
+    num = store.UpdateRecord(rec)
+    store.Dispose(False)
+    If num < 0 Then
+      err_m = "w_FileDelete ClsODBC_dav010.データリーダ アップデートに失敗した。" + vbCrLf
+      err_m += "ファイル名=" + rec.FullFileName
+      StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
+      If Not IsNothing(err_msg) Then
+        err_msg = err_m
+      Else
+        MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+      End If
+      Return -1
+    End If
+
+    '------------------------------------------------------------------------------
+    '   複数サーバ削除時
+    '------------------------------------------------------------------------------
+    If sik = True Then
+      For t As Integer = 0 To AppGlobals.ServerCount - 1
+        If t <> Si Then
+          num = w_FileDelete(t, F_name, False, err_msg, lab)
+        End If
+      Next
+    End If
+
+    Return 1
+
+  End Function
 #End Region
 End Module

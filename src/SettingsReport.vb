@@ -25,6 +25,23 @@ Module SettingsReport
 
     End Function
 
+    Public Sub ShowReport()
+        '----------------------------------------------------------------------------------------
+        ' 機能      : システム情報（設定シート）をログフォルダにテキストで書き、開く（印刷・保管用）
+        '             ログフォルダのファイルは、起動時に７日で削除される。
+        '----------------------------------------------------------------------------------------
+        Dim fn As String
+
+        fn = cwDataBind.NormalizePath(AppGlobals.LogFolder & "\" & "Fonline設定シート.txt")
+        Try
+            System.IO.File.WriteAllText(fn, cwgetInfoFilePW(), System.Text.Encoding.UTF8)
+            Process.Start("EXPLORER.EXE", """" & fn & """")
+        Catch ex As Exception
+            MessageBox.Show("設定シートの表示に失敗しました。" & vbCrLf & vbCrLf & ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
+
+    End Sub
+
     ''' <summary>
     ''' This builds the whole recovery sheet text, which SaveSettingsReport hands to FileUtil.eyd.
     ''' Fields are printed straight from ClientInfo and FolderSlots, except Password 1, which goes

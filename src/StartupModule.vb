@@ -76,7 +76,7 @@ Module StartupModule
         isBackground = False
         hasCommandLine = False
         stopRequest = False
-        dropFiles = Nothing
+        dropFiles = New String() {}
         spanMode = 1
         forceFull = False
         errorMessage = ""
@@ -95,7 +95,7 @@ Module StartupModule
         ConfigSerializer.InitKey(CryptKey, MachineName + ConnectionDefaults.DefaultPassword)
         StringCipher.Initialize()
 
-        AppGlobals.InstanceId = CInt(Common.RandomNumber(100000))
+        AppGlobals.InstanceId = AppGlobals.OemCode
 
         Sync = New SettingsStore(ConnectionDefaults.DefaultUser, MachineName + ConnectionDefaults.DefaultPassword)
 
@@ -795,10 +795,10 @@ ModeSelect:
 
                 Call FileTransferModule.WriteLogEntry(0, "", "--- End ------- " & CInt(totalElapsed / 1000) & " s/ UP=" & AppGlobals.UploadedCount & "  Err=" & AppGlobals.ErrorCount, 1)
                 If AppGlobals.ErrorCount > 0 Then
-                    System.Diagnostics.Process.Start("""" & AppGlobals.UploadLogFile & """")
+                    System.Diagnostics.Process.Start("EXPLORER.EXE", """" & AppGlobals.UploadLogFile & """")
                     MessageBox.Show("<< エラー >>" & Ini.Settings.Servers(0).DisplayName & vbCrLf & vbCrLf & "アップデートでエラーが発生しました。" & vbCrLf & vbCrLf & "件数=" & AppGlobals.ErrorCount & vbCrLf & vbCrLf & "注）再度、実行すると、エラーを起したファイルのみ" & vbCrLf & "    アップデートを試みます。", "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
                 ElseIf Ini.Settings.CopyEndMessage = True Then
-                    System.Diagnostics.Process.Start("""" & AppGlobals.UploadLogFile & """")
+                    System.Diagnostics.Process.Start("EXPLORER.EXE", """" & AppGlobals.UploadLogFile & """")
                 End If
 
                 FinalizeSession(True)
@@ -924,7 +924,7 @@ ModeSelect:
                 Ini.Settings.ReservedText2 = Common.bmfGetTimeStamp()
 
                 ' //　ログインテスト
-                result = WebSettingsHelper.TestLogin(Ini.Settings.Servers(serverIndex), loginMessage, AppGlobals.WebLogFilePath, False)
+                result = WebSettingsHelper.TestConnection(Ini.Settings.Servers(serverIndex), loginMessage, AppGlobals.WebLogFilePath, False)
                 If result < 0 Then
                     message = "＊＊＊＊ Backup OnLine （ＤＢを、オンラインストレージにバックアップ）  ＊＊＊＊" + vbCrLf
                     message = message + "◆★ ログインテスト 失敗 ★◆ URL=" + Ini.Settings.Servers(serverIndex).BasePath.Trim + vbCrLf
@@ -1004,7 +1004,7 @@ ModeSelect:
                     localPath = AppGlobals.WorkFolder + "Fonline.mdb"
                     sizePart = 0
                     errorPart = 0
-                    result = AccessBackup.UploadDatabaseFile(serverIndex, 0, remotePath, localPath, AppGlobals.MainDbPassword, dbMessage, Nothing)
+                    result = AccessBackup.UploadAccessFile(serverIndex, 0, remotePath, localPath, AppGlobals.MainDbPassword, dbMessage, Nothing)
                     totalBytes += AppGlobals.WebClient.BytesUploaded
                     errorCount += AppGlobals.WebClient.ErrorCount
                     If result > 0 Then

@@ -348,6 +348,57 @@ Module StorageSync
         Return sFolder
     End Function
 
+    ''' <summary>
+    ''' フォルダー直下のファイルのリストを作成（BuildFolderListing と同じ10項目、FG 6）
+    ''' </summary>
+    Public Function BuildFileListing(ByVal storagePath As String, ByVal projectCode As String, ByVal baseFolder As String, ByVal showDeleted As Boolean) As String
+
+        Dim store As New OdbcRecordStore(AppGlobals.MainConnection)
+        Dim record As OdbcRecordStore.FileRecord = Nothing
+        Dim fileName As String = ""
+        Dim sFile As String = ""
+        Dim stFolder2 As String = backupSettings.RemoveSuffix(baseFolder.Trim, "\").ToLower
+
+        ' The folder key is made as in BuildFolderListing, then ends in "\" so that only the
+        ' files directly inside it split off as FileCode.
+        If backupSettings.TrimToLength(stFolder2, 2) = "\\" Then
+            stFolder2 = backupSettings.RemoveLeft(stFolder2, 2)
+        End If
+        If stFolder2 = "\" Then
+            stFolder2 = ""
+        End If
+        If stFolder2 <> "" And stFolder2.IndexOf(":") < 0 Then
+            stFolder2 = "\\" & stFolder2
+        End If
+        If stFolder2 <> "" Then
+            stFolder2 &= "\"
+        End If
+
+        Try
+            Using command As New System.Data.Odbc.OdbcCommand("select * from dav010 where s_name = ? and p_code = ? and fullfname like ? order by fullfname", AppGlobals.MainConnection)
+                command.Parameters.AddWithValue("s_name", pathBuilder.bzuMakeServerKey(storagePath))
+                command.Parameters.AddWithValue("p_code", projectCode.Trim)
+                command.Parameters.AddWithValue("fullfname", stFolder2 & "%")
+                Using reader As System.Data.Odbc.OdbcDataReader = command.ExecuteReader()
+                    While reader.Read()
+                        store.LoadRecord(reader, record)
+                        ' enabled 0 marks a deleted file; it is listed only when asked for.
+                        If SplitRelativePath(record.FullFileName, stFolder2, fileName) = FileCode AndAlso (showDeleted Or record.IsEnabled = EnabledFlag) Then
+                            sFile &= fileName & ",," & Math.Ceiling(record.FileSize / 1024).ToString & "," & record.ReferenceUpdated & "," & record.ReferenceWebDate & "," & _
+                                     baseFolder & "," & record.FullFileName & "," & record.WebFileName & "," & record.IsEnabled & "," & FileCode & vbCrLf
+                        End If
+                    End While
+                End Using
+            End Using
+        Catch ex As Exception
+            ' As in BuildFolderListing, a query error gives an empty list.
+            sFile = ""
+        End Try
+        store.Dispose(False)
+
+        Return sFile
+    End Function
+
     Private Function SplitRelativePath(ByVal fullPath As String, ByVal basePath As String, ByRef firstPart As String) As String
         Dim relativePath As String
         Dim position As Integer

@@ -64,7 +64,7 @@ Public Class TestForm
 
         ret = 0
         lbl = Nothing
-        ret = OnlineDbUploader.eqr(0, lbl)
+        ret = OnlineDbUploader.DownloadManagementDb(0, lbl)
     End Sub
 
     Private Sub WwbToDav010Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles WwbToDav010Button.Click

@@ -4413,14 +4413,14 @@ Public Class WebDavClient
                     entries(count).BaseName = _pathHelper.ParseSplitName(entries(count).Name, entries(count).PartIndex, entries(count).PartCount, "", "")
 
                     entries(count).RootRelativePath = _textUtil.bjv(entries(count).FullPath, entries(count).BaseName)
-                    entries(count).RootRelativePath = _textUtil.RemovePrefix(entries(count).RootRelativePath, _settings.RootFolder)
+                    entries(count).RootRelativePath = _textUtil.RemovePrefix(entries(count).RootRelativePath, "/" & _settings.RootFolder)
                 Else
 
                     entries(count).BaseName = ""
                     entries(count).PartIndex = 0
                     entries(count).PartCount = 0
 
-                    entries(count).RootRelativePath = _textUtil.RemovePrefix(entries(count).FullPath, _settings.RootFolder)
+                    entries(count).RootRelativePath = _textUtil.RemovePrefix(entries(count).FullPath, "/" & _settings.RootFolder)
                 End If
 
                 count = count + 1

@@ -23,4 +23,32 @@ Public Module WebSettingsHelper
 
     End Sub
 
+    ' *******************************************************************************
+    '   機能：接続（ログイン）テスト。設定値で接続し、ルートフォルダの一覧を取得する。
+    '   戻り値：1 成功、-1 失敗。message に結果の文言を返す（ダイアログは出さない）。
+    ' *******************************************************************************
+    Public Function TestConnection(ByVal settings As WebDavClient.ConnectionSettings, ByRef message As String, ByVal logFilePath As String, ByVal showProgress As Boolean) As Integer
+
+        Dim detail As Object = ""
+
+        If settings.BasePath Is Nothing OrElse settings.BasePath.Trim = "" Then
+            message = "接続失敗" & vbCrLf & vbCrLf & "接続先サーバのＵＲＬが、未設定です。"
+            Return -1
+        End If
+
+        Dim web As New WebDavClient(settings, "", "", "", False)
+        ConfigureWebSettings(web)
+        web.LogFilePath = logFilePath
+        web.ShowProgress = showProgress
+
+        If web.CheckConnection(detail) > 0 Then
+            message = "接続 成功" & vbCrLf & vbCrLf & "URL=" & settings.BasePath
+            Return 1
+        End If
+
+        message = "接続失敗" & vbCrLf & vbCrLf & "URL=" & settings.BasePath & vbCrLf & "err=" & CStr(detail)
+        Return -1
+
+    End Function
+
 End Module

@@ -521,12 +521,67 @@ Module OnlineDbUploader
         ' The local database file is taken from the system work folder.
         localDbPath = AppGlobals.WorkFolder & "Fonline.mdb"
         ' A negative result means failure, and errorText carries the reason shown to the user.
-        result = AccessBackup.etf(clientNo, 0, remotePath, localDbPath, AppGlobals.MainDbPassword, errorText, infoLabel)
+        result = AccessBackup.UploadAccessFile(clientNo, 0, remotePath, localDbPath, AppGlobals.MainDbPassword, errorText, infoLabel)
         If result < 0 Then
             MessageBox.Show("bakupOnline.mdb のバックアップに失敗しました。" & vbCrLf & errorText, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Else
             MessageBox.Show("アップロード 完了" & vbCrLf & vbCrLf & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
+        Return result
+
+    End Function
+
+    '   管理用ＤＢダウンロード（UploadManagementDb でアップした管理用ＤＢで、作業フォルダの Fonline.mdb を置き換える）
+    Public Function DownloadManagementDb(Optional ByVal clientNo As Integer = 0, Optional ByRef infoLabel As Windows.Forms.Label = Nothing) As Integer
+        '//
+        '//      clientNo     in     接続先区分
+        '//      infoLabel    in    表示先ラベル（インフォメーション）
+        '//   リターン= 0 終了（中止も含む）、1 置換え完了
+        '//             マイナス  エラー
+        '//
+        Dim answer As Integer
+        Dim result As Integer
+        Dim errorText As Object = ""
+
+        answer = MessageBox.Show("管理用ＤＢをダウンロードします。" & vbCrLf & vbCrLf &
+                                        "このパソコンの管理用ＤＢは、ダウンロードしたもので置き換えられます。" & vbCrLf & vbCrLf &
+                                        "よろしいですか？", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If answer <> Windows.Forms.DialogResult.Yes Then
+            Return (0)
+        End If
+
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(clientNo), "", "", "", False)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        AppGlobals.WebClient.ShowProgress = False
+
+        StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(clientNo).BasePath)
+        StartupModule.Ini.Settings.ReservedText3 = "0101"
+        StartupModule.Ini.Settings.ReservedNumber1 = 2
+        StartupModule.Ini.Settings.ReservedText2 = backupSettings.bmfGetTimeStamp()
+
+        ' アップロード先（UploadAccessFile の 送信先 ^~!ac/0/fonline.mdb）から、作業用フォルダへ受信・解凍する
+        Dim remoteFolder As String = pathBuilder.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(clientNo).BackupSuffix.Trim & "/^~!ac/0", "/")
+        Dim receiveFolder As String = fileCollector.NormalizePath(AppGlobals.TempFolder & "\ManagementDb\")
+        Dim localDbPath As String = AppGlobals.WorkFolder & "Fonline.mdb"
+        result = StorageSync.DownloadFile(clientNo, remoteFolder, receiveFolder, "fonline.mdb", AppGlobals.TempFolder, 0, errorText, infoLabel)
+        If result > 0 Then
+            ' 開いている管理用ＤＢを閉じて置き換え、開き直す
+            Try
+                AppGlobals.MainConnection.Close()
+                System.IO.File.Copy(receiveFolder & "fonline.mdb", localDbPath, True)
+            Catch ex As Exception
+                errorText = ex.Message
+                result = -1
+            End Try
+            AppGlobals.MainConnection.Open()
+        End If
+        fileCollector.DeleteFile(receiveFolder & "fonline.mdb")
+        If result <= 0 Then
+            MessageBox.Show("管理用ＤＢ のダウンロードに失敗しました。" & vbCrLf & CStr(errorText), "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return If(result < 0, result, -1)
+        End If
+        MessageBox.Show("ダウンロード 完了" & vbCrLf & vbCrLf & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Return result
 
     End Function

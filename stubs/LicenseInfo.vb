@@ -31,8 +31,9 @@ Public Class LicenseInfo
         Return ""
     End Function
 
-    ''' <summary>解除キーの登録。登録できないので常に False。</summary>
+    ''' <summary>解除キーの登録（本物は入力画面を出す）。登録できないので、そう知らせて常に False。</summary>
     Public Shared Function RegisterKey(ByVal key As String, ByVal userName As String) As Boolean
+        MessageBox.Show("解除キーを登録できません。", "", MessageBoxButtons.OK, MessageBoxIcon.Hand)
         Return False
     End Function
 

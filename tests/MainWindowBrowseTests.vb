@@ -1,0 +1,310 @@
+Imports System.IO
+Imports System.Reflection
+
+''' <summary>
+''' The main window's browse, restore and delete jobs (its grid, context menus and their dialogs)
+''' against the WebDAV host and the ODBC stand-in. The window is built as the program builds it and
+''' brought to the state its Load leaves before the licence check; data reach the server through
+''' the program's own upload, so the index and the server agree.
+''' Test files sit in /tmp and go by their share path "\\tmp\..." (the program's form of a path
+''' without a drive), so the index holds them in the folder "tmp" below its root.
+''' </summary>
+<TestFixture>
+Public Class MainWindowBrowseTests
+
+    Private _window As MainForm
+    Private _prefix As String
+
+    <SetUp>
+    Public Sub SetUp()
+        TestHost.StartProgram()
+        TestHost.UseDavServer(0)
+        _prefix = Path.GetFileName(TestHost.TestFolder) & "_"
+        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", Path.Combine(TestHost.TestFolder, "shell.log"))
+        ' The server's root folder is the user's own folder on the storage: it exists beforehand.
+        Dim request = CType(System.Net.WebRequest.Create(TestHost.DavUrl & "/" & TestHost.RemoteRoot), System.Net.HttpWebRequest)
+        request.Method = "MKCOL"
+        request.Credentials = New System.Net.NetworkCredential(TestHost.DavUser, TestHost.DavPassword)
+        request.GetResponse().Close()
+    End Sub
+
+    <TearDown>
+    Public Sub TearDown()
+        If _window IsNot Nothing Then _window.Dispose()
+        For Each leftover In Directory.GetFiles("/tmp", _prefix & "*")
+            File.Delete(leftover)
+        Next
+        TestHost.StopProgram()
+    End Sub
+
+    Private Function Content(ByVal seed As Integer, ByVal size As Integer) As Byte()
+        Dim data(size - 1) As Byte
+        Call New Random(seed).NextBytes(data)
+        Return data
+    End Function
+
+    ''' <summary>Writes \\tmp\(prefix)(name) and uploads it as a dropped file is uploaded; returns its path in the index.</summary>
+    Private Function Upload(ByVal name As String, ByVal size As Integer, Optional ByVal seed As Integer = 1) As String
+        Dim localPath As String = "\\tmp\" & _prefix & name
+        Dim errors As Integer = 0
+        Dim message As Object = ""
+        File.WriteAllBytes(localPath, Content(seed, size))
+        File.SetLastWriteTime(localPath, DateTime.Now.AddMinutes(seed))
+        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
+        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        Assert.AreEqual(1, BackupModule.UploadFile(0, StartupModule.Ini.Settings.Servers(0).BasePath, localPath, "0001", 0, "", "lot", errors, message), CStr(message))
+        Return localPath.ToLower
+    End Function
+
+    ''' <summary>Server path of an uploaded test file: archive mode 3 adds ".Fx", the one part "-s001", an older generation "_bN".</summary>
+    Private Function Remote(ByVal name As String, Optional ByVal generation As Integer = 0) As String
+        Return "/" & TestHost.RemoteRoot & "/bkup/^tmp/" & _prefix & name & ".Fx-s001" & If(generation > 0, "_b" & generation, "")
+    End Function
+
+    ''' <summary>New MainForm with what its Load sets before the licence check, showing <paramref name="folder"/>.</summary>
+    Private Sub OpenWindow(Optional ByVal folder As String = "")
+        _window = New MainForm
+        Run("cmbWorkInit")
+        _window.CmbWebServer.SelectedIndex = 0
+        _window.CmbProjC.Items.AddRange(New Object() {"File", "Access", "DB"})
+        _window.CmbProjC.SelectedIndex = 0
+        GetType(MainForm).GetField("wgdProgessDialog", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(_window, True)
+        Run("sbShowFileList", folder)
+    End Sub
+
+    Private Function Run(ByVal name As String, ParamArray args() As Object) As Object
+        Return GetType(MainForm).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(_window, args)
+    End Function
+
+    Private Sub Click(ByVal handler As String)
+        Run(handler, Nothing, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>The grid's rows as "name|mark|kind".</summary>
+    Private Function Listed() As List(Of String)
+        Return _window._dgv.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(1).Value) & "|" & CStr(r.Cells(2).Value) & "|" & CStr(r.Cells(10).Value)).ToList()
+    End Function
+
+    Private Function RowOf(ByVal name As String) As Integer
+        Dim row As Integer = Listed().FindIndex(Function(r) r.StartsWith(name & "|"))
+        Assert.That(row, [Is].GreaterThanOrEqualTo(0), name & " not listed")
+        Return row
+    End Function
+
+    Private Sub DoubleClick(ByVal name As String)
+        Run("dgv_CellDoubleClick", _window._dgv, New DataGridViewCellEventArgs(1, RowOf(name)))
+    End Sub
+
+    ''' <summary>Right-clicks the row of <paramref name="name"/> (its context menu picks that row) and closes the menu.</summary>
+    Private Sub RightClick(ByVal name As String)
+        Run("dgv_CellMouseClick", _window._dgv, New DataGridViewCellMouseEventArgs(1, RowOf(name), 1, 1, New MouseEventArgs(MouseButtons.Right, 1, 1, 1, 0)))
+        For Each menu In {_window.CMSRightButtons_File, _window.CMSRightButtons_Folder, _window.CMSRightButtons_親}
+            menu.Close()
+        Next
+    End Sub
+
+    Private Function Count(ByVal sql As String, ParamArray values() As Object) As Integer
+        Using command As New System.Data.Odbc.OdbcCommand(sql, AppGlobals.MainConnection)
+            For Each value In values
+                command.Parameters.AddWithValue("p", value)
+            Next
+            Return CInt(command.ExecuteScalar())
+        End Using
+    End Function
+
+    ''' <summary>Answers message boxes with Yes and clicks <paramref name="buttonOf"/>'s button once its dialog of type T is ready.</summary>
+    Private Function Answering(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal buttonOf As Func(Of T, Button)) As DialogAnswerer
+        Dim clicked As Boolean = False
+        Return New DialogAnswerer(DialogResult.Yes, Sub(shown)
+                                                        If clicked OrElse Not TypeOf shown Is T OrElse Not ready(CType(shown, T)) Then Return
+                                                        clicked = True
+                                                        ' Clicked after this tick, so that the answerer's timer can answer the boxes the click opens.
+                                                        shown.BeginInvoke(New MethodInvoker(AddressOf buttonOf(CType(shown, T)).PerformClick))
+                                                    End Sub)
+    End Function
+
+    ' ---- browse the index ----
+
+    <Test>
+    Public Sub BrowseShowsFoldersAndFilesAndMovesThroughTheIndex()
+        Upload("a.bin", 3000)
+        Upload("b.bin", 5000, 2)
+        OpenWindow()
+        CollectionAssert.AreEqual({"! ↑||1", "tmp||5"}, Listed())
+
+        DoubleClick("tmp")
+        CollectionAssert.AreEqual({"! ↑||1", _prefix & "a.bin||6", _prefix & "b.bin||6"}, Listed())
+        Assert.AreEqual(3D, _window._dgv(3, RowOf(_prefix & "a.bin")).Value)
+        Assert.AreEqual("\\tmp\" & _prefix & "b.bin", _window._dgv(7, RowOf(_prefix & "b.bin")).Value)
+        ' The grid paints its icons.
+        Using picture As New Bitmap(300, 200)
+            _window._dgv.DrawToBitmap(picture, New Rectangle(0, 0, 300, 200))
+        End Using
+
+        Click("TSM再表示2_Click")
+        Assert.AreEqual(3, Listed().Count)
+        Click("TSM上表示_Click")
+        CollectionAssert.AreEqual({"! ↑||1", "tmp||5"}, Listed())
+        DoubleClick("tmp")
+        Click("BtnRootDisp_Click")
+        Assert.AreEqual(2, Listed().Count)
+        _window.CmbProjC.SelectedIndex = 1
+        CollectionAssert.AreEqual({"! ↑||1"}, Listed())
+        _window.CmbProjC.SelectedIndex = 0
+        _window.CmbWebServer.SelectedIndex = 1
+        CollectionAssert.AreEqual({"! ↑||1"}, Listed())
+    End Sub
+
+    ' ---- restore ----
+
+    <Test>
+    Public Sub FileDownloadRestoresTheBytesToTheDownloadFolder()
+        Upload("a.bin", 20000)
+        OpenWindow("tmp\")
+        RightClick(_prefix & "a.bin")
+        Using answers As New DialogAnswerer(DialogResult.OK)
+            Click("TSMFile_DownLoad_Click")
+            CollectionAssert.IsEmpty(answers.Texts)
+        End Using
+        CollectionAssert.AreEqual(Content(1, 20000), File.ReadAllBytes(AppGlobals.DownloadFolder & _prefix & "a.bin"))
+        StringAssert.Contains(AppGlobals.DownloadFolder.TrimEnd("\"c), File.ReadAllText(Path.Combine(TestHost.TestFolder, "shell.log")))
+    End Sub
+
+    <Test>
+    Public Sub OlderGenerationIsListedAndRestored()
+        Upload("a.bin", 8000, 1)
+        Upload("a.bin", 9000, 2)
+        Assert.That(TestHost.DavFiles("/" & TestHost.RemoteRoot), Has.Member(Remote("a.bin", 1)))
+        OpenWindow("tmp\")
+        RightClick(_prefix & "a.bin")
+        Using answers = Answering(Of BackFileDownloadForm)(Function(f) f.FileGrid.Rows.Count > 0 AndAlso f.ExecuteButton.Enabled, Function(f) f.ExecuteButton)
+            Click("TSMBackFileDownLoad_Click")
+        End Using
+        CollectionAssert.AreEqual(Content(1, 8000), File.ReadAllBytes(AppGlobals.DownloadFolder & _prefix & "a.bin"))
+    End Sub
+
+    <Test>
+    Public Sub FolderDownloadRestoresEveryFileOfTheFolder()
+        Upload("a.bin", 4000, 1)
+        Upload("b.bin", 6000, 2)
+        OpenWindow()
+        RightClick("tmp")
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSMFolder_DownLoad_Click")
+            StringAssert.Contains("エラー=0", answers.Texts.Last())
+        End Using
+        CollectionAssert.AreEqual(Content(1, 4000), File.ReadAllBytes(AppGlobals.DownloadFolder & "tmp/" & _prefix & "a.bin"))
+        CollectionAssert.AreEqual(Content(2, 6000), File.ReadAllBytes(AppGlobals.DownloadFolder & "tmp/" & _prefix & "b.bin"))
+    End Sub
+
+    ' ---- delete ----
+
+    <Test>
+    Public Sub LogicalFileDeleteMarksTheIndexAndKeepsTheFileAsHistory()
+        Dim indexed As String = Upload("a.bin", 3000)
+        Upload("b.bin", 3000, 2)
+        OpenWindow("tmp\")
+        RightClick(_prefix & "a.bin")
+        Using answers = Answering(Of FileDeleteForm)(Function(f) True, Function(f) f.ExecuteButton)
+            Click("TSMFile_Delete_Click")
+            Assert.That(answers.Texts, Has.Some.Contains("論理削除  完了"))
+        End Using
+        Assert.AreEqual(1, Count("select count(*) from dav010 where fullfname = ? and enabled = '0' and wkfg = 2", indexed))
+        CollectionAssert.AreEquivalent({Remote("a.bin", 1), Remote("b.bin")}, TestHost.DavFiles("/" & TestHost.RemoteRoot))
+        CollectionAssert.AreEqual({"! ↑||1", _prefix & "b.bin||6"}, Listed())
+        _window.Chk削除も表示.Checked = True
+        Click("TSM再表示2_Click")
+        Assert.That(Listed(), Has.Member(_prefix & "a.bin|*|6"))
+    End Sub
+
+    <Test>
+    Public Sub LogicalFolderDeleteMarksEveryFileAndKeepsThemAsHistory()
+        Upload("a.bin", 3000)
+        Upload("b.bin", 3000, 2)
+        OpenWindow()
+        RightClick("tmp")
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSMFolder_Delete_Click")
+        End Using
+        Assert.AreEqual(2, Count("select count(*) from dav010 where enabled = '0' and wkfg = 2"))
+        CollectionAssert.AreEquivalent({Remote("a.bin", 1), Remote("b.bin", 1)}, TestHost.DavFiles("/" & TestHost.RemoteRoot))
+    End Sub
+
+    <Test>
+    Public Sub PhysicalFileDeleteRemovesAllGenerationsAndTheIndexRow()
+        Dim indexed As String = Upload("a.bin", 3000, 1)
+        Upload("a.bin", 3000, 2)
+        Upload("b.bin", 3000, 3)
+        OpenWindow("tmp\")
+        RightClick(_prefix & "a.bin")
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSMファイル物理削除_Click")
+            Assert.That(answers.Texts, Has.Some.Contains("物理削除  完了"))
+        End Using
+        Assert.AreEqual(0, Count("select count(*) from dav010 where fullfname = ?", indexed))
+        CollectionAssert.AreEqual({Remote("b.bin")}, TestHost.DavFiles("/" & TestHost.RemoteRoot))
+        CollectionAssert.AreEqual({"! ↑||1", _prefix & "b.bin||6"}, Listed())
+    End Sub
+
+    <Test>
+    Public Sub PhysicalFolderDeleteRemovesTheServerFolderAndItsIndexRows()
+        Upload("a.bin", 3000)
+        Upload("b.bin", 3000, 2)
+        OpenWindow()
+        RightClick("tmp")
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSpM物理削除_フォルダ_Click")
+        End Using
+        CollectionAssert.IsEmpty(TestHost.DavFiles("/" & TestHost.RemoteRoot))
+        Assert.AreEqual(0, Count("select count(*) from dav010") + Count("select count(*) from dav013"))
+        CollectionAssert.AreEqual({"! ↑||1"}, Listed())
+    End Sub
+
+    ' ---- the server side ----
+
+    <Test>
+    Public Sub FolderSizeSumsCurrentFilesAndHistoryApart()
+        Upload("a.bin", 30000, 1)
+        Upload("a.bin", 50000, 2)
+        Upload("b.bin", 70000, 3)
+        Dim current As Long = TestHost.DavGet(Remote("a.bin")).Length + TestHost.DavGet(Remote("b.bin")).Length
+        Dim history As Long = TestHost.DavGet(Remote("a.bin", 1)).Length
+        OpenWindow()
+        RightClick("tmp")
+        Using answers As New DialogAnswerer(DialogResult.OK)
+            Click("TSpMフォルダサイズ調査_Click")
+            StringAssert.Contains("ファイルサイズ= " & CInt(current / 1024) & " Kb", answers.Texts.Single())
+            StringAssert.Contains("削除＆過去履歴= " & CInt(history / 1024) & " Kb", answers.Texts.Single())
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub FolderCheckListsTheServerFolder()
+        Upload("a.bin", 3000)
+        OpenWindow("tmp\")
+        Dim shown As String = Nothing
+        Using answers As New DialogAnswerer(DialogResult.OK, Sub(f)
+                                                                 If TypeOf f Is ListLookupForm Then shown = CType(f, ListLookupForm).QueryText : f.Close()
+                                                             End Sub)
+            Click("TSMフォルダ確認_Click")
+        End Using
+        StringAssert.Contains(_prefix & "a.bin.Fx", shown)
+    End Sub
+
+    <Test>
+    Public Sub FileListImportRebuildsTheIndexFromTheServer()
+        Dim indexed As String = Upload("a.bin", 3000)
+        ' An index that no longer agrees with the server.
+        Call New DbCommandRunner().ExecuteSql(AppGlobals.MainConnection, "update dav010 set fullfname = 'x:\stale.bin', enabled = '0'", Nothing)
+        OpenWindow()
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSMファイル一覧取込_Click")
+        End Using
+        Assert.AreEqual(1, Count("select count(*) from dav010"))
+        Assert.AreEqual(1, Count("select count(*) from dav010 where fullfname = ? and enabled = '1'", indexed))
+        DoubleClick("tmp")
+        CollectionAssert.AreEqual({"! ↑||1", _prefix & "a.bin||6"}, Listed())
+    End Sub
+
+End Class
