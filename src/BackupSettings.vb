@@ -90,42 +90,38 @@ Public Class BackupSettings
     ''' 最後の区切り文字列より後を取得する（見つからない時は ""）
     ''' </summary>
     Public Shared Function TextAfter(ByVal text As String, ByVal key As String) As String
-        If text Is Nothing OrElse key = "" Then Return ""
-        Dim pos As Integer = text.LastIndexOf(key)
-        If pos < 0 Then Return ""
-        Return text.Substring(pos + key.Length)
+        Return SplitAtLast(text, key, True, "")
     End Function
 
     ''' <summary>
     ''' 最後の区切り文字列より前を取得する（見つからない時は元の文字列）
     ''' </summary>
     Public Shared Function bjv(ByVal text As String, ByVal key As String) As String
-        If text Is Nothing Then Return ""
-        If key = "" Then Return text
-        Dim pos As Integer = text.LastIndexOf(key)
-        If pos < 0 Then Return text
-        Return text.Substring(0, pos)
+        Return SplitAtLast(text, key, False, text)
     End Function
 
     ''' <summary>
     ''' パスのフォルダ部分（最後の区切り文字より前。区切りが無い時は ""）
     ''' </summary>
     Public Shared Function bjw(ByVal text As String, ByVal separator As String) As String
-        If text Is Nothing OrElse separator = "" Then Return ""
-        Dim pos As Integer = text.LastIndexOf(separator)
-        If pos < 0 Then Return ""
-        Return text.Substring(0, pos)
+        Return SplitAtLast(text, separator, False, "")
     End Function
 
     ''' <summary>
     ''' パスのファイル名部分（最後の区切り文字より後。区切りが無い時は元の文字列）
     ''' </summary>
     Public Shared Function bjz(ByVal text As String, ByVal separator As String) As String
+        Return SplitAtLast(text, separator, True, text)
+    End Function
+
+    ''' <summary>
+    ''' 最後の key より後（takeAfter）か前。text が Nothing の時は ""、key が空か見つからない時は whenMissing。
+    ''' </summary>
+    Private Shared Function SplitAtLast(ByVal text As String, ByVal key As String, ByVal takeAfter As Boolean, ByVal whenMissing As String) As String
         If text Is Nothing Then Return ""
-        If separator = "" Then Return text
-        Dim pos As Integer = text.LastIndexOf(separator)
-        If pos < 0 Then Return text
-        Return text.Substring(pos + separator.Length)
+        Dim pos As Integer = If(key = "", -1, text.LastIndexOf(key))
+        If pos < 0 Then Return whenMissing
+        Return If(takeAfter, text.Substring(pos + key.Length), text.Substring(0, pos))
     End Function
 
     ''' <summary>
@@ -325,22 +321,22 @@ Public Class BackupSettings
 
     ''' <summary>数字を含むか</summary>
     Public Shared Function bkp(ByVal text As String) As Boolean
-        Return Regex.IsMatch(text & "", "[0-9]")
+        Return bkt(text, "0-9")
     End Function
 
     ''' <summary>英小文字を含むか</summary>
     Public Shared Function bkq(ByVal text As String) As Boolean
-        Return Regex.IsMatch(text & "", "[a-z]")
+        Return bkt(text, "a-z")
     End Function
 
     ''' <summary>英大文字を含むか</summary>
     Public Shared Function bkr(ByVal text As String) As Boolean
-        Return Regex.IsMatch(text & "", "[A-Z]")
+        Return bkt(text, "A-Z")
     End Function
 
     ''' <summary>漢字を含むか</summary>
     Public Shared Function bks(ByVal text As String) As Boolean
-        Return Regex.IsMatch(text & "", "[\u3005\u3400-\u4DBF\u4E00-\u9FFF]")
+        Return bkt(text, "\u3005\u3400-\u4DBF\u4E00-\u9FFF")
     End Function
 #End Region
 

@@ -16,21 +16,12 @@ Public Class ConnectionManager
         Dim table As DataTable = Nothing
         Dim count As Integer
 
-        If label IsNot Nothing Then
-            label.Text = "出力中  " & fileName
-            label.Refresh()
-        End If
+        BackupSettings.SetLabelText(label, "出力中  " & fileName)
         count = New GridLoader().DBデータセット取得(conn, sql, table)
         If count < 0 Then Return count
-        Try
-            Dim rows As IEnumerable(Of DataRow) = table.Rows.Cast(Of DataRow)
-            If Trim(lot) <> "" AndAlso table.Columns.Contains("lot") Then rows = rows.Where(Function(r) CStr(If(IsDBNull(r("lot")), "", r("lot"))).Trim = lot.Trim)
-            Return ExcelConverter.WriteSheet(fileName, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray,
-                                             rows.Select(Function(r) r.ItemArray).ToList)
-        Catch ex As Exception
-            MessageBox.Show("エクセルファイルの出力に失敗しました。" & vbCrLf & vbCrLf & fileName & vbCrLf & ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Return -1
-        End Try
+        Dim rows As IEnumerable(Of DataRow) = table.Rows.Cast(Of DataRow)
+        If Trim(lot) <> "" AndAlso table.Columns.Contains("lot") Then rows = rows.Where(Function(r) CStr(If(IsDBNull(r("lot")), "", r("lot"))).Trim = lot.Trim)
+        Return GridLoader.WriteExcelFile(fileName, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName).ToArray, rows.Select(Function(r) r.ItemArray))
     End Function
 
 End Class

@@ -30,7 +30,7 @@ Public Class ExcelConverter
         Dim rows As XmlNodeList
         Dim header As String = ""
 
-        ShowStatus(label, "書式設定中  " & fileName)
+        BackupSettings.SetLabelText(label, "書式設定中  " & fileName)
         Using stream As FileStream = File.OpenRead(fileName)
             doc.Load(stream)
         End Using
@@ -70,7 +70,7 @@ Public Class ExcelConverter
         Using stream As FileStream = File.Create(fileName)
             doc.Save(stream)
         End Using
-        ShowStatus(label, "")
+        BackupSettings.SetLabelText(label, "")
         Return Math.Max(rows.Count - 1, 0)
     End Function
 
@@ -212,11 +212,5 @@ Public Class ExcelConverter
         Next
         Return If(name.Length > 31, name.Substring(0, 31), name)
     End Function
-
-    Private Shared Sub ShowStatus(ByVal label As Label, ByVal text As String)
-        If label Is Nothing Then Return
-        label.Text = text
-        label.Refresh()
-    End Sub
 
 End Class

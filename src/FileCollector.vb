@@ -337,15 +337,12 @@ Public Class FileCollector
 
         Dim attempt As Integer
 
+        If deleteOld Then Return DeleteFile(filePath, retryCount) >= 0
         For attempt = 0 To retryCount
             Try
                 If Not IO.File.Exists(filePath) Then Return True
-                If deleteOld Then
-                    IO.File.Delete(filePath)
-                Else
-                    Using stream As New IO.FileStream(filePath, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
-                    End Using
-                End If
+                Using stream As New IO.FileStream(filePath, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None)
+                End Using
                 Return True
             Catch ex As Exception
                 If attempt < retryCount Then
@@ -407,10 +404,8 @@ Public Class FileCollector
         If newLine Then
             body = body & vbCrLf
         End If
+        bwg(filePath)
         Try
-            If GetFolderPart(filePath) <> "" Then
-                IO.Directory.CreateDirectory(GetFolderPart(filePath))
-            End If
             If append Then
                 IO.File.AppendAllText(filePath, body, GetEncoding(encodingName))
             Else
@@ -623,10 +618,7 @@ Public Class FileCollector
 
     Private Sub CollectFolder(ByVal found As List(Of BlockEntry), ByVal baseFolder As String, ByVal relativeFolder As String, ByVal folder As IO.DirectoryInfo, ByVal masks() As String, ByVal excludeExtensions() As String, ByRef label As Label)
 
-        If label IsNot Nothing Then
-            label.Text = folder.FullName
-            label.Refresh()
-        End If
+        BackupSettings.SetLabelText(label, folder.FullName)
         For Each fileInfo As IO.FileInfo In folder.GetFiles()
             AddEntry(found, baseFolder, relativeFolder & "\" & fileInfo.Name, masks, excludeExtensions)
         Next

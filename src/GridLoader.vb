@@ -40,10 +40,7 @@ Public Class GridLoader
         Dim table As DataTable = Nothing
         Dim count As Integer
 
-        If statusLabel IsNot Nothing Then
-            statusLabel.Text = "データ取得中"
-            statusLabel.Refresh()
-        End If
+        BackupSettings.SetLabelText(statusLabel, "データ取得中")
         count = DBデータセット取得(conn, sql, table)
         If count < 0 Then Return count
 
@@ -54,10 +51,7 @@ Public Class GridLoader
             column.ReadOnly = readOnlyColumns
         Next
         If autoSize Then grid.AutoResizeColumns()
-        If statusLabel IsNot Nothing Then
-            statusLabel.Text = ""
-            statusLabel.Refresh()
-        End If
+        BackupSettings.SetLabelText(statusLabel, "")
         GridPopulator.ShowCount(countLabel, count)
         Return count
     End Function
@@ -81,12 +75,17 @@ Public Class GridLoader
             If selectedOnly And Not row.Selected Then Continue For
             rows.Add(columns.Select(Function(c) row.Cells(c.Index).Value).ToArray)
         Next
-        If label IsNot Nothing Then
-            label.Text = "出力中  " & fileName
-            label.Refresh()
-        End If
+        BackupSettings.SetLabelText(label, "出力中  " & fileName)
+        Return WriteExcelFile(fileName, If(withHeader, columns.Select(Function(c) c.HeaderText).ToArray, Nothing), rows)
+    End Function
+
+    '-----------------------------------------------------------
+    ' 見出しと行をエクセルのファイルに書く（ConnectionManager も使う）
+    '   戻り値      : 出力した行数、負の値 = エラー（画面に表示する）
+    '-----------------------------------------------------------
+    Friend Shared Function WriteExcelFile(ByVal fileName As String, ByVal names() As String, ByVal rows As IEnumerable(Of Object())) As Integer
         Try
-            Return ExcelConverter.WriteSheet(fileName, If(withHeader, columns.Select(Function(c) c.HeaderText).ToArray, Nothing), rows)
+            Return ExcelConverter.WriteSheet(fileName, names, rows.ToList)
         Catch ex As Exception
             MessageBox.Show("エクセルファイルの出力に失敗しました。" & vbCrLf & vbCrLf & fileName & vbCrLf & ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return -1

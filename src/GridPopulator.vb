@@ -169,9 +169,7 @@ Public Class GridPopulator
     End Function
 
     Friend Shared Sub ShowCount(ByVal label As Label, ByVal count As Integer)
-        If label Is Nothing Then Return
-        label.Text = "件数=" & count
-        label.Refresh()
+        BackupSettings.SetLabelText(label, "件数=" & count)
     End Sub
 
 End Class

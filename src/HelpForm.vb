@@ -86,9 +86,7 @@ Public Class HelpForm
     End Function
 
     Private Shared Sub ShowFilter(ByVal label As Label, ByVal text As String)
-        If label Is Nothing Then Return
-        label.Text = If(text = "", "", "絞込  " & text)
-        label.Refresh()
+        BackupSettings.SetLabelText(label, If(text = "", "", "絞込  " & text))
     End Sub
 
 End Class

@@ -29,36 +29,44 @@ Public Class ImportForm
     Friend ReadOnly CancelDialogButton As New Button
 
     Public Sub New()
-        Dim passwordLabel As New Label, confirmLabel As New Label
-
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
-        Me.MaximizeBox = False
-        Me.MinimizeBox = False
-        Me.StartPosition = FormStartPosition.CenterParent
-        Me.ClientSize = New Size(420, 210)
-
         MessageLabel.SetBounds(12, 10, 396, 30)
         RuleLabel.SetBounds(12, 44, 396, 30)
         HintLabel.SetBounds(12, 78, 396, 30)
-        passwordLabel.SetBounds(12, 117, 96, 20)
-        passwordLabel.Text = "パスワード"
-        PasswordTextBox.SetBounds(112, 114, 296, 20)
-        PasswordTextBox.PasswordChar = "*"c
-        confirmLabel.SetBounds(12, 145, 96, 20)
-        confirmLabel.Text = "確認入力"
-        ConfirmTextBox.SetBounds(112, 142, 296, 20)
-        ConfirmTextBox.PasswordChar = "*"c
-        OkButton.SetBounds(216, 176, 96, 24)
-        OkButton.Text = "ＯＫ"
-        CancelDialogButton.SetBounds(312, 176, 96, 24)
-        CancelDialogButton.Text = "キャンセル"
-        CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
-
-        Me.Controls.AddRange(New Control() {MessageLabel, RuleLabel, HintLabel, passwordLabel, PasswordTextBox,
-                                            confirmLabel, ConfirmTextBox, OkButton, CancelDialogButton})
-        Me.AcceptButton = OkButton
-        Me.CancelButton = CancelDialogButton
+        Me.Controls.AddRange(New Control() {MessageLabel, RuleLabel, HintLabel})
+        BuildPasswordForm(Me, New Size(420, 210), 114, 96, 176, {"パスワード", "確認入力"}, {PasswordTextBox, ConfirmTextBox}, OkButton, CancelDialogButton)
     End Sub
+
+    ''' <summary>
+    ''' パスワード入力画面の組立て（PasswordDialog も使う）。固定枠の画面に、captions の名前のラベルと
+    ''' * で隠す入力欄 boxes の行を top から 28 ずつ下へ並べ、その下 buttonTop の右端に ＯＫ／キャンセルを置く。
+    ''' 戻り値は作ったラベル（captions の順）。
+    ''' </summary>
+    Friend Shared Function BuildPasswordForm(ByVal form As Form, ByVal size As Size, ByVal top As Integer, ByVal labelWidth As Integer, ByVal buttonTop As Integer,
+                                             ByVal captions() As String, ByVal boxes() As TextBox, ByVal okButton As Button, ByVal cancelButton As Button) As Label()
+        Dim labels(boxes.Length - 1) As Label
+
+        form.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        form.MaximizeBox = False
+        form.MinimizeBox = False
+        form.StartPosition = FormStartPosition.CenterParent
+        form.ClientSize = size
+        For i As Integer = 0 To boxes.Length - 1
+            labels(i) = New Label With {.Text = captions(i)}
+            labels(i).SetBounds(12, top + 28 * i + 3, labelWidth, 20)
+            boxes(i).SetBounds(labelWidth + 16, top + 28 * i, size.Width - labelWidth - 28, 20)
+            boxes(i).PasswordChar = "*"c
+            form.Controls.AddRange(New Control() {labels(i), boxes(i)})
+        Next
+        okButton.SetBounds(size.Width - 204, buttonTop, 96, 24)
+        okButton.Text = "ＯＫ"
+        cancelButton.SetBounds(size.Width - 108, buttonTop, 96, 24)
+        cancelButton.Text = "キャンセル"
+        cancelButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        form.Controls.AddRange(New Control() {okButton, cancelButton})
+        form.AcceptButton = okButton
+        form.CancelButton = cancelButton
+        Return labels
+    End Function
 
     Private Sub ImportForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim rule As String = "", ruleNote As String = ""

@@ -21,39 +21,11 @@ Public Class PasswordDialog
     Friend ReadOnly ConfirmTextBox As New TextBox
     Friend WithEvents OkButton As New Button
     Friend ReadOnly CancelDialogButton As New Button
-    Private ReadOnly _currentLabel As New Label
+    Private ReadOnly _currentLabel As Label
 
     Public Sub New()
-        Dim newLabel As New Label, confirmLabel As New Label
-
-        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
-        Me.MaximizeBox = False
-        Me.MinimizeBox = False
-        Me.StartPosition = FormStartPosition.CenterParent
-        Me.ClientSize = New Size(360, 140)
-
-        _currentLabel.SetBounds(12, 15, 120, 20)
-        _currentLabel.Text = "現在のパスワード"
-        CurrentTextBox.SetBounds(136, 12, 212, 20)
-        CurrentTextBox.PasswordChar = "*"c
-        newLabel.SetBounds(12, 43, 120, 20)
-        newLabel.Text = "新しいパスワード"
-        NewTextBox.SetBounds(136, 40, 212, 20)
-        NewTextBox.PasswordChar = "*"c
-        confirmLabel.SetBounds(12, 71, 120, 20)
-        confirmLabel.Text = "確認入力"
-        ConfirmTextBox.SetBounds(136, 68, 212, 20)
-        ConfirmTextBox.PasswordChar = "*"c
-        OkButton.SetBounds(156, 104, 96, 24)
-        OkButton.Text = "ＯＫ"
-        CancelDialogButton.SetBounds(252, 104, 96, 24)
-        CancelDialogButton.Text = "キャンセル"
-        CancelDialogButton.DialogResult = System.Windows.Forms.DialogResult.Cancel
-
-        Me.Controls.AddRange(New Control() {_currentLabel, CurrentTextBox, newLabel, NewTextBox,
-                                            confirmLabel, ConfirmTextBox, OkButton, CancelDialogButton})
-        Me.AcceptButton = OkButton
-        Me.CancelButton = CancelDialogButton
+        _currentLabel = ImportForm.BuildPasswordForm(Me, New Size(360, 140), 12, 120, 104, {"現在のパスワード", "新しいパスワード", "確認入力"},
+                                                     {CurrentTextBox, NewTextBox, ConfirmTextBox}, OkButton, CancelDialogButton)(0)
     End Sub
 
     Private Sub PasswordDialog_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load

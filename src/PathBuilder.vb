@@ -163,27 +163,25 @@ Public Class PathBuilder
     '----------------------------------------------------
     Public Function ParseSplitName(ByVal name As String, ByRef partNumber As Integer, ByRef generation As Integer, Optional ByVal partText As String = "", Optional ByVal generationText As String = "") As String
 
-        Dim found As System.Text.RegularExpressions.Match
-
         If partText = "" Then partText = PartMark
         If generationText = "" Then generationText = GenerationMark
 
-        partNumber = 0
-        generation = 0
-
-        found = System.Text.RegularExpressions.Regex.Match(name, System.Text.RegularExpressions.Regex.Escape(generationText) & "([0-9]{1,9})$")
-        If found.Success AndAlso found.Index > 0 Then
-            generation = CInt(found.Groups(1).Value)
-            name = name.Substring(0, found.Index)
-        End If
-
-        found = System.Text.RegularExpressions.Regex.Match(name, System.Text.RegularExpressions.Regex.Escape(partText) & "([0-9]{3})$")
-        If found.Success AndAlso found.Index > 0 Then
-            partNumber = CInt(found.Groups(1).Value)
-            name = name.Substring(0, found.Index)
-        End If
-
+        generation = CutNumber(name, generationText, "{1,9}")
+        partNumber = CutNumber(name, partText, "{3}")
         Return name
+
+    End Function
+
+    ''' <summary>
+    ''' name の末尾の mark と数字（digits はその桁数の正規表現）を切り取り、その数を返す。なければ 0 で、name はそのまま。
+    ''' </summary>
+    Private Shared Function CutNumber(ByRef name As String, ByVal mark As String, ByVal digits As String) As Integer
+
+        Dim found As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(name, System.Text.RegularExpressions.Regex.Escape(mark) & "([0-9]" & digits & ")$")
+
+        If Not found.Success OrElse found.Index = 0 Then Return 0
+        name = name.Substring(0, found.Index)
+        Return CInt(found.Groups(1).Value)
 
     End Function
 

@@ -312,12 +312,7 @@ Module RemoteFileOps
       err_m = "論理削除エラー(dav010) 該当するファイルは、DBにありませんでした。" + vbCrLf
       err_m += "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
       err_m += F_name + vbCrLf
-      StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
-      If Not IsNothing(err_msg) Then
-        err_msg = err_m
-      Else
-        MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-      End If
+      ReportDeleteError(err_m, err_msg)
       store.Dispose(False)
       Return Math.Sign(num)
     End If
@@ -335,12 +330,7 @@ Module RemoteFileOps
     If num < 0 Then
       err_m = "論理削除エラー" + "  " + "Server=" + StartupModule.Ini.Settings.Servers(Si).BasePath + vbCrLf
       err_m += F_name + vbCrLf + AppGlobals.WebClient.LastErrorMessage
-      StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
-      If Not IsNothing(err_msg) Then
-        err_msg = err_m
-      Else
-        MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-      End If
+      ReportDeleteError(err_m, err_msg)
       num = TransferLogQueries.InsertTransferLog(-1, rec.FullFileName, time, 0, "ファイル削除失敗   " & AppGlobals.WebClient.LastErrorMessage, "")
       store.Dispose(False)
       Return -1
@@ -365,12 +355,7 @@ Module RemoteFileOps
     If num < 0 Then
       err_m = "w_FileDelete ClsODBC_dav010.データリーダ アップデートに失敗した。" + vbCrLf
       err_m += "ファイル名=" + rec.FullFileName
-      StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
-      If Not IsNothing(err_msg) Then
-        err_msg = err_m
-      Else
-        MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
-      End If
+      ReportDeleteError(err_m, err_msg)
       Return -1
     End If
 
@@ -388,5 +373,15 @@ Module RemoteFileOps
     Return 1
 
   End Function
+
+  '   w_FileDelete のエラー：ログに書き、呼出し元が err_msg を渡していればそこへ、なければ画面に出す
+  Private Sub ReportDeleteError(ByVal err_m As String, ByRef err_msg As Object)
+    StartupModule.Log.Write(2, "w_FileDelete Error" + vbCrLf + err_m, "")
+    If Not IsNothing(err_msg) Then
+      err_msg = err_m
+    Else
+      MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+    End If
+  End Sub
 #End Region
 End Module

@@ -2643,6 +2643,7 @@ Public Class WebDavClient
                 errorResponse = DirectCast(webError.Response, System.Net.HttpWebResponse)
 
                 _lastStatusCode = errorResponse.StatusCode
+                errorResponse.Close()
 
                 _lastError = ("通信エラー(exh) on _FileMove(1) Method=" & method & "  Code=" & _lastStatusCode.ToString & vbCrLf & "File=" & DecodeUrlPath(source) & " --> " & DecodeUrlPath(destination) & vbCrLf & webError.Message)
 
@@ -2753,6 +2754,7 @@ Public Class WebDavClient
                 errorResponse = DirectCast(webError.Response, System.Net.HttpWebResponse)
 
                 _lastStatusCode = errorResponse.StatusCode
+                errorResponse.Close()
 
                 ' 405, 403 and 404 return 0, and so does 409 for one service. These return no
                 ' error text. Callers that test for a value above 0 still see them as "nothing
@@ -2909,6 +2911,7 @@ Public Class WebDavClient
                 Dim errorResponse As System.Net.HttpWebResponse
                 errorResponse = DirectCast(webError.Response, System.Net.HttpWebResponse)
                 _lastStatusCode = errorResponse.StatusCode
+                errorResponse.Close()
 
                 If _lastStatusCode = HttpStatusCode.NotFound Then
 
@@ -3189,6 +3192,7 @@ Public Class WebDavClient
 
                 errorResponse = DirectCast(webError.Response, System.Net.HttpWebResponse)
                 _lastStatusCode = errorResponse.StatusCode
+                errorResponse.Close()
 
                 ' This branch is for status 507. Like the out-of-memory branch, it shows a
                 ' dialog even when ShowErrorDialog is off.
@@ -3581,6 +3585,7 @@ Public Class WebDavClient
                 Dim errorResponse As System.Net.HttpWebResponse
                 errorResponse = DirectCast(webError.Response, System.Net.HttpWebResponse)
                 _lastStatusCode = errorResponse.StatusCode
+                errorResponse.Close()
 
                 _lastError = ("通信エラー3(exh) on _FileDownload " & _serviceName & "  Code=" & _lastStatusCode.ToString & vbCrLf & "File=" & DecodeUrlPath(remotePath) & vbCrLf & webError.Message)
 

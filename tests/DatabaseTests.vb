@@ -6,16 +6,7 @@ Imports System.Data.Odbc
 ''' </summary>
 <TestFixture>
 Public Class DatabaseTests
-
-    <SetUp>
-    Public Sub StartUp()
-        TestHost.StartProgram()
-    End Sub
-
-    <TearDown>
-    Public Sub ShutDown()
-        TestHost.StopProgram()
-    End Sub
+    Inherits ProgramFixture
 
     ' 起動時にひな形から 2 つの DB ができ、4 つのテーブルに各クラスで書いた行が読み戻せる
     <Test>

@@ -9,20 +9,11 @@ Imports System.Data.Odbc
 ''' </summary>
 <TestFixture>
 Public Class EngineTests
+    Inherits ProgramFixture
 
     <SetUp>
     Public Sub StartUp()
-        TestHost.StartProgram()
-        TestHost.UseDavServer(0)
-        Dim request = System.Net.WebRequest.Create(TestHost.DavUrl & "/" & TestHost.RemoteRoot)
-        request.Method = "MKCOL"
-        request.Credentials = New System.Net.NetworkCredential(TestHost.DavUser, TestHost.DavPassword)
-        request.GetResponse().Close()
-    End Sub
-
-    <TearDown>
-    Public Sub ShutDown()
-        TestHost.StopProgram()
+        TestHost.UseDavServer(0, makeRoot:=True)
     End Sub
 
     ''' <summary>Server 0's remote folder of a local folder, as UploadFileCore builds it (without RootFolder).</summary>
@@ -38,8 +29,7 @@ Public Class EngineTests
     Private Function Restore(ByVal remoteFolder As String, ByVal fileName As String, Optional ByVal generation As Integer = 0) As Byte()
         Dim message As Object = ""
         Dim target As String = Path.Combine(TestHost.TestFolder, "restore" & generation)
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        TestHost.Connect(0)
         Assert.That(StorageSync.DownloadFile(0, remoteFolder, target, fileName, AppGlobals.DownloadFolder, generation, message, Nothing), [Is].EqualTo(1), CStr(message))
         Return File.ReadAllBytes(Path.Combine(target, fileName))
     End Function
@@ -70,12 +60,11 @@ Public Class EngineTests
 
     ''' <summary>One pass of RunBackgroundBackup's server loop (StartupModule.vb:917-1013) for server <paramref name="index"/>; returns its error count.</summary>
     Private Function BackupServer(ByVal index As Integer, ByVal status As TrayStatusForm, ByRef uploads As Integer) As Integer
-        Dim keys As New PathBuilder
         Dim size, transfer As Long
         Dim files, errors, folders, total As Integer
         Dim message As String = ""
+        TestHost.BeginRun(index, "9999")
         With StartupModule.Ini.Settings
-            .ReservedText1 = keys.bzuMakeServerKey(.Servers(index).BasePath) : .ReservedText3 = "9999" : .ReservedNumber1 = 1 : .ReservedText2 = New BackupSettings().bmfGetTimeStamp()
             Assert.That(WebSettingsHelper.TestConnection(.Servers(index), message, AppGlobals.WebLogFilePath, False), [Is].EqualTo(1), message)
             .ReservedText3 = "0101"
             uploads = AccessBackup.UploadAccessBackups(index, size, transfer, files, errors, message, status.LblStatusFileName, status.LblStatusBar, False)
@@ -88,8 +77,7 @@ Public Class EngineTests
             total += errors
             uploads += files
             .ReservedText3 = "0101"
-            AppGlobals.WebClient = New WebDavClient(.Servers(index), "", "", "", False)
-            WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+            TestHost.Connect(index)
             uploads += Math.Max(0, AccessBackup.UploadAccessFile(index, 0, "/" & .Servers(index).BackupSuffix & "/^~!ac", AppGlobals.WorkFolder & "Fonline.mdb", AppGlobals.MainDbPassword, message, Nothing))
             total += AppGlobals.WebClient.ErrorCount
         End With
@@ -190,8 +178,7 @@ Public Class EngineTests
             Dim original = TestHost.MakeFile("modes/m" & mode & ".txt", 20000, mode)
             Dim folder As String = RemoteFolderOf(Path.GetDirectoryName(original))
             StartupModule.Ini.Settings.CompareBarcodeFlag = mode
-            AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
-            WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+            TestHost.Connect(0)
             Assert.That(BackupModule.UploadFile(0, TestHost.DavUrl, original, "0001", 1, "", "lot", errors, ""), [Is].EqualTo(1), "mode " & mode)
             Dim sent As Byte() = TestHost.DavGet("/" & TestHost.RemoteRoot & folder & "/m" & mode & ".txt" & FileTransferModule.GetExtensionByMode(mode))
             Assert.That(sent.SequenceEqual(File.ReadAllBytes(original)), [Is].EqualTo(mode = 0), "mode " & mode)
@@ -230,12 +217,9 @@ Public Class EngineTests
         Dim record As OdbcRecordGateway.DataRecord = Nothing
         Dim count, errors, files, rows As Integer
         Dim size As Long
+        TestHost.BeginRun(server)
         With StartupModule.Ini.Settings
             Dim url As String = .Servers(server).BasePath
-            .ReservedText1 = keys.bzuMakeServerKey(url) : .ReservedText3 = "0001" : .ReservedNumber1 = 1 : .ReservedText2 = New BackupSettings().bmfGetTimeStamp()
-            AppGlobals.WebClient = New WebDavClient(.Servers(server), "", "", "", False)
-            WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
-            AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
             Do While url <> "" AndAlso gateway.LoadBySql("select * from dav011 where s_name = '" & keys.bzuMakeServerKey(url) & "' and p_code = '0001' order by QinTime", record) > 0
                 If New FileCollector().buq(record.FullFileName) = 1 Then
                     BackupModule.UploadFile(server, url, record.FullFileName, "0001", 0, "", .ReservedText2, errors, Nothing, status.LblStatusBar)

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>
 ''' The main window's browse, restore and delete jobs (its grid, context menus and their dialogs)
@@ -11,21 +10,15 @@ Imports System.Reflection
 ''' </summary>
 <TestFixture>
 Public Class MainWindowBrowseTests
+    Inherits ProgramFixture
 
     Private _window As MainForm
     Private _prefix As String
 
     <SetUp>
     Public Sub SetUp()
-        TestHost.StartProgram()
-        TestHost.UseDavServer(0)
+        TestHost.UseDavServer(0, makeRoot:=True)
         _prefix = Path.GetFileName(TestHost.TestFolder) & "_"
-        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", Path.Combine(TestHost.TestFolder, "shell.log"))
-        ' The server's root folder is the user's own folder on the storage: it exists beforehand.
-        Dim request = CType(System.Net.WebRequest.Create(TestHost.DavUrl & "/" & TestHost.RemoteRoot), System.Net.HttpWebRequest)
-        request.Method = "MKCOL"
-        request.Credentials = New System.Net.NetworkCredential(TestHost.DavUser, TestHost.DavPassword)
-        request.GetResponse().Close()
     End Sub
 
     <TearDown>
@@ -34,25 +27,16 @@ Public Class MainWindowBrowseTests
         For Each leftover In Directory.GetFiles("/tmp", _prefix & "*")
             File.Delete(leftover)
         Next
-        TestHost.StopProgram()
     End Sub
-
-    Private Function Content(ByVal seed As Integer, ByVal size As Integer) As Byte()
-        Dim data(size - 1) As Byte
-        Call New Random(seed).NextBytes(data)
-        Return data
-    End Function
 
     ''' <summary>Writes \\tmp\(prefix)(name) and uploads it as a dropped file is uploaded; returns its path in the index.</summary>
     Private Function Upload(ByVal name As String, ByVal size As Integer, Optional ByVal seed As Integer = 1) As String
         Dim localPath As String = "\\tmp\" & _prefix & name
         Dim errors As Integer = 0
         Dim message As Object = ""
-        File.WriteAllBytes(localPath, Content(seed, size))
+        File.WriteAllBytes(localPath, TestHost.Content(size, seed))
         File.SetLastWriteTime(localPath, DateTime.Now.AddMinutes(seed))
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
-        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        TestHost.Connect(0)
         Assert.AreEqual(1, BackupModule.UploadFile(0, StartupModule.Ini.Settings.Servers(0).BasePath, localPath, "0001", 0, "", "lot", errors, message), CStr(message))
         Return localPath.ToLower
     End Function
@@ -62,19 +46,12 @@ Public Class MainWindowBrowseTests
         Return "/" & TestHost.RemoteRoot & "/bkup/^tmp/" & _prefix & name & ".Fx-s001" & If(generation > 0, "_b" & generation, "")
     End Function
 
-    ''' <summary>New MainForm with what its Load sets before the licence check, showing <paramref name="folder"/>.</summary>
     Private Sub OpenWindow(Optional ByVal folder As String = "")
-        _window = New MainForm
-        Run("cmbWorkInit")
-        _window.CmbWebServer.SelectedIndex = 0
-        _window.CmbProjC.Items.AddRange(New Object() {"File", "Access", "DB"})
-        _window.CmbProjC.SelectedIndex = 0
-        GetType(MainForm).GetField("wgdProgessDialog", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(_window, True)
-        Run("sbShowFileList", folder)
+        _window = TestHost.OpenMainWindow(folder)
     End Sub
 
     Private Function Run(ByVal name As String, ParamArray args() As Object) As Object
-        Return GetType(MainForm).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(_window, args)
+        Return TestHost.CallPrivate(_window, name, args)
     End Function
 
     Private Sub Click(ByVal handler As String)
@@ -105,23 +82,7 @@ Public Class MainWindowBrowseTests
     End Sub
 
     Private Function Count(ByVal sql As String, ParamArray values() As Object) As Integer
-        Using command As New System.Data.Odbc.OdbcCommand(sql, AppGlobals.MainConnection)
-            For Each value In values
-                command.Parameters.AddWithValue("p", value)
-            Next
-            Return CInt(command.ExecuteScalar())
-        End Using
-    End Function
-
-    ''' <summary>Answers message boxes with Yes and clicks <paramref name="buttonOf"/>'s button once its dialog of type T is ready.</summary>
-    Private Function Answering(Of T As Form)(ByVal ready As Func(Of T, Boolean), ByVal buttonOf As Func(Of T, Button)) As DialogAnswerer
-        Dim clicked As Boolean = False
-        Return New DialogAnswerer(DialogResult.Yes, Sub(shown)
-                                                        If clicked OrElse Not TypeOf shown Is T OrElse Not ready(CType(shown, T)) Then Return
-                                                        clicked = True
-                                                        ' Clicked after this tick, so that the answerer's timer can answer the boxes the click opens.
-                                                        shown.BeginInvoke(New MethodInvoker(AddressOf buttonOf(CType(shown, T)).PerformClick))
-                                                    End Sub)
+        Return TestHost.RowCount(AppGlobals.MainConnection, sql, values)
     End Function
 
     ' ---- browse the index ----
@@ -167,8 +128,8 @@ Public Class MainWindowBrowseTests
             Click("TSMFile_DownLoad_Click")
             CollectionAssert.IsEmpty(answers.Texts)
         End Using
-        CollectionAssert.AreEqual(Content(1, 20000), File.ReadAllBytes(AppGlobals.DownloadFolder & _prefix & "a.bin"))
-        StringAssert.Contains(AppGlobals.DownloadFolder.TrimEnd("\"c), File.ReadAllText(Path.Combine(TestHost.TestFolder, "shell.log")))
+        CollectionAssert.AreEqual(TestHost.Content(20000, 1), File.ReadAllBytes(AppGlobals.DownloadFolder & _prefix & "a.bin"))
+        StringAssert.Contains(AppGlobals.DownloadFolder.TrimEnd("\"c), String.Join(vbLf, TestHost.ShellRequests(1)))
     End Sub
 
     <Test>
@@ -178,10 +139,10 @@ Public Class MainWindowBrowseTests
         Assert.That(TestHost.DavFiles("/" & TestHost.RemoteRoot), Has.Member(Remote("a.bin", 1)))
         OpenWindow("tmp\")
         RightClick(_prefix & "a.bin")
-        Using answers = Answering(Of BackFileDownloadForm)(Function(f) f.FileGrid.Rows.Count > 0 AndAlso f.ExecuteButton.Enabled, Function(f) f.ExecuteButton)
+        Using New DialogAnswerer(DialogResult.Yes, TestHost.OnceOn(Of BackFileDownloadForm)(Sub(f) f.ExecuteButton.PerformClick(), Function(f) f.FileGrid.Rows.Count > 0 AndAlso f.ExecuteButton.Enabled))
             Click("TSMBackFileDownLoad_Click")
         End Using
-        CollectionAssert.AreEqual(Content(1, 8000), File.ReadAllBytes(AppGlobals.DownloadFolder & _prefix & "a.bin"))
+        CollectionAssert.AreEqual(TestHost.Content(8000, 1), File.ReadAllBytes(AppGlobals.DownloadFolder & _prefix & "a.bin"))
     End Sub
 
     <Test>
@@ -194,8 +155,8 @@ Public Class MainWindowBrowseTests
             Click("TSMFolder_DownLoad_Click")
             StringAssert.Contains("エラー=0", answers.Texts.Last())
         End Using
-        CollectionAssert.AreEqual(Content(1, 4000), File.ReadAllBytes(AppGlobals.DownloadFolder & "tmp/" & _prefix & "a.bin"))
-        CollectionAssert.AreEqual(Content(2, 6000), File.ReadAllBytes(AppGlobals.DownloadFolder & "tmp/" & _prefix & "b.bin"))
+        CollectionAssert.AreEqual(TestHost.Content(4000, 1), File.ReadAllBytes(AppGlobals.DownloadFolder & "tmp/" & _prefix & "a.bin"))
+        CollectionAssert.AreEqual(TestHost.Content(6000, 2), File.ReadAllBytes(AppGlobals.DownloadFolder & "tmp/" & _prefix & "b.bin"))
     End Sub
 
     ' ---- delete ----
@@ -206,7 +167,7 @@ Public Class MainWindowBrowseTests
         Upload("b.bin", 3000, 2)
         OpenWindow("tmp\")
         RightClick(_prefix & "a.bin")
-        Using answers = Answering(Of FileDeleteForm)(Function(f) True, Function(f) f.ExecuteButton)
+        Using answers As New DialogAnswerer(DialogResult.Yes, TestHost.OnceOn(Of FileDeleteForm)(Sub(f) f.ExecuteButton.PerformClick()))
             Click("TSMFile_Delete_Click")
             Assert.That(answers.Texts, Has.Some.Contains("論理削除  完了"))
         End Using

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>
 ''' The main window's menu jobs (log viewer, queue, drop, backups, database file, shortcut, licence
@@ -9,23 +8,14 @@ Imports System.Reflection
 ''' </summary>
 <TestFixture>
 Public Class MainWindowTests
+    Inherits ProgramFixture
 
-    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public
     Private Window As MainForm
-    Private ShellLog As String
     Private Failure As Exception
 
     <SetUp>
     Public Sub StartUp()
-        TestHost.StartProgram()
-        TestHost.UseDavServer(0)
-        ' The server's root folder of this test, as the user makes it on the server.
-        Dim request = Net.WebRequest.Create(TestHost.DavUrl & "/" & TestHost.RemoteRoot)
-        request.Method = "MKCOL"
-        request.Credentials = New Net.NetworkCredential(TestHost.DavUser, TestHost.DavPassword)
-        request.GetResponse().Close()
-        ShellLog = Path.Combine(TestHost.TestFolder, "shell.log")
-        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", ShellLog)
+        TestHost.UseDavServer(0, makeRoot:=True)
         Failure = Nothing
     End Sub
 
@@ -33,34 +23,18 @@ Public Class MainWindowTests
     Public Sub ShutDown()
         If Window IsNot Nothing Then
             Window.Timer1.Stop()
-            SetField("wbeReEntry", False)
+            TestHost.SetPrivate(Window, "wbeReEntry", False)
             Window.Dispose()
             Window = Nothing
         End If
-        TestHost.StopProgram()
     End Sub
 
-    ''' <summary>New MainForm as StartupModule does; what its Load does before the licence check; shown.</summary>
     Private Sub OpenWindow()
-        Window = New MainForm
-        GetType(Form).GetEvent("Load").RemoveEventHandler(Window, [Delegate].CreateDelegate(GetType(EventHandler), Window, GetType(MainForm).GetMethod("Frm_MainDownLoad_Load", Flags)))
-        With StartupModule.Ini.Settings
-            StartupModule.Sync.LoadFormSettings(Window, Window.AppName, "FileDownload", 500, 380, 0, 0)
-            SetField("wblLog", New OdbcRecordGateway(AppGlobals.LogConnection))
-            CallPrivate("cmbWorkInit")
-            Window.CmbWebServer.SelectedIndex = Math.Max(0, .FileDownloadUrlNo)
-            Window.CmbProjC.Items.Clear()
-            Window.CmbProjC.Items.AddRange({"File", "Access", "DB"})
-            Window.CmbProjC.SelectedIndex = .FileDownloadProjectIndex
-            SetField("wgdProgessDialog", True)
-            CallPrivate("sbShowFileList", StorageSync.NormalizePath(If(.FileDownloadFolder.Trim = "", FolderSettings.FolderSlots(0).FolderPath, .FileDownloadFolder.Trim)))
-        End With
-        Window.Show()
-        Application.DoEvents()
+        Window = TestHost.OpenMainWindow()
     End Sub
 
     Private Function CallPrivate(ByVal name As String, ParamArray ByVal args() As Object) As Object
-        Return GetType(MainForm).GetMethod(name, Flags).Invoke(Window, args)
+        Return TestHost.CallPrivate(Window, name, args)
     End Function
 
     ''' <summary>Runs a handler of the window as its menu click would.</summary>
@@ -68,43 +42,20 @@ Public Class MainWindowTests
         CallPrivate(handler, Window, EventArgs.Empty)
     End Sub
 
-    Private Sub SetField(ByVal name As String, ByVal value As Object)
-        GetType(MainForm).GetField(name, Flags).SetValue(Window, value)
-    End Sub
-
-    ''' <summary>
-    ''' For DialogAnswerer.OnForm: runs <paramref name="steps"/> once on the first modal T, from the
-    ''' message loop (so the answerer can still answer the message boxes the steps raise), then closes it.
-    ''' </summary>
+    ''' <summary>For DialogAnswerer.OnForm: runs <paramref name="steps"/> on the first modal T (TestHost.OnceOn), keeps what they throw in Failure, then closes it.</summary>
     Private Function Drive(Of T As Form)(ByVal steps As Action(Of T)) As Action(Of Form)
-        Dim started As Boolean = False
-        Return Sub(shown As Form)
-                   If started OrElse Not TypeOf shown Is T Then Return
-                   started = True
-                   shown.BeginInvoke(New MethodInvoker(Sub()
-                                                           Try
-                                                               steps(CType(shown, T))
-                                                           Catch ex As Exception
-                                                               Failure = ex
-                                                           End Try
-                                                           shown.Close()
-                                                       End Sub))
-               End Sub
+        Return TestHost.OnceOn(Of T)(Sub(shown)
+                                         Try
+                                             steps(shown)
+                                         Catch ex As Exception
+                                             Failure = ex
+                                         End Try
+                                         shown.Close()
+                                     End Sub)
     End Function
 
     Private Function Cells(ByVal grid As DataGridView, ByVal column As String) As List(Of String)
         Return grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(column).Value)).ToList()
-    End Function
-
-    ''' <summary>The shell stand-in's log, once it holds <paramref name="lines"/> requests (it runs apart from the program).</summary>
-    Private Function ShellRequests(ByVal lines As Integer) As String()
-        Dim requests() As String = {}
-        For wait As Integer = 1 To 50
-            If File.Exists(ShellLog) Then requests = File.ReadAllLines(ShellLog)
-            If requests.Length >= lines Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Return requests
     End Function
 
     ' ---- transfer log viewer ----
@@ -116,10 +67,7 @@ Public Class MainWindowTests
         End With
         TransferLogQueries.InsertTransferLog(2, TestHost.MakeFile("new.txt", 3000), 1000, 3000)
         TransferLogQueries.InsertTransferLog(-1, TestHost.MakeFile("old.txt", 10), 0, 0, "err")
-        Using update As New Odbc.OdbcCommand("update dav012 set send_date = ? where filename = 'old.txt'", AppGlobals.LogConnection)
-            update.Parameters.AddWithValue("d", DateTime.Now.AddDays(-40).ToString("yyMMddHHmmss"))
-            update.ExecuteNonQuery()
-        End Using
+        TestHost.Scalar(AppGlobals.LogConnection, "update dav012 set send_date = ? where filename = 'old.txt'", DateTime.Now.AddDays(-40).ToString("yyMMddHHmmss"))
         Dim listed, widened, summary, cleaned As New List(Of String)
         OpenWindow()
 
@@ -150,7 +98,7 @@ Public Class MainWindowTests
         Dim gridFile As String = AppGlobals.WorkFolder & "\絞込ログ.xls"
         Assert.That(File.ReadAllText(summaryFile), Does.Contain(">Er<").And.Contain(">○<").And.Contain(">3000<"))
         Assert.That(File.ReadAllText(gridFile), Does.Contain(">new.txt<").And.Contain(">old.txt<").And.Contain("絞込ログ"))
-        Assert.That(ShellRequests(2), [Is].EqualTo({"EXPLORER.EXE" & vbTab & AppGlobals.WorkFolder & "送受信集計.xls", "EXPLORER.EXE" & vbTab & AppGlobals.WorkFolder & "絞込ログ.xls"}))
+        Assert.That(TestHost.ShellRequests(2), [Is].EqualTo({"EXPLORER.EXE" & vbTab & AppGlobals.WorkFolder & "送受信集計.xls", "EXPLORER.EXE" & vbTab & AppGlobals.WorkFolder & "絞込ログ.xls"}))
         Assert.That(cleaned, [Is].EqualTo({"new.txt"}))
         Assert.That(TestHost.RowCount(AppGlobals.LogConnection, "select count(*) from dav012"), [Is].EqualTo(1))
     End Sub
@@ -195,11 +143,7 @@ Public Class MainWindowTests
         Window.Timer1.Stop()
         Assert.That(TestHost.RowCount(AppGlobals.LogConnection, "select count(*) from dav011 where fullfname = '" & dropped & "'"), [Is].EqualTo(1))
 
-        With StartupModule.Ini.Settings
-            .ReservedText1 = New PathBuilder().bzuMakeServerKey(basePath) : .ReservedText3 = "0001" : .ReservedNumber1 = 1 : .ReservedText2 = New BackupSettings().bmfGetTimeStamp()
-        End With
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
+        TestHost.BeginRun(0)
         Dim errors As Integer = 0
         Dim message As Object = ""
         Assert.That(BackupModule.UploadFile(0, basePath, dropped, "0001", 0, "", StartupModule.Ini.Settings.ReservedText2, errors, message), [Is].EqualTo(1), CStr(message))
@@ -342,13 +286,16 @@ Public Class MainWindowTests
         If placed Then File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "_FonlineDB_Manual.pdf"), manual)
         Try
             OpenWindow()
-            Click("TSMダウンロードフォルダ_Click")
-            Click("作業フォルダ_Click")
-            Click("TSMマニュアル_Click")
+            Using boxes As New DialogAnswerer()
+                Click("TSMダウンロードフォルダ_Click")
+                Click("作業フォルダ_Click")
+                Click("TSMマニュアル_Click")
+                Assert.That(boxes.Texts, [Is].Empty)
+            End Using
         Finally
             If placed Then File.Delete(manual)
         End Try
-        Assert.That(ShellRequests(3), [Is].EqualTo({
+        Assert.That(TestHost.ShellRequests(3), [Is].EqualTo({
             "EXPLORER.EXE" & vbTab & AppGlobals.DownloadFolder.TrimEnd("\"c),
             "EXPLORER.EXE" & vbTab & AppGlobals.LogFolder.TrimEnd("\"c),
             "EXPLORER.EXE" & vbTab & Application.StartupPath & "\_FonlineDB_Manual.pdf"}))

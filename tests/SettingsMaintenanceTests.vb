@@ -1,6 +1,5 @@
 Imports System.Data.Odbc
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>
 ''' 設定画面 MainForm2: 画面の表示、メンテナンス タブ（管理情報の戻し、テーブルのクリア、最適化、
@@ -8,81 +7,29 @@ Imports System.Reflection
 ''' </summary>
 <TestFixture>
 Public Class SettingsMaintenanceTests
-
-    Private _form As MainForm2
-    Private _shellLog As String
+    Inherits SettingsWindowFixture
 
     <SetUp>
     Public Sub StartUp()
-        TestHost.StartProgram()
-        TestHost.UseDavServer(0)
-        ' 利用者がサーバに用意しておくベースフォルダ
-        Dim request = System.Net.WebRequest.Create(TestHost.DavUrl & "/" & TestHost.RemoteRoot)
-        request.Method = "MKCOL"
-        request.Credentials = New System.Net.NetworkCredential(TestHost.DavUser, TestHost.DavPassword)
-        request.GetResponse().Dispose()
-        _shellLog = Path.Combine(TestHost.TestFolder, "shell.log")
-        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", _shellLog)
-    End Sub
-
-    <TearDown>
-    Public Sub ShutDown()
-        If _form IsNot Nothing Then _form.Dispose()
-        _form = Nothing
-        TestHost.StopProgram()
-    End Sub
-
-    ''' <summary>メイン画面の「詳細設定」と同じく作って表示する。</summary>
-    Private Sub OpenWindow()
-        _form = New MainForm2()
-        _form.Show()
-        Application.DoEvents()
+        ' 利用者がサーバに用意しておくベースフォルダも作る
+        TestHost.UseDavServer(0, makeRoot:=True)
     End Sub
 
     ''' <summary>画面のイベント処理（Private）を名前で呼び、出たメッセージを返す。</summary>
     Private Function Click(ByVal handler As String, Optional ByVal answer As DialogResult = DialogResult.Yes, Optional ByVal onForm As Action(Of Form) = Nothing) As List(Of String)
-        Using answerer As New DialogAnswerer(answer, onForm)
-            _form.GetType().GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(_form, New Object() {_form, EventArgs.Empty})
-            Return answerer.Texts
-        End Using
+        Return TestHost.RunHandler(_form, handler, _form, answer, onForm)
     End Function
 
     ''' <summary>ドロップ後の送信と同じ BackupModule.UploadFile でサーバ 0 へ送る（サーバ、dav010、dav012、dav013）。</summary>
     Private Sub Upload(ByVal localPath As String)
-        With StartupModule.Ini.Settings
-            .ReservedText1 = New PathBuilder().bzuMakeServerKey(.Servers(0).BasePath)
-            .ReservedText3 = "0001"
-            .ReservedNumber1 = 1
-            .ReservedText2 = New BackupSettings().bmfGetTimeStamp()
-        End With
-        AppGlobals.WebClient = New WebDavClient(StartupModule.Ini.Settings.Servers(0), "", "", "", False)
-        WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
-        AppGlobals.WebClient.LogFilePath = AppGlobals.WebLogFilePath
+        TestHost.BeginRun(0)
         Dim errors As Integer = 0
         Dim message As Object = ""
         Assert.That(BackupModule.UploadFile(0, TestHost.DavUrl, localPath, "0001", 0, "", StartupModule.Ini.Settings.ReservedText2, errors, message, Nothing), [Is].EqualTo(1), CStr(message))
     End Sub
 
-    ''' <summary>シェル（EXPLORER.EXE の代替）に開くよう頼まれたもの。別プロセスが書くので、少し待つ。</summary>
-    Private Function ShellLog() As String
-        For i As Integer = 1 To 50
-            If File.Exists(_shellLog) Then Return File.ReadAllText(_shellLog)
-            Threading.Thread.Sleep(100)
-        Next
-        Return ""
-    End Function
-
     Private Function Rows(ByVal connection As OdbcConnection, ByVal table As String) As Integer
         Return TestHost.RowCount(connection, "select count(*) from " & table)
-    End Function
-
-    Private Function Scalar(ByVal connection As OdbcConnection, ByVal sql As String, ParamArray values() As Object) As Object
-        Using command As New OdbcCommand(sql, connection)
-            For Each value In values
-                command.Parameters.AddWithValue("@p" & command.Parameters.Count, value)
-            Next
-            Return command.ExecuteScalar()
-        End Using
     End Function
 
     <Test>
@@ -163,22 +110,38 @@ Public Class SettingsMaintenanceTests
     End Sub
 
     <Test>
+    Public Sub CleanHistoryDeletesOldGenerationsAndRowsOfRemovedFiles()
+        Dim a = TestHost.MakeFile("src\a.txt", 3000)
+        Upload(a)
+        File.SetLastWriteTime(a, File.GetLastWriteTime(a).AddMinutes(1))
+        Upload(a)
+        Upload(TestHost.MakeFile("src\b.txt", 10))
+        ' ローカルで消されたファイルと同じく、b の現世代を _b1 へ繰り下げる
+        AppGlobals.WebClient.UploadSplitFile(CStr(Scalar(AppGlobals.MainConnection, "select webfname from dav010 where fullfname like ?", "%b.txt")), StartupModule.Ini.Settings.Servers(0).RetryCount)
+        OpenWindow()
+        ' 削除は「Web より管理情報を戻す」が書く行と同じキーで行を探す
+        Click("OnRestoreFromWebClick")
+        Assert.That(Rows(AppGlobals.MainConnection, "dav010"), [Is].EqualTo(2))
+        _form._backupVersionComboBox.Text = "0"
+        Assert.That(Click("OnCleanHistoryClick").Last(), [Does].StartWith("終了しました。"))
+        Assert.That(TestHost.DavFiles("/" & TestHost.RemoteRoot & "/").Select(Function(f) Path.GetFileName(f)), [Is].EqualTo({"a.txt.Fx-s001"}))
+        Assert.That(Rows(AppGlobals.MainConnection, "dav010"), [Is].EqualTo(1))
+        Assert.That(CStr(Scalar(AppGlobals.MainConnection, "select fullfname from dav010")), [Does].EndWith("a.txt"))
+    End Sub
+
+    <Test>
     Public Sub ReservationFormDeletesTheCheckedRow()
         FileUploader.RegisterUploadFile(0, TestHost.DavUrl, TestHost.MakeFile("src\a.txt", 10))
         FileUploader.RegisterUploadFile(0, TestHost.DavUrl, TestHost.MakeFile("src\b.txt", 10))
         OpenWindow()
         Dim deleted As String = Nothing
         Click("OnInfoDialogClick", DialogResult.Yes,
-              Sub(shown)
-                  Dim reservations = TryCast(shown, ReservationDeleteForm)
-                  If reservations Is Nothing OrElse deleted IsNot Nothing Then Return
-                  deleted = CStr(reservations.ResultGrid.Item(3, 0).Value)
-                  reservations.ResultGrid.Item(0, 0).Value = True
-                  reservations.BeginInvoke(New MethodInvoker(Sub()
-                                                                 reservations.DeleteButton.PerformClick()
-                                                                 reservations.Close()
-                                                             End Sub))
-              End Sub)
+              TestHost.OnceOn(Of ReservationDeleteForm)(Sub(reservations)
+                                                            deleted = CStr(reservations.ResultGrid.Item(3, 0).Value)
+                                                            reservations.ResultGrid.Item(0, 0).Value = True
+                                                            reservations.DeleteButton.PerformClick()
+                                                            reservations.Close()
+                                                        End Sub))
         Assert.That(Rows(AppGlobals.LogConnection, "dav011"), [Is].EqualTo(1))
         Assert.That(Scalar(AppGlobals.LogConnection, "select fullfname from dav011"), [Is].Not.EqualTo(deleted))
     End Sub
@@ -212,7 +175,7 @@ Public Class SettingsMaintenanceTests
         Dim decoded = download & "/bkup" & Path.GetDirectoryName(original)
         Assert.That(Directory.GetFiles(decoded, "a.txt.Fx-s00?").Length, [Is].EqualTo(3))
         Assert.That(File.ReadAllBytes(decoded & "/_解凍/a.txt"), [Is].EqualTo(File.ReadAllBytes(original)))
-        Assert.That(ShellLog(), [Does].Contain("_解凍"))
+        Assert.That(TestHost.ShellRequests(1), Has.Some.Contains("_解凍"))
     End Sub
 
     <Test>
@@ -247,7 +210,7 @@ Public Class SettingsMaintenanceTests
 
         typed = "SYS1234"
         Assert.That(Click("OnAdvancedSettingsClick", DialogResult.OK, answer), [Is].Empty)
-        Dim sheet = ShellLog().Split(ControlChars.Tab)(1).Trim().Trim(""""c)
+        Dim sheet = TestHost.ShellRequests(1)(0).Split(ControlChars.Tab)(1).Trim(""""c)
         Assert.That(File.ReadAllText(sheet), [Does].Contain("WebDAV URL   = " & TestHost.DavUrl).And.Contain("BaseFolder   = " & TestHost.RemoteRoot))
     End Sub
 

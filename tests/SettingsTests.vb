@@ -6,16 +6,7 @@ Imports System.Reflection
 ''' </summary>
 <TestFixture>
 Public Class SettingsTests
-
-    <SetUp>
-    Public Sub StartUp()
-        TestHost.StartProgram()
-    End Sub
-
-    <TearDown>
-    Public Sub ShutDown()
-        TestHost.StopProgram()
-    End Sub
+    Inherits ProgramFixture
 
     ' 初回起動：設定ファイルに何も無い時、LoadSettings/LoadServer の既定値になる
     <Test>

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Reflection
 
 ''' <summary>
 ''' The settings window MainForm2: server settings, passwords, general options and proxy, folder
@@ -8,37 +7,17 @@ Imports System.Reflection
 ''' </summary>
 <TestFixture>
 Public Class SettingsWindowTests
-
-    Private _form As MainForm2
+    Inherits SettingsWindowFixture
 
     <SetUp>
     Public Sub SetUp()
-        TestHost.StartProgram()
         TestHost.UseDavServer(0)
-    End Sub
-
-    <TearDown>
-    Public Sub TearDown()
-        If _form IsNot Nothing Then _form.Dispose()
-        _form = Nothing
-        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", Nothing)
-        TestHost.StopProgram()
-    End Sub
-
-    ''' <summary>Opens the window; Show runs its Load handler, which fills every tab.</summary>
-    Private Sub OpenWindow()
-        _form = New MainForm2()
-        _form.Show()
-        Application.DoEvents()
     End Sub
 
     ''' <summary>Runs a private handler of the window, answering its dialogs; returns the message box texts.</summary>
     Private Function Run(ByVal handler As String, Optional ByVal sender As Object = Nothing, Optional ByVal answer As DialogResult = DialogResult.OK,
                          Optional ByVal onForm As Action(Of Form) = Nothing, Optional ByVal e As EventArgs = Nothing) As List(Of String)
-        Using answerer As New DialogAnswerer(answer, onForm)
-            GetType(MainForm2).GetMethod(handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(_form, {sender, If(e, EventArgs.Empty)})
-            Return answerer.Texts
-        End Using
+        Return TestHost.RunHandler(_form, handler, sender, answer, onForm, e)
     End Function
 
     ''' <summary>The settings file as the program reads it at its next start.</summary>
@@ -76,16 +55,6 @@ Public Class SettingsWindowTests
                    n += 1
                    shown.BeginInvoke(New MethodInvoker(AddressOf ok.PerformClick))
                End Sub
-    End Function
-
-    ''' <summary>The requests that reached the shell stand-in, once <paramref name="count"/> have arrived.</summary>
-    Private Shared Function ShellRequests(ByVal count As Integer) As String()
-        Dim log As String = Environment.GetEnvironmentVariable("APPFILESYNC_SHELL_LOG")
-        For wait As Integer = 1 To 50
-            If File.Exists(log) AndAlso File.ReadAllLines(log).Length >= count Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Return If(File.Exists(log), File.ReadAllLines(log), New String() {})
     End Function
 
     '---------------------------------------------------------------- server settings
@@ -310,7 +279,6 @@ Public Class SettingsWindowTests
                     stream.Write(reply, 0, reply.Length)
                 End Using
             End Sub)
-        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", Path.Combine(TestHost.TestFolder, "shell.log"))
         OpenWindow()
         _form._proxyComboBox.SelectedIndex = 2
         _form._proxyUrlTextBox.Text = "http://127.0.0.1:" & CType(proxy.LocalEndpoint, Net.IPEndPoint).Port
@@ -319,7 +287,7 @@ Public Class SettingsWindowTests
 
         StringAssert.StartsWith("GET http://www.yahoo.com/", requestLine)
         StringAssert.Contains("proxy page", File.ReadAllText(AppGlobals.WorkFolder + "ProxyTest.htm"))
-        Dim opened = ShellRequests(2)
+        Dim opened = TestHost.ShellRequests(2)
         CollectionAssert.Contains(opened, "EXPLORER.EXE" & vbTab & AppGlobals.WorkFolder + "ProxyTest.htm")
         Assert.IsTrue(opened.Any(Function(line) line.StartsWith("notepad.exe" & vbTab)))
         Assert.IsFalse(texts.Any(Function(t) t.StartsWith("プロキシテスト エラー")))
@@ -327,14 +295,13 @@ Public Class SettingsWindowTests
 
     <Test>
     Public Sub GeneralOptions_FoldersAndLinksOpenThroughTheShell()
-        Environment.SetEnvironmentVariable("APPFILESYNC_SHELL_LOG", Path.Combine(TestHost.TestFolder, "shell.log"))
         OpenWindow()
         For Each handler In {"OnOpenFirstPathClick", "OnOpenThirdPathClick", "OnOpenSecondPathClick", "OnOpenStorageFolderClick", "OpenProjectPage"}
             Run(handler)
         Next
         CollectionAssert.AreEquivalent(
             {AppGlobals.WorkFolder, AppGlobals.LogFolder, AppGlobals.DownloadFolder, AppGlobals.UploadFolder}.Select(Function(f) "EXPLORER.EXE" & vbTab & f.TrimEnd("\"c)).
-                Concat({"EXPLORER.EXE" & vbTab & "http://dotnetzip.codeplex.com/"}), ShellRequests(5))
+                Concat({"EXPLORER.EXE" & vbTab & "http://dotnetzip.codeplex.com/"}), TestHost.ShellRequests(5))
     End Sub
 
     '---------------------------------------------------------------- folder slots
