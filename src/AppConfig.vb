@@ -21,7 +21,7 @@ Public Class AppConfig
 
     ''' <summary>
     ''' Writes one value into the XML settings file and returns 1 on success or -1 on failure, each
-    ''' failure inside this method being shown to the user by a MessageBox. 通知初期化 receives the
+    ''' failure inside this method being shown to the user by a MessageBox. AppendLogEntry receives the
     ''' arguments as passed. Section, key and value are normalised only after it, and the normalised
     ''' forms are what go into the paths and the file.
     ''' </summary>
@@ -30,7 +30,7 @@ Public Class AppConfig
         Dim BackUpFile As String
         Dim ごみ As String = ""
 
-        通知初期化(実行関数名, ルート名, ｾｸｼｮﾝ名, ｷｰ, 書込ﾃﾞｰﾀ)
+        AppendLogEntry(実行関数名, ルート名, ｾｸｼｮﾝ名, ｷｰ, 書込ﾃﾞｰﾀ)
         ｾｸｼｮﾝ名 = _helper.半角変換(ｾｸｼｮﾝ名)
         ｷｰ = _helper.半角変換(ｷｰ)
         書込ﾃﾞｰﾀ = EscapeValue(書込ﾃﾞｰﾀ)
@@ -130,22 +130,6 @@ Public Class AppConfig
         Return 1
 
     End Function
-
-    '********************************************************************************
-    '　概要　   :　ログ出力中なら、書込む値を設定移行ファイルの1行として追記する
-    '　機能説明 :　見出し（実行関数名）が空の項目は出力しない。SettingsImporter が読む書式
-    '********************************************************************************
-    Protected Sub 通知初期化(ByVal 実行関数名 As String, ByVal ルート名 As String, ByVal ｾｸｼｮﾝ名 As String, ByVal ｷｰ As String, ByVal 書込ﾃﾞｰﾀ As String)
-
-        If Not _loggingEnabled OrElse 実行関数名.Trim = "" Then
-            Return
-        End If
-
-        Dim sLine As String = ルート名 & FieldDelimiter & ｾｸｼｮﾝ名 & FieldDelimiter & ｷｰ & FieldDelimiter & 書込ﾃﾞｰﾀ
-        _logBuffer &= _helper.bkz(実行関数名, MaxLength, " "c) & "," & ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, sLine) & vbCrLf
-
-    End Sub
-
 
     ''' <summary>
     ''' 設定読込定型処理

@@ -46,7 +46,7 @@ Public Module AppGlobals
     '// ---- 起動・処理状況 ----------------------------------------------------
     Public InstanceId As Integer
     Public ServerCount As Integer             '使える接続設定の数（有料版 3、Free 版 1）
-    Public HasZipLibrary As Boolean           'Ionic.Zip.dll がある
+    Public HasZipLibrary As Boolean           'DotNetZip.dll（Ionic.Zip）がある
     Public EndMessageFlag As String = ""      '/EM
     Public ErrorCount As Integer              'アップロードのエラー件数
     Public UploadedCount As Integer           'アップロード件数

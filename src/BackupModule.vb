@@ -83,9 +83,8 @@ Module BackupModule
             If FolderSettings.FolderSlots(nBatIndex).FolderPath.Trim <> "" Then
 
                 nExitCode = 0
-                ' The lowered path is written back into the shared slot, so later readers of
-                ' FolderSlots see the lowered form.
-                FolderSettings.FolderSlots(nBatIndex).BatchFile = FolderSettings.FolderSlots(nBatIndex).BatchFile.Trim.ToLower
+                ' The trimmed path is written back into the shared slot.
+                FolderSettings.FolderSlots(nBatIndex).BatchFile = FolderSettings.FolderSlots(nBatIndex).BatchFile.Trim
 
                 If FolderSettings.FolderSlots(nBatIndex).BatchFile.Trim <> "" Then
 
@@ -300,7 +299,7 @@ Module BackupModule
         ' Single quotes are doubled to stay inside the SQL string literal.
         sql = sql & "where s_name ='" & sServer.Trim.Replace("'", "''") & "' "
         sql &= "  and p_code ='0001' "
-        sql = sql & "  and fullfname like '" & upFolderPass.Replace("'", "''") & "%' "
+        sql = sql & "  and fullfname like '" & clsFile.ToIndexPath(upFolderPass).Replace("'", "''") & "%' "
         errMsg = ""
         nRtn = clsOdbc.ExecuteSql(sql, errMsg)
         If nRtn < 0 Then
@@ -357,7 +356,7 @@ Module BackupModule
             sql &= "select * from dav010 "
             sql = sql & "where s_name ='" & sServer.Trim.Replace("'", "''") & "' "
             sql &= "  and p_code ='0001' "
-            sql = sql & "  and fullfname like '" & upFolderPass.Replace("'", "''") & "%' "
+            sql = sql & "  and fullfname like '" & clsFile.ToIndexPath(upFolderPass).Replace("'", "''") & "%' "
             sql = sql & "  and  wkfg = " & (0).ToString & " "
             sql &= "  and  enabled = '1' "
             sql &= " order by fullfname "
@@ -580,10 +579,10 @@ Module BackupModule
         Dim sMsg As String
         Dim zipPath As String
 
-        ' The remote path is built from the lowered local path under the slot's web folder. The
+        ' The remote path is built from the lowered index form of the local path under the slot's web folder. The
         ' compression extension is added only after the folder step below.
         Dim webPath As String = clsPath.CollapseSeparators("/" & StartupModule.Ini.Settings.Servers(ifolder).BackupSuffix.Trim & "/" & _
-                                                           AppGlobals.WebClient.NormalizePath(filepass.Trim.ToLower), "/")
+                                                           AppGlobals.WebClient.NormalizePath(clsFile.ToIndexPath(filepass).Trim.ToLower), "/")
         sServer = clsPath.bzuMakeServerKey(serverUrl)
         sMsg = ""
         nRtn = 0
@@ -711,8 +710,8 @@ Module BackupModule
         clsOdbc = New OdbcRecordStore(AppGlobals.MainConnection)
         rec = Nothing
         ' The path is lowered before lookup, matching the lowered FullFileName written on insert
-        ' below.
-        filepass = filepass.Trim.ToLower
+        ' below. From here on filepass is the index key; the file itself is read through localFile.
+        filepass = clsFile.ToIndexPath(filepass).Trim.ToLower
         nFound = clsOdbc.GetRecordByKey(sServer, pcode, filepass, rec)
         If nFound > 0 Then
             If StartupModule.Ini.Settings.FileShareEnabled Then
@@ -799,7 +798,7 @@ Module BackupModule
         ' an earlier run is removed first so it cannot be sent in its place.
         zipPath = clsFile.NormalizePath(AppGlobals.TempFolder & "\" & fileNameOnly & fileExt & zipExt)
         clsFile.DeleteFile(zipPath, 3)
-        nRtn = FileTransferModule.UploadFile(filepass, zipPath, mainErrMsg, lblSub)
+        nRtn = FileTransferModule.UploadFile(localFile.FullName, zipPath, mainErrMsg, lblSub)
         If nRtn < 0 Then
             nErrCount += 1
             StartupModule.Log.WriteError(2, "DB 暗号化、圧縮 Error", "")

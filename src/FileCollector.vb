@@ -121,6 +121,17 @@ Public Class FileCollector
     End Function
 
     '----------------------------------------------------
+    '   索引（dav010, dav013）のキーにするローカルパス。区切りが "/" の OS の絶対パスは、
+    '   同じ所を指す共有の形にする   "/tmp/Docs/a.txt" -> "\\tmp\Docs\a.txt"（区切りが "\" なら、そのまま）
+    '----------------------------------------------------
+    Public Function ToIndexPath(ByVal filePath As String) As String
+
+        If IO.Path.DirectorySeparatorChar = "\"c OrElse Not filePath.Trim.StartsWith("/") Then Return filePath
+        Return "\" & filePath.Trim.Replace("/", "\")
+
+    End Function
+
+    '----------------------------------------------------
     '   パスを区切り毎に分解する   "c:\a\b\" -> {"c:", "a", "b"}
     '----------------------------------------------------
     Public Function buhGetPathSplit(ByVal filePath As String) As String()

@@ -57,8 +57,9 @@ Module FolderActions
 
         lintRCnt = 0
 
-        ' The folder is lowercased and trimmed, and strTrimEndChar is given "\" to drop, before it
-        ' becomes the LIKE prefix and the base passed to ResolveRemotePath.
+        ' The folder is lowercased and trimmed, and its trailing "\" dropped, before it becomes
+        ' the base passed to ResolveRemotePath; the LIKE takes it with "\" so that only files
+        ' under this folder match (not those of a sibling such as "main_old").
         pstrStartFolder = pstrStartFolder.ToLower().Trim()
         pstrStartFolder = m_cmnFunc.RemoveSuffix(pstrStartFolder, "\")
 
@@ -105,7 +106,7 @@ Module FolderActions
         ' Only enabled = '1' rows are read, in fullfname order.
         lstrSQL += "select * from dav010 "
         lstrSQL = lstrSQL + "where  s_name ='" & lstrServerKey.Trim().Replace("'", "''") & "' "
-        lstrSQL = lstrSQL + "  and  fullfname like '" & pstrStartFolder.Replace("'", "''") & "%' "
+        lstrSQL = lstrSQL + "  and  fullfname like '" & pstrStartFolder.Replace("'", "''") & "\%' "
         lstrSQL += "  and  enabled = '1' "
         lstrSQL += " order by fullfname "
 
@@ -167,7 +168,7 @@ Module FolderActions
                 Else
                     lstrLocalPath_pre = m_clsFiles.strPrepareLocalFolder(AppGlobals.DownloadFolder & "\" & _
                                     FileTransferModule.ResolveRemotePath( _
-                                    Path.GetDirectoryName(lodbApplData.CurrentRecord.FullFileName) & "\", pstrStartFolder))
+                                    PathRegistry.NormalizePath(lodbApplData.CurrentRecord.FullFileName) & "\", pstrStartFolder))
                 End If
 
                 '戻し先へ取得

@@ -15,7 +15,7 @@ Module FolderHelpers
     '   upCount     out  送信件数
     '   errCount    out  失敗件数
     '   errText     out  エラー内容（最後のもの）
-    '   リターン    1 = 終了、-99999 以下 = 中断・データ異常
+    '   リターン    1 = 終了、-99998 以下 = 中断・データ異常
     '===============================================================================
     Public Function SendCriticalData(ByRef upSize As Long, ByRef totalSize As Long, ByRef upCount As Integer, ByRef errCount As Integer, ByRef errText As String, _
                                      Optional ByRef fileLabel As System.Windows.Forms.Label = Nothing, Optional ByRef statusLabel As System.Windows.Forms.Label = Nothing) As Integer
@@ -55,7 +55,7 @@ Module FolderHelpers
                         result = BackupModule.RunFolderBackup(serverIndex, sizePart, localPart, fileCount, errorPart, message, folderCount, fileLabel, statusLabel, showProgress, False)
                         If result >= 0 Then result = fileCount
                 End Select
-                If result <= -99999 Then Return result
+                If result <= -99998 Then Return result
                 upSize += sizePart
                 totalSize += localPart
                 errCount += errorPart

@@ -191,7 +191,7 @@ Public Class LogWriter
         If logPath.Trim = "" Then logPath = _logPath
         If Not IO.File.Exists(logPath) Then Return
         Try
-            Process.Start(logPath)
+            Process.Start("EXPLORER.EXE", """" & logPath & """")
         Catch ex As Exception
         End Try
 

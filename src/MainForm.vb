@@ -174,7 +174,7 @@ Partial Public Class MainForm
             ' With no saved path, the source path of the first folder slot is used as the starting
             ' folder.
             If FolderSettings.FolderSlots(0).FolderPath <> "" Then
-                siPathText = FolderSettings.FolderSlots(0).FolderPath
+                siPathText = wchFPathConv.ToIndexPath(FolderSettings.FolderSlots(0).FolderPath)
             End If
         End If
         siPathText = StorageSync.NormalizePath(siPathText)

@@ -33,8 +33,8 @@ Partial Public Class PasswordForm
 
     Private Sub OkButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OkButton.Click
 
-        ' Surrounding spaces are dropped, so a blank entry returns an empty string.
-        EnteredPassword = PasswordTextBox.Text.Trim()
+        ' Surrounding spaces are dropped, so a blank entry returns an empty string; the entry is compared in upper case.
+        EnteredPassword = PasswordTextBox.Text.Trim().ToUpper()
         IsConfirmed = 1
 
         Close()
@@ -55,7 +55,7 @@ Partial Public Class PasswordForm
             ' Keeps the key from reaching the text box.
             e.Handled = True
 
-            EnteredPassword = PasswordTextBox.Text.Trim()
+            EnteredPassword = PasswordTextBox.Text.Trim().ToUpper()
             IsConfirmed = 1
 
             Close()

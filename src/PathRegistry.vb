@@ -64,7 +64,7 @@ Public Module PathRegistry
         Dim RC As Integer = 0
 
         ' Only the folder holding FullName and its ancestors are registered, not the file.
-        Folder = System.IO.Path.GetDirectoryName(FullName)
+        Folder = NormalizePath(FullName)
 
         Return RegisterFolderChain(S_Name, P_Code, Folder)
 
@@ -193,9 +193,8 @@ Public Module PathRegistry
         SQL = SQL & "delete from dav013 "
         SQL = SQL & " where s_name ='" & Replace(S_Name.Trim(), "'", "''") & "' "
         SQL = SQL & "   and p_code ='" & Replace(P_Code.Trim(), "'", "''") & "' "
-        ' The LIKE prefix removes the folder and everything below it. It also matches any
-        ' folder whose name merely starts with this text, so c:\a matches c:\ab.
-        SQL = SQL & "   and  folder like '" & Replace(Folder, "'", "''") & "%' "
+        ' The folder itself and everything below it ("x\..."); c:\ab is not under c:\a.
+        SQL = SQL & "   and (folder = '" & Replace(Folder, "'", "''") & "' or folder like '" & Replace(Folder, "'", "''") & "\%') "
 
         RC = AppGlobals.DataAccess.ExecuteSql(SQL)
 
@@ -219,11 +218,11 @@ Public Module PathRegistry
 
         Fullname = Fullname.ToLower().Trim()
 
-        SP_Folder = System.IO.Path.GetDirectoryName(Fullname)
+        SP_Folder = NormalizePath(Fullname)
 
         Do While SP_Folder <> ""
 
-            ' Dmy.txt is appended only so that GetDirectoryName in RegisterFolderIfMissing
+            ' Dmy.txt is appended only so that NormalizePath in RegisterFolderIfMissing
             ' gives SP_Folder itself.
             Dim SP_Check_File As String = SP_Folder & "\Dmy.txt"
 
@@ -266,7 +265,7 @@ Public Module PathRegistry
         Dim RC As Integer = 0
 
         FullName = FullName.ToLower().Trim()
-        Folder = System.IO.Path.GetDirectoryName(FullName)
+        Folder = NormalizePath(FullName)
 
         SQL = ""
 
@@ -365,7 +364,7 @@ Public Module PathRegistry
                 '
                 string_.SetLabelText(L_RecCnt & "：" & Connect.CurrentRecord.SiteName & " " & Connect.CurrentRecord.FullFileName, LB)
 
-                L_Filename = System.IO.Path.GetDirectoryName(Connect.CurrentRecord.FullFileName)
+                L_Filename = NormalizePath(Connect.CurrentRecord.FullFileName)
 
                 ' The first failed registration closes the reader and store and ends the
                 ' rebuild with -1.

@@ -155,24 +155,6 @@ Public Class SettingsImporter
     End Function
 
     '********************************************************************************
-    '　概要　   :　変更内容をログへ追記する
-    '********************************************************************************
-    Protected Sub AppendLogEntry(ByVal cpSection As String, ByVal cpGroup As String, ByVal cpKey As String, ByVal cpCols As String, ByVal cpValue As String)
-
-        If Not _loggingEnabled Then
-            Return
-        End If
-
-        If cpSection.Trim <> "" Then
-            Dim sHead As String = _helper.bkz(cpSection, MaxLength, " "c)
-            Dim sLine As String
-            sLine = cpGroup & FieldDelimiter & cpKey & FieldDelimiter & cpCols & FieldDelimiter & cpValue
-            _logBuffer &= sHead & "," & ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, sLine) & vbCrLf
-        End If
-
-    End Sub
-
-    '********************************************************************************
     '　概要　   :　ログを追記して設定を書き込む
     '********************************************************************************
     Protected Function WriteSettingValue(ByVal cpGroup As String, ByVal cpKey As String, ByVal cpCols As String, ByVal cpValue As String, Optional ByVal cpSection As String = "") As Integer

@@ -63,7 +63,7 @@ Public Class SettingsStore
 
     '----------------------------------------------------
     '   画面の位置と大きさを戻す
-    '   width, height  保存がない時の大きさ（保存があっても、これより小さくしない）
+    '   width, height  最小の大きさ（保存がない時は、設計の大きさをこれまで広げる）
     '   left, top      保存がない時の位置（0 の時はフォームの既定の位置）
     '----------------------------------------------------
     Public Function LoadFormSettings(ByVal form As Form, ByVal appName As String, ByVal section As String, ByVal width As Integer, ByVal height As Integer, ByVal left As Integer, ByVal top As Integer) As Integer
@@ -81,7 +81,7 @@ Public Class SettingsStore
         End If
 
         If width > 0 AndAlso height > 0 Then
-            form.Size = New Size(width, height)
+            form.Size = New Size(Math.Max(form.Width, width), Math.Max(form.Height, height))
         End If
         If left > 0 OrElse top > 0 Then
             form.StartPosition = FormStartPosition.Manual

@@ -147,7 +147,8 @@ Module StartupModule
             dropCount = 0
 
             For argIndex = 1 To args.Length - 1
-                If Common.TrimToLength(args(argIndex), 1) <> "/" Then
+                ' An existing file or folder ("/home/...") is a dropped file, not a switch.
+                If Common.TrimToLength(args(argIndex), 1) <> "/" OrElse File.Exists(args(argIndex)) OrElse Directory.Exists(args(argIndex)) Then
                     ReDim Preserve dropFiles(dropCount)
 
                     dropFiles(dropCount) = Common.RemoveChars(args(argIndex), """")
@@ -198,7 +199,7 @@ Module StartupModule
 
         BatModeState = Ini.GetStartMode(AppGlobals.InstanceId, BatModeKey, FlagOff)
 
-        zipDllPath = Application.StartupPath + "\" + "Ionic.Zip.dll"
+        zipDllPath = Application.StartupPath + "\" + "DotNetZip.dll"
 
         If File.Exists(zipDllPath) Then
             AppGlobals.HasZipLibrary = True

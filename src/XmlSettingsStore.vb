@@ -347,11 +347,30 @@ Public Class XmlSettingsStore
 
     End Function
 
+    '********************************************************************************
+    '　概要　   :　変更内容をログへ追記する
+    '********************************************************************************
+    Protected Sub AppendLogEntry(ByVal cpSection As String, ByVal cpGroup As String, ByVal cpKey As String, ByVal cpCols As String, ByVal cpValue As String)
+
+        If Not _loggingEnabled Then
+            Return
+        End If
+
+        If cpSection.Trim <> "" Then
+            Dim sHead As String = _helper.bkz(cpSection, MaxLength, " "c)
+            Dim sLine As String
+            sLine = cpGroup & FieldDelimiter & cpKey & FieldDelimiter & cpCols & FieldDelimiter & cpValue
+            _logBuffer &= sHead & "," & ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, sLine) & vbCrLf
+        End If
+
+    End Sub
+
     Protected Overridable Function SaveValue(ByVal cpGroup As String, ByVal cpKey As String, ByVal cpCols As String, ByVal cpValue As String, Optional ByVal cpSection As String = "") As Integer
 
         Dim fileBackup As String
         Dim fLine As String = ""                    'ファイルに書き込む1行分の文字列
 
+        AppendLogEntry(cpSection, cpGroup, cpKey, cpCols, cpValue)
         cpKey = _helper.半角変換(cpKey)
         cpCols = _helper.半角変換(cpCols)
 

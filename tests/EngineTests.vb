@@ -16,9 +16,9 @@ Public Class EngineTests
         TestHost.UseDavServer(0, makeRoot:=True)
     End Sub
 
-    ''' <summary>Server 0's remote folder of a local folder, as UploadFileCore builds it (without RootFolder).</summary>
+    ''' <summary>Server 0's remote folder of a local folder, as UploadFileCore builds it (without RootFolder): "/tmp/x" is indexed as "\\tmp\x", sent to "/bkup/^tmp/x".</summary>
     Private Function RemoteFolderOf(ByVal localFolder As String) As String
-        Return ("/" & StartupModule.Ini.Settings.Servers(0).BackupSuffix & "/" & localFolder.ToLower.Replace("\", "/")).Replace("//", "/")
+        Return "/" & StartupModule.Ini.Settings.Servers(0).BackupSuffix & "/^" & localFolder.ToLower.TrimStart("/"c)
     End Function
 
     Private Function RemoteNames() As List(Of String)
@@ -235,11 +235,11 @@ Public Class EngineTests
 
     <Test>
     Public Sub DroppedFiles_AreQueuedUploadedAndLogged_ErrorsCounted()
-        Dim dropped = TestHost.MakeFile("drop/one.txt", 2000, 1)
-        Dim folder As String = Path.Combine(TestHost.TestFolder, "dropdir")
-        TestHost.MakeFile("dropdir/in.txt", 300, 2)
-        TestHost.MakeFile("dropdir/deep/in2.txt", 300, 3)
-        TestHost.MakeFile("dropdir/out.log", 300, 4)
+        Dim dropped = TestHost.MakeFile("Drop/One.txt", 2000, 1)
+        Dim folder As String = Path.Combine(TestHost.TestFolder, "DropDir")
+        TestHost.MakeFile("DropDir/In.txt", 300, 2)
+        TestHost.MakeFile("DropDir/Deep/In2.txt", 300, 3)
+        TestHost.MakeFile("DropDir/out.log", 300, 4)
         TestHost.UseDavServer(1, False)
         With StartupModule.Ini.Settings
             .Servers(1).BasePath = TestHost.DavUrl.Replace("127.0.0.1", "localhost")
@@ -276,7 +276,9 @@ Public Class EngineTests
         Assert.That(TestHost.RowCount(AppGlobals.LogConnection, "select count(*) from dav012 where status = -1"), [Is].EqualTo(3))
         Assert.That(AppGlobals.ErrorCount, [Is].EqualTo(3))
         Dim log As String = File.ReadAllText(AppGlobals.UploadLogFile, System.Text.Encoding.GetEncoding("shift_jis"))
-        Assert.That(log, Does.Contain("○").And.Contain("★").And.Contain("one.txt"))
+        Assert.That(log, Does.Contain("○").And.Contain("★").And.Contain("One.txt"))
+        ' The index keeps a Linux path in its share form.
+        Assert.That(TestHost.RowCount(AppGlobals.MainConnection, "select count(*) from dav010 where fullfname = ?", "\\" & dropped.TrimStart("/"c).Replace("/", "\").ToLower), [Is].EqualTo(1))
         Assert.That(Restore(RemoteFolderOf(Path.GetDirectoryName(dropped)), "one.txt"), [Is].EqualTo(File.ReadAllBytes(dropped)))
     End Sub
 

@@ -69,10 +69,13 @@ Public Class MainWindowTests
         TransferLogQueries.InsertTransferLog(-1, TestHost.MakeFile("old.txt", 10), 0, 0, "err")
         TestHost.Scalar(AppGlobals.LogConnection, "update dav012 set send_date = ? where filename = 'old.txt'", DateTime.Now.AddDays(-40).ToString("yyMMddHHmmss"))
         Dim listed, widened, summary, cleaned As New List(Of String)
+        Dim layout As String = ""
         OpenWindow()
 
         Using answers As New DialogAnswerer(DialogResult.Yes, Drive(Of OdbcLogViewerForm)(
             Sub(viewer)
+                ' With no size saved it opens at its designed width, every control inside.
+                layout = viewer.ClientSize.Width & "," & Math.Min(viewer.CleanupButton.Left, viewer.OldAgeComboBox.Left)
                 listed.AddRange(Cells(viewer.LogGrid, "ファイル名"))
                 viewer.PeriodComboBox.SelectedItem = "90"
                 widened.AddRange(Cells(viewer.LogGrid, "ファイル名"))
@@ -90,6 +93,8 @@ Public Class MainWindowTests
             Assert.That(answers.Texts, Has.Some.Contains("削除日付=" & DateTime.Today.AddDays(-30).ToString("yyyy/MM/dd")))
         End Using
 
+        Assert.That(CInt(layout.Split(","c)(0)), [Is].GreaterThanOrEqualTo(535), layout)
+        Assert.That(CInt(layout.Split(","c)(1)), [Is].GreaterThanOrEqualTo(0), layout)
         Assert.That(listed, [Is].EqualTo({"new.txt"}))
         Assert.That(widened, [Is].EquivalentTo({"new.txt", "old.txt"}))
         Assert.That(summary, [Is].EquivalentTo({"○:1", "Er:1"}))
@@ -156,19 +161,53 @@ Public Class MainWindowTests
     ' ---- backups: now, in the background, stop ----
 
     <Test>
-    Public Sub BackupNow_SendsFolderSlotsAndTheManagementDatabase()
-        TestHost.MakeFile("src/a.txt", 1200, 1)
-        TestHost.MakeFile("src/sub/b.txt", 800, 2)
-        FolderSettings.FolderSlots(0).FolderPath = Path.Combine(TestHost.TestFolder, "src")
+    Public Sub BackupNow_SendsNestedFolderSlotsAndTheManagementDatabase_StopsAtAMissingSlotFolder()
+        Dim docs As String = Path.Combine(TestHost.TestFolder, "Docs")
+        Dim missing As String = Path.Combine(TestHost.TestFolder, "Missing")
+        TestHost.MakeFile("Docs/A.txt", 1200, 1)
+        TestHost.MakeFile("Docs/Sub/B.txt", 800, 2)
+        TestHost.MakeFile("Docs/Sub/Deep/C.txt", 500, 3)
+        TestHost.MakeFile("Other/D.txt", 100, 4)
+        Dim batch As String = Path.Combine(TestHost.TestFolder, "Make.sh")
+        File.WriteAllText(batch, "#!/bin/sh" & vbLf & "echo ran >> '" & TestHost.TestFolder & "/ran.log'" & vbLf)
+        Process.Start("chmod", "+x """ & batch & """").WaitForExit()
+        FolderSettings.FolderSlots(0).FolderPath = docs
+        FolderSettings.FolderSlots(0).BatchFile = batch
+        FolderSettings.FolderSlots(1).FolderPath = missing
+        FolderSettings.FolderSlots(2).FolderPath = Path.Combine(TestHost.TestFolder, "Other")
         FolderSettings.SaveAllFolders(AppGlobals.IniFilePath)
         OpenWindow()
 
+        ' A failed login makes an error run: no success box, and the error log opens through the shell.
+        StartupModule.Ini.Settings.Servers(0).Password = "wrong"
         Using answers As New DialogAnswerer(DialogResult.Yes)
             Click("TSMバックアップ_随時_Click")
-            Assert.That(answers.Texts, Has.Some.Contains("バックアップに成功しました").And.Contains("送信件数  = 3 件"), String.Join(vbLf, answers.Texts))
+            Assert.That(answers.Texts, Has.None.Contains("バックアップに成功しました"), String.Join(vbLf, answers.Texts))
+        End Using
+        Assert.That(TestHost.ShellRequests(1), Has.Some.Contains(AppGlobals.SysLogFile))
+        StartupModule.Ini.Settings.Servers(0).Password = TestHost.DavPassword
+
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSMバックアップ_随時_Click")
+            Assert.That(answers.Texts, Has.Some.Contains("指定されたフォルダが存在していません").And.None.Contains("バックアップに成功しました"), String.Join(vbLf, answers.Texts))
         End Using
         Dim remote = TestHost.DavFiles("/" & TestHost.RemoteRoot & "/")
-        Assert.That(remote, Has.Some.Contains("/src/a.txt").And.Some.Contains("/src/sub/b.txt").And.Some.Contains("/^~!ac/0/fonline.mdb"))
+        Dim remoteDocs As String = "^" & docs.TrimStart("/"c).ToLower
+        Assert.That(remote, Has.Some.Contains(remoteDocs & "/sub/deep/c.txt").And.None.Contains("/other/").And.None.Contains("fonline.mdb"))
+
+        Directory.CreateDirectory(missing)
+        Using answers As New DialogAnswerer(DialogResult.Yes)
+            Click("TSMバックアップ_随時_Click")
+            Assert.That(answers.Texts, Has.Some.Contains("バックアップに成功しました").And.Contains("送信件数  = 2 件"), String.Join(vbLf, answers.Texts))
+        End Using
+        remote = TestHost.DavFiles("/" & TestHost.RemoteRoot & "/")
+        Assert.That(remote, Has.Some.Contains(remoteDocs & "/a.txt").And.Some.Contains(remoteDocs & "/sub/b.txt").And.Some.Contains("/other/d.txt").And.Some.Contains("/^~!ac/0/fonline.mdb"))
+        ' The index keeps the files by their share form, each folder under its parent.
+        Dim folder As String = "\\" & docs.TrimStart("/"c).Replace("/", "\").ToLower
+        Assert.That(TestHost.RowCount(AppGlobals.MainConnection, "select count(*) from dav010 where fullfname = ?", folder & "\sub\deep\c.txt"), [Is].EqualTo(1))
+        Assert.That(TestHost.RowCount(AppGlobals.MainConnection, "select count(*) from dav013 where folder = ? and parent = ?", folder & "\sub\deep", folder & "\sub"), [Is].EqualTo(1))
+        ' The slot's batch ran before each of the two runs that reached the folders.
+        Assert.That(File.ReadAllLines(Path.Combine(TestHost.TestFolder, "ran.log")).Length, [Is].EqualTo(2))
         Assert.That(Window.MSpMain.Enabled, [Is].True)
     End Sub
 

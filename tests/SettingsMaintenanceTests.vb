@@ -38,6 +38,8 @@ Public Class SettingsMaintenanceTests
         Dim pages = _form._mainTabControl.TabPages.Cast(Of TabPage)().Select(Function(p) p.Text).ToArray()
         Assert.That(pages, [Is].EqualTo(New String() {"Web接続", "ファイル", "データベース", "暗号化・プロキシ", "一般設定", "メンテナンス", "フォルダ", "環境"}))
         Assert.That(_form.Visible, [Is].True)
+        ' The zip library ships beside the exe, so no warning of a missing DotNetZip.
+        Assert.That(_form._dotNetZipMessageLabel.Text, [Is].EqualTo("Zip圧縮には、DotNetZip を使用しています。"))
     End Sub
 
 #Region "メンテナンス"
@@ -172,7 +174,7 @@ Public Class SettingsMaintenanceTests
 
         _form._hbFolderTextBox.Text = folder.Replace("/", "\")
         Assert.That(Click("OnDecryptClick"), [Is].Empty)
-        Dim decoded = download & "/bkup" & Path.GetDirectoryName(original)
+        Dim decoded = download & "/bkup/^" & Path.GetDirectoryName(original).TrimStart("/"c)
         Assert.That(Directory.GetFiles(decoded, "a.txt.Fx-s00?").Length, [Is].EqualTo(3))
         Assert.That(File.ReadAllBytes(decoded & "/_解凍/a.txt"), [Is].EqualTo(File.ReadAllBytes(original)))
         Assert.That(TestHost.ShellRequests(1), Has.Some.Contains("_解凍"))
@@ -187,7 +189,7 @@ Public Class SettingsMaintenanceTests
         OpenWindow()
         _form._bNameSrcTextBox.Text = TestHost.DavFiles("/" & TestHost.RemoteRoot & "/").Single()
         Click("OnShowPathClick")
-        Assert.That(_form._bNameDstTextBox.Text, [Is].EqualTo(("/" & TestHost.RemoteRoot & "/bkup" & original.ToLower() & ".Fx-s001").Replace("/", "\")))
+        Assert.That(_form._bNameDstTextBox.Text, [Is].EqualTo(("/" & TestHost.RemoteRoot & "/bkup/^" & original.ToLower().TrimStart("/"c) & ".Fx-s001").Replace("/", "\")))
     End Sub
 
 #End Region
@@ -196,8 +198,12 @@ Public Class SettingsMaintenanceTests
 
     <Test>
     Public Sub SettingsSheetNeedsThePasswordAndShowsTheSettings()
-        StartupModule.Ini.Settings.SysPassword = "SYS1234"
         OpenWindow()
+        ' 設定画面のパスワード設定で、小文字のパスワードにする
+        Click("OpenPasswordDialog", DialogResult.OK, TestHost.OnceOn(Of PasswordDialog)(Sub(d)
+                                                                                         d.NewTextBox.Text = "winpass7" : d.ConfirmTextBox.Text = "winpass7"
+                                                                                         d.OkButton.PerformClick()
+                                                                                     End Sub))
         Dim typed As String = "WRONG"
         Dim answer As Action(Of Form) = Sub(shown)
                                             Dim entry = TryCast(shown, PasswordForm)
@@ -208,7 +214,7 @@ Public Class SettingsMaintenanceTests
         Assert.That(Click("OnAdvancedSettingsClick", DialogResult.OK, answer), [Is].EqualTo({"パスワードが違います。"}))
         Assert.That(Directory.GetFiles(AppGlobals.LogFolder, "*設定シート*"), [Is].Empty)
 
-        typed = "SYS1234"
+        typed = "winpass7"
         Assert.That(Click("OnAdvancedSettingsClick", DialogResult.OK, answer), [Is].Empty)
         Dim sheet = TestHost.ShellRequests(1)(0).Split(ControlChars.Tab)(1).Trim(""""c)
         Assert.That(File.ReadAllText(sheet), [Does].Contain("WebDAV URL   = " & TestHost.DavUrl).And.Contain("BaseFolder   = " & TestHost.RemoteRoot))

@@ -406,6 +406,8 @@ Public Class SettingsWindowTests
     Public Sub SettingsExport_ThenImportRestoresTheSettings()
         StartupModule.Ini.Settings.SystemTitle = "Exported"
         StartupModule.Ini.Settings.WeightTime = 7
+        FolderSettings.FolderSlots(1).FolderPath = "c:\docs"
+        FolderSettings.SaveAllFolders(AppGlobals.IniFilePath)
         OpenWindow()
         Dim texts = Run("OnExportMigrationClick")
         Dim exportFile As String = AppGlobals.DownloadFolder + "\Fonline_SetFile.txt"
@@ -415,6 +417,8 @@ Public Class SettingsWindowTests
         StartupModule.Ini.Settings.SystemTitle = "Changed"
         StartupModule.Ini.Settings.WeightTime = 0
         StartupModule.Ini.SaveSettings()
+        FolderSettings.FolderSlots(1).FolderPath = ""
+        FolderSettings.SaveAllFolders(AppGlobals.IniFilePath)
 
         ' The import as the settings-file drop runs it (under the transfer key), with its password.
         Dim keyBytes() As Byte = StartupModule.CryptKey.KeyBytes
@@ -432,6 +436,8 @@ Public Class SettingsWindowTests
         Assert.That(imported, [Is].GreaterThan(10))
         Assert.AreEqual("Exported", StartupModule.Ini.Settings.SystemTitle)
         Assert.AreEqual(7, StartupModule.Ini.Settings.WeightTime)
+        FolderSettings.LoadAllFolders(AppGlobals.IniFilePath)
+        Assert.AreEqual("c:\docs", FolderSettings.FolderSlots(1).FolderPath)
     End Sub
 
 End Class

@@ -46,6 +46,8 @@ Public Module TestHost
         FileTransferModule.SetUpDnStopFlag(False)
         DbSetup.RegisterDataSource("FonlineDB", "", "")
 
+        ' Main's check for the zip library beside the exe (StartupModule.vb:201).
+        AppGlobals.HasZipLibrary = File.Exists(Path.Combine(Path.GetDirectoryName(GetType(StartupModule).Assembly.Location), "DotNetZip.dll"))
         StartupModule.LicenseState = LicenseInfo.PaidLevel
         StartupModule.IsLicensed = True
         AppGlobals.ServerCount = serverCount
@@ -265,7 +267,7 @@ Public Module TestHost
             window.CmbProjC.Items.AddRange({"File", "Access", "DB"})
             window.CmbProjC.SelectedIndex = .FileDownloadProjectIndex
             SetPrivate(window, "wgdProgessDialog", True)
-            CallPrivate(window, "sbShowFileList", If(folder, StorageSync.NormalizePath(If(.FileDownloadFolder.Trim = "", FolderSettings.FolderSlots(0).FolderPath, .FileDownloadFolder.Trim))))
+            CallPrivate(window, "sbShowFileList", If(folder, StorageSync.NormalizePath(If(.FileDownloadFolder.Trim = "", New FileCollector().ToIndexPath(FolderSettings.FolderSlots(0).FolderPath), .FileDownloadFolder.Trim))))
         End With
         window.Show()
         Application.DoEvents()
