@@ -3074,7 +3074,7 @@ Public Class WebDavClient
 
             request.ContentLength = expectedLength
 
-            request.SendChunked = True
+            request.SendChunked = False
 
             ' With buffering on, the request can hold the written body in memory. This is the
             ' path to the out-of-memory branch (-999), which UploadWithRetry does not repeat.

@@ -186,6 +186,38 @@ Public Class EngineTests
         Next
     End Sub
 
+    ''' <summary>
+    ''' An upload goes out with its length, not as a chunked body: under Mono the last write of a chunked
+    ''' body can wait for good on the window's thread, which it blocks. The server gets the whole file.
+    ''' </summary>
+    <Test>
+    Public Sub Upload_SendsTheFileWithItsLength()
+        Dim original As String = TestHost.MakeFile("sent/big.bin", 100000)
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim url As String = "http://127.0.0.1:" & CType(free.LocalEndpoint, Net.IPEndPoint).Port & "/"
+        free.Stop()
+        Dim listener As New Net.HttpListener
+        listener.Prefixes.Add(url)
+        listener.Start()
+        Dim length, received As Long
+        Dim server As Threading.Tasks.Task = Threading.Tasks.Task.Run(
+            Sub()
+                Dim context As Net.HttpListenerContext = listener.GetContext()
+                Dim body As New MemoryStream
+                length = context.Request.ContentLength64
+                context.Request.InputStream.CopyTo(body)
+                received = body.Length
+                context.Response.StatusCode = 201
+                context.Response.Close()
+            End Sub)
+        StartupModule.Ini.Settings.Servers(0).BasePath = url.TrimEnd("/"c)
+        Assert.That(New WebDavClient(StartupModule.Ini.Settings.Servers(0)).UploadWithRetry("/big.bin", original, Nothing, False), [Is].GreaterThanOrEqualTo(0))
+        server.Wait()
+        listener.Close()
+        Assert.That({length, received}, [Is].EqualTo({100000L, 100000L}))
+    End Sub
+
     ' ---- /S --------------------------------------------------------------------------------
 
     <Test>
