@@ -9,6 +9,7 @@ Module AccessDbCompactor
         Dim Result As Integer = 0
         Dim tmpFile, ErrMsg, FolderPath, fname, ext As String
         FolderPath = Path.GetDirectoryName(AccFileName)
+        If FolderPath = "" Then FolderPath = "."
         fname = Path.GetFileNameWithoutExtension(AccFileName)
         ext = Path.GetExtension(AccFileName)
         '________________ 指定拡張子チェック
@@ -39,6 +40,7 @@ Module AccessDbCompactor
             ' ErrMessage is not set here.
             If Result < 1 Then Return -1
             RotateBackups(AccFileName, LogSave)  'ファイル入れ替え 旧ファイルに世代名を付ける
+            If File.Exists(AccFileName) Then File.Delete(AccFileName)
             File.Move(tmpFile, AccFileName)  '圧縮したファイルに入れ替え
             Result = 1
         Catch ex As Exception
@@ -154,6 +156,7 @@ Module AccessDbCompactor
         If LogSave > 999 Or LogSave < 1 Then Exit Sub '  cancel処理
 
         Qpath = Path.GetDirectoryName(FileName)
+        If Qpath = "" Then Qpath = "."
         Qfname = Path.GetFileNameWithoutExtension(FileName)
         Qext = Path.GetExtension(FileName)
         ' Deletes the oldest slot and up to 20 slots above it, which removes backups left by an
