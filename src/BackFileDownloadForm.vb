@@ -163,6 +163,8 @@ Public Class BackFileDownloadForm
             End If
 
         Catch ex As Exception
+            StatusBarLabel.Text = "★ ファイルダウンロード失敗。。" & Path.GetFileName(_filePath)
+            MessageBox.Show("ファイルダウンロード 失敗" & vbCrLf & vbCrLf & Path.GetFileName(_filePath) & vbCrLf & ex.Message, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub
