@@ -115,7 +115,7 @@ Partial Public Class FileDeleteForm
                             "", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End If
 
-        Me.DeleteSucceeded = 1
+        Me.DeleteSucceeded = If(Sts > 0, 1, 0)
         Me.Close()
     End Sub
 
