@@ -205,9 +205,9 @@ Public Module FolderSyncService
                                   Optional ByVal Cnt As Integer = 0) As Integer
 
         ' Wraps a bare connection in a store for one entry and closes it afterwards. The entry
-        ' is written with depth 0 and the log day from LogDay.
+        ' is written with the caller's depth and log day.
         Dim Store As New OdbcRecordStore(Connect)
-        Dim RC As Integer = SyncFileEntry(Index, Store, Local, "", 0)
+        Dim RC As Integer = SyncFileEntry(Index, Store, Local, sLogDay, Cnt)
         Store.Dispose(False)
         Return RC
 
