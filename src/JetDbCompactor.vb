@@ -29,7 +29,7 @@ Module JetDbCompactor
                 Return -1
         End Select
         '________________ メイン処理
-        tmpFile = FolderPath & "\" & fname & "_tmp" & ext  '一時DB名セット
+        tmpFile = Path.Combine(FolderPath, fname & "_tmp" & ext)  '一時DB名セット
         Pre = BuildConnectionString(AccFileName, JetPassword)
         ' The target string carries the same password as the source.
         Post = BuildConnectionString(tmpFile, JetPassword)
@@ -41,6 +41,7 @@ Module JetDbCompactor
             clsdbrepair.CompactDatabase(Pre, Post)
             clsdbrepair = Nothing
             RotateBackups(AccFileName, LogSave)  'ファイル入れ替え 旧ファイルに世代名を付ける
+            If File.Exists(AccFileName) Then File.Delete(AccFileName)
             File.Move(tmpFile, AccFileName)  '圧縮したファイルに入れ替え
             Result = 1
         Catch ex As Exception
@@ -106,20 +107,20 @@ Module JetDbCompactor
         Qext = Path.GetExtension(FileName)
         For q = LogSave + 20 To LogSave Step -1
             Qnumb = SetZero(q)
-            NewFileName = Qpath & "\" & Qfname & "_" & Qnumb & Qext
+            NewFileName = Path.Combine(Qpath, Qfname & "_" & Qnumb & Qext)
             If File.Exists(NewFileName) Then File.Delete(NewFileName)
         Next
         For q = LogSave - 1 To 1 Step -1
             Qnumb = SetZero(q)
-            OldFileName = Qpath & "\" & Qfname & "_" & Qnumb & Qext
+            OldFileName = Path.Combine(Qpath, Qfname & "_" & Qnumb & Qext)
             Qnumb = SetZero(q + 1)
-            NewFileName = Qpath & "\" & Qfname & "_" & Qnumb & Qext
+            NewFileName = Path.Combine(Qpath, Qfname & "_" & Qnumb & Qext)
             If File.Exists(OldFileName) Then Rename(OldFileName, NewFileName)   'VB関数
         Next
 
         OldFileName = FileName
         Qnumb = SetZero(1)
-        NewFileName = Qpath & "\" & Qfname & "_" & Qnumb & Qext
+        NewFileName = Path.Combine(Qpath, Qfname & "_" & Qnumb & Qext)
         If File.Exists(OldFileName) Then
             File.Move(OldFileName, NewFileName)
         End If
