@@ -213,6 +213,7 @@ Public Class ListSelectionForm
       ' confirmed row is the highlighted one.
       e.Handled = True
 
+      If Me.ResultGrid.CurrentCell Is Nothing Then Exit Sub
       Dim Rowid As Integer = Me.ResultGrid.CurrentCell.RowIndex
       btn確定Click(Rowid)
 
