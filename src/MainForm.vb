@@ -1126,6 +1126,7 @@ Partial Public Class MainForm
         cFrmDel.SelectedIndex = iURL_No
         cFrmDel.TargetFileName = siFilePath
         cFrmDel.ShowDialog()
+        cFrmDel.Dispose()
         ' The list is reloaded however the delete dialog was closed.
         sbShowFileList(bueMakeUpConPath(shbButtonAreaInfo.Length - 1))
     End Sub
@@ -1209,6 +1210,7 @@ Partial Public Class MainForm
         cFrmBack._serverIndex = iURL_No
         cFrmBack._filePath = siFilePath
         cFrmBack.ShowDialog()
+        cFrmBack.Dispose()
         sbShowFileList(bueMakeUpConPath(shbButtonAreaInfo.Length - 1))
     End Sub
 
@@ -1279,6 +1281,8 @@ Partial Public Class MainForm
             siResult = 0
             siResult = FolderActions.RestoreFolderFiles(iURL_No, siFolderPath, _lblStatusBas, LblStatusBar)
         Catch ex As Exception
+            MessageBox.Show("フォルダダウンロード 失敗" + vbCrLf + vbCrLf + ex.Message, "", _
+                            System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Stop)
         End Try
     End Sub
 
