@@ -77,9 +77,9 @@ Partial Public Class MainForm2
 
             ' GetResponse throws a WebException on error status codes, so HTTP failures also land
             ' in the Catch block.
-            Dim response As System.Net.HttpWebResponse = request.GetResponse()
-            Dim responseStream As System.IO.Stream = response.GetResponseStream()
-            Dim reader As System.IO.StreamReader = _
+            Using response As System.Net.HttpWebResponse = request.GetResponse()
+            Using responseStream As System.IO.Stream = response.GetResponseStream()
+            Using reader As System.IO.StreamReader = _
                 New System.IO.StreamReader(responseStream)
             ' StreamReader decodes as UTF-8 unless a byte order mark says otherwise. The page's
             ' declared charset is not consulted.
@@ -88,6 +88,9 @@ Partial Public Class MainForm2
             responseStream.Close()
 
             _fileCollector.SaveText(testFile, body, False)
+            End Using
+            End Using
+            End Using
 
             _backupSettings.Sleep(3000)
 
@@ -618,6 +621,7 @@ Partial Public Class MainForm2
         result = recordStore.ExecuteSql(sql)
 
         If result < 0 Then
+            recordStore.Dispose(False)
             Return (-1)
         End If
 
@@ -632,6 +636,7 @@ Partial Public Class MainForm2
         result = gateway.ExecuteSql(sql)
 
         If result < 0 Then
+            gateway.Dispose(False)
             Return (-1)
         End If
 
@@ -646,6 +651,7 @@ Partial Public Class MainForm2
         result = tableAccess.ExecuteSql(sql)
 
         If result < 0 Then
+            tableAccess.DisposeResources(False)
             Return (-1)
         End If
 
@@ -1029,7 +1035,7 @@ Partial Public Class MainForm2
 
                         MessageBox.Show("ファイルは、" + ChrW(13) + ChrW(10) +
                                 "バッチファイルでありません。" + ChrW(13) + ChrW(10) + ChrW(13) + ChrW(10) +
-                                "File=" + GetFolderBox(index).Text.Trim, "",
+                                "File=" + GetBatFileBox(index).Text.Trim, "",
                                 MessageBoxButtons.OK, MessageBoxIcon.Error)
                         Exit Sub
                     End If

@@ -340,7 +340,7 @@ Public Class SettingsWindowTests
 
         ' A typed batch file that is not one is refused by the save.
         _form._patternBatFileTextBox01.Text = "c:\x\run.cmd"
-        StringAssert.Contains("バッチファイルでありません", Run("OnRegisterBatchFilesClick")(0))
+        Assert.That(Run("OnRegisterBatchFilesClick")(0), [Does].Contain("バッチファイルでありません").And.EndsWith("File=c:\x\run.cmd"))
         FolderSettings.LoadAllFolders(AppGlobals.IniFilePath)
         Assert.AreEqual("c:\x\run.bat", FolderSettings.FolderSlots(1).BatchFile)
     End Sub
