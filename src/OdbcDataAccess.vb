@@ -391,7 +391,7 @@ Partial Public Class OdbcDataAccess
     End Function
     '-- 更新
     Public Function UpdatePendingChanges(ByRef rsv As Record) As Integer
-        If IsNothing(SavedRecord) Then
+        If SavedRecord.Equals(New Record()) Then
             MessageBox.Show("アップデート前に、データをゲットして下さい。 on dav013.UpdateSQL", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return NotReadyCode
         End If
