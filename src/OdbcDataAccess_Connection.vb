@@ -7,6 +7,7 @@ Partial Public Class OdbcDataAccess
         ' connection string is masked in the message and FailureCode is returned.
         connPath = SqlHelper.NormalizeConnectionString(connPath)
         If errText IsNot Nothing Then errText = ""
+        conn = Nothing
         Try
             conn = New OdbcConnection(connPath)
             conn.ConnectionString = connPath
@@ -15,6 +16,7 @@ Partial Public Class OdbcDataAccess
         Catch ex As Exception
             If conn IsNot Nothing Then
                 conn.Dispose()
+                conn = Nothing
             End If
             If errText IsNot Nothing Then
                 errText = "DBのオープンに失敗しました。on ClsODBC_dav013.DBOpen" & vbCrLf & SqlHelper.MaskConnectionString(connPath) & vbCrLf & ex.Message
