@@ -30,7 +30,6 @@ Partial Public Class OdbcDataAccess
 
         Catch ex As Exception
             Dim errmes As String = "データ件数の取得に失敗しました。 on  ClsODBC_ProductMaster._SelectCount" & vbCrLf & sql & vbCrLf & ex.ToString
-            errmes = ""
             If errText IsNot Nothing Then
                 errText = errmes
             Else
@@ -56,6 +55,7 @@ Partial Public Class OdbcDataAccess
             ' The reader runs on ActiveConnection and writes run on SecondaryConnection. When the
             ' class was built from a string, these are separate connections.
             ReaderCommand = New OdbcCommand(ReaderSql, ActiveConnection)
+            If InTransaction AndAlso ActiveConnection Is SecondaryConnection Then ReaderCommand.Transaction = Transaction
             DataReader = ReaderCommand.ExecuteReader()
         Catch ex As Exception
             iRtn = CloseDataReader()
@@ -82,7 +82,7 @@ Partial Public Class OdbcDataAccess
     Protected Function ReadNextRecord() As Integer
         Dim rtn As Integer = 0
 
-        If DataReader.IsClosed Then             'close 済みか？
+        If DataReader Is Nothing OrElse DataReader.IsClosed Then             'close 済みか？
             Return NotReadyCode
         End If
 
@@ -344,10 +344,10 @@ myERR:
         '
         If errText IsNot Nothing Then errText = ""
 
+        Dim rdr As OdbcDataReader = Nothing
         Try
             Command.CommandText = sql
 
-            Dim rdr As OdbcDataReader
             rdr = Command.ExecuteReader()
 
             If rdr.HasRows = False Then         '0個なら、抜ける
@@ -376,6 +376,7 @@ myERR:
                 MsgBox("データを構造体配列に読み込むのに失敗しました。 on ClsODBC_dav013._GetArrSQL" & vbCrLf & sql & vbCrLf & ex.ToString)
             End If
 
+            If rdr IsNot Nothing AndAlso Not rdr.IsClosed Then rdr.Close()
             ReDim rsvary(-1)
             Return FailureCode
         End Try
@@ -868,10 +869,11 @@ myERR:
     ''' copied into SavedRecord, which becomes the baseline for UpdatePendingChanges.
     ''' </summary>
     Protected Function SelectRecord(ByVal sql As String, ByRef rsv As Record) As Integer
+        Dim rdr As OdbcDataReader = Nothing
         Try
             Command.CommandText = sql
 
-            Dim rdr As OdbcDataReader = Command.ExecuteReader()
+            rdr = Command.ExecuteReader()
 
             If rdr.HasRows = False Then         '0個なら、抜ける
                 rdr.Close()
@@ -893,6 +895,7 @@ myERR:
             Return 1
 
         Catch ex As Exception
+            If rdr IsNot Nothing AndAlso Not rdr.IsClosed Then rdr.Close()
             MsgBox("_GetDataSQL の実行に失敗しました。 on ClsODBC_dav013._GetDataSQL" & vbCrLf & sql & vbCrLf & ex.ToString)
             Return FailureCode
         End Try
