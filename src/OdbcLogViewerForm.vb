@@ -269,14 +269,17 @@ Public Class OdbcLogViewerForm
         LogGrid.AutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCells
 
         ' Columns 4 to 7 are 件数, 送信サイズ, ファイルサイズ and 所要時間_ms from the summary SELECT. They hold
-        ' formatted text, so they are right-aligned by hand. These indexes need Connection to be
-        ' set and the SELECT column order kept as it is.
-        LogGrid.Columns(4).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-        LogGrid.Columns(5).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-        LogGrid.Columns(6).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
-        LogGrid.Columns(7).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+        ' formatted text, so they are right-aligned by hand. They are aligned only when the summary
+        ' columns are bound, and these indexes need the SELECT column order kept as it is.
+        If LogGrid.Columns.Count > 7 Then
+            LogGrid.Columns(4).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            LogGrid.Columns(5).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            LogGrid.Columns(6).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+            LogGrid.Columns(7).DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleRight
+        End If
 
         LogGrid.AutoResizeColumns()
+        Me.LogGrid.ResumeLayout()
         LogGrid.Refresh()
         StatusLabel.Text = "データ表示完了"
         StatusLabel.Refresh()
