@@ -606,7 +606,8 @@ Partial Public Class OdbcRecordGateway
     Public Function UpdatePending(ByRef capiField As DataRecord) As Integer
         Dim result As Integer
 
-        If IsNothing(PendingRecord) Then
+        If IsNothing(PendingRecord.Name) OrElse IsNothing(PendingRecord.Code) OrElse _
+           IsNothing(PendingRecord.QinTime) OrElse IsNothing(PendingRecord.FullFileName) Then
             MessageBox.Show("アップデート前に、データをゲットして下さい。 " & _
                  "on dav011.UpdateSQL", "", _
                  MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -647,6 +648,7 @@ Partial Public Class OdbcRecordGateway
         ' UpdatePending compares against those empty values.
         If result > 0 And blnClear Then
             PendingRecord = New DataRecord
+            ResetRecord(PendingRecord)
         End If
 
         Return result
@@ -664,6 +666,7 @@ Partial Public Class OdbcRecordGateway
 
         If result > 0 And blnClear Then
             PendingRecord = New DataRecord
+            ResetRecord(PendingRecord)
         End If
 
         Return result
@@ -920,6 +923,7 @@ Partial Public Class OdbcRecordGateway
             LastSql = SqlHelper.BuildReaderSql(as_Where, Table)
             ' データリーダーを生成
             ReadCommand = New OdbcCommand(LastSql, ReadConnectionHandle)
+            If InTransaction AndAlso ReadConnectionHandle Is WriteConnectionHandle Then ReadCommand.Transaction = Transaction
             DataReader = ReadCommand.ExecuteReader
         Catch ex As Exception
             closeResult = CloseReaderAndClear()
@@ -957,7 +961,7 @@ Partial Public Class OdbcRecordGateway
         Dim closeResult As Integer = 0
         ' After the end of data, an empty result or CloseReader, the reader is closed and
         ' ErrorCodeNotReady is returned instead of an exception.
-        If Me.DataReader.IsClosed Then
+        If Me.DataReader Is Nothing OrElse Me.DataReader.IsClosed Then
             Return ErrorCodeNotReady
         End If
         Try
@@ -1161,7 +1165,8 @@ Partial Public Class OdbcRecordGateway
         Return count
     End Function
     Protected Function BeginTransactionCore() As Integer
-        ' Returns 0 when a transaction is already open. Only WriteCommand joins it.
+        ' Returns 0 when a transaction is already open. WriteCommand joins it here, and OpenReader's
+        ' command joins it when it shares the write connection.
         If InTransaction Then
             Return 0
         End If
@@ -1350,11 +1355,12 @@ L0:
         ReDim by_Rslt(0)
         If Not by_ErrMsg Is Nothing Then by_ErrMsg = ""
 
+        Dim reader As OdbcDataReader = Nothing
         Try
             ' as_where is executed as a full statement. The array gets one element per returned
             ' row.
             Me.WriteCommand.CommandText = as_where
-            Dim reader As OdbcDataReader = Me.WriteCommand.ExecuteReader
+            reader = Me.WriteCommand.ExecuteReader
             If Not reader.HasRows Then
                 ' ReDim to -1 gives a zero-length array, so callers can loop on Length with no
                 ' special case for no rows.
@@ -1374,6 +1380,7 @@ L0:
             reader.Close()
             Return count
         Catch ex As Exception
+            If Not reader Is Nothing AndAlso Not reader.IsClosed Then reader.Close()
             ' The error goes into by_ErrMsg when a string was passed; otherwise it is shown in a
             ' message box.
             If Not by_ErrMsg Is Nothing Then
@@ -1977,11 +1984,12 @@ L0:
     Protected Function ReadSingleRecord(ByVal as_where As String, _
                             ByRef capiField As DataRecord) As Integer
         '' ##→エラー　##0→該当データなし　##1→取得成功
+        Dim reader As OdbcDataReader = Nothing
         Try
             ' as_where is run as a complete statement, not appended to a select. LoadBySql callers
             ' must pass the whole query; LoadByKeys builds one.
             Me.WriteCommand.CommandText = as_where
-            Dim reader As OdbcDataReader = Me.WriteCommand.ExecuteReader
+            reader = Me.WriteCommand.ExecuteReader
             ' With no rows, capiField and PendingRecord are left as they were and 0 is returned.
             If Not reader.HasRows Then
                 reader.Close()
@@ -2000,6 +2008,9 @@ L0:
             reader.Close()
             Return 1
         Catch ex As Exception
+            If Not reader Is Nothing AndAlso Not reader.IsClosed Then
+                reader.Close()
+            End If
             MsgBox("_GetDataSQL の実行に失敗しました。 " & _
                          "on ClsODBC_dav011._GetDataSQL" & _
                          ControlChars.CrLf & _
@@ -2147,6 +2158,7 @@ L0:
 
         Dim result As Integer
         ' コード内で完結する為 string Connect-String
+        capiCn = Nothing
         Try
             '接続オブジェクト生成
             capiCn = New OdbcConnection(as_cnStr)
@@ -2156,6 +2168,7 @@ L0:
         Catch ex As Exception
             If Not capiCn Is Nothing Then
                 capiCn.Dispose()
+                capiCn = Nothing
             End If
             ' The error goes into by_ErrMsg when a string was passed; constructors pass Nothing,
             ' so their failures appear in a message box.
