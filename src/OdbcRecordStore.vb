@@ -793,7 +793,6 @@ NeedUpd:
             Dim lw_errMsg As String = "データ件数の取得に失敗しました。 on  ClsODBC_ProductMaster._SelectCount" & vbCrLf _
                         & lw_cntSQL & vbCrLf _
                         & ex.ToString
-            lw_errMsg = ""
             If p_str IsNot Nothing Then
                 p_str = lw_errMsg
             Else
@@ -818,6 +817,7 @@ NeedUpd:
             _readSql = _sqlFormatter.BuildReaderSql(pSQLstring, _tableName)
 
             _readCommand = New OdbcCommand(_readSql, _primaryConnection)
+            If _inTransaction AndAlso _primaryConnection Is _secondaryConnection Then _readCommand.Transaction = _transaction
             _dataReader = _readCommand.ExecuteReader()        'データリーダーの生成
 
         Catch ex As Exception
@@ -846,7 +846,7 @@ NeedUpd:
         Dim bRtn As Integer
         Dim lw_module As Integer = 0
 
-        If _dataReader.IsClosed Then
+        If _dataReader Is Nothing OrElse _dataReader.IsClosed Then
             Return NotLoadedCode
         End If
         Try
@@ -1186,10 +1186,11 @@ ValError:
             p_str = ""
         End If
 
+        Dim drRd_ As OdbcDataReader = Nothing  'DataReader
         Try
             'Commandオブジェクトの作成
             _writeCommand.CommandText = _SQL
-            Dim drRd_ As OdbcDataReader = _writeCommand.ExecuteReader()  'DataReader
+            drRd_ = _writeCommand.ExecuteReader()  'DataReader
 
             If drRd_.HasRows = False Then
                 ReDim p_Row(-1)
@@ -1210,6 +1211,9 @@ ValError:
             Return i
 
         Catch ex As Exception
+            If (drRd_ IsNot Nothing) AndAlso (drRd_.IsClosed = False) Then
+                drRd_.Close()
+            End If
             If p_str IsNot Nothing Then
                 p_str = "データを構造体配列に読み込むのに失敗しました。 on ClsODBC_dav010._GetArrSQL" & vbCrLf _
                         & _SQL & vbCrLf _
@@ -1534,7 +1538,7 @@ ValError:
             Return sRtn
         End If
 
-        sRtn = ExecuteNonQuery(selectSQL, _ErrMsg)
+        sRtn = ExecuteNonQuery(selectSQL & pWhere & ";", _ErrMsg)
 
         If sRtn < 0 Then
             If pErrMsg IsNot Nothing Then
@@ -1757,7 +1761,7 @@ ValError:
         Dim iRtn As Integer = 0
         Dim dBackup As String
 
-        If IsNothing(pMk) Then
+        If IsNothing(pMk.SiteName) Then
             MessageBox.Show("アップデート前に、データをゲットして下さい。 on dav010._UpdateSQL", "", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return NotLoadedCode
         End If
@@ -2259,7 +2263,7 @@ ValError:
     ''' SQLで1レコードを取得し、スナップショットにも保持する
     ''' </summary>
     Protected Function FetchRecordSql(ByVal pSQL As String, ByRef pRet As FileRecord) As Integer
-        Dim dr As OdbcDataReader
+        Dim dr As OdbcDataReader = Nothing
 
         Try
             _writeCommand.CommandText = pSQL
@@ -2283,6 +2287,7 @@ ValError:
             Return 1    'OK
 
         Catch ex As Exception
+            If (dr IsNot Nothing) AndAlso (dr.IsClosed = False) Then dr.Close()
             MsgBox("_GetDataSQL の実行に失敗しました。 on ClsODBC_dav010._GetDataSQL" & vbCrLf _
                     & pSQL & vbCrLf _
                     & ex.ToString)
@@ -2492,6 +2497,7 @@ ValError:
             p_str = ""
         End If
 
+        padCon = Nothing
         Try
             padCon = New OdbcConnection(pOdbcCon)
             padCon.ConnectionString = pOdbcCon
@@ -2502,6 +2508,7 @@ ValError:
         Catch ex As Exception
             If padCon IsNot Nothing Then
                 padCon.Dispose()
+                padCon = Nothing
             End If
             If p_str IsNot Nothing Then
                 p_str = "DBのオープンに失敗しました。on ClsODBC_dav010.DBOpen" & vbCrLf _
