@@ -616,7 +616,7 @@ Public Class OdbcTableAccess
     ' 最後に読み込んだデータとの差分項目を更新する
     '-------------------------------------------------------------------
     Public Function UpdateChanges(ByRef pValue As StoredRecord) As Integer
-        If IsNothing(Saved) Then
+        If Saved.SName Is Nothing Then
             MessageBox.Show("アップデート前に、データをゲットして下さい。 on dav012.UpdateSQL", "",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
@@ -846,13 +846,13 @@ Public Class OdbcTableAccess
     ' キー条件のwhere句を作成し、パラメータ値を追加する
     '-------------------------------------------------------------------
     Private Function KeyWhere(ByVal pSName As String, ByVal pPCode As String, ByVal pFullFileName As String, ByVal pSendDate As String, ByVal pValues As List(Of Object)) As String
-        ' Key values are trimmed before they are cut to length, so "  A01 " and "A01" match
-        ' the same row. The lengths 50, 20, 255 and 15 are the widths of the four Not Null key
-        ' columns.
-        pValues.Add(FitValue(pSName.Trim(), 50))
-        pValues.Add(FitValue(pPCode.Trim(), 20))
-        pValues.Add(FitValue(pFullFileName.Trim(), 255))
-        pValues.Add(FitValue(pSendDate.Trim(), 15))
+        ' Key values are cut to length as given, the same way ExecuteInsert stores them, so a
+        ' key matches the row it was inserted with. The lengths 50, 20, 255 and 15 are the
+        ' widths of the four Not Null key columns.
+        pValues.Add(FitValue(pSName, 50))
+        pValues.Add(FitValue(pPCode, 20))
+        pValues.Add(FitValue(pFullFileName, 255))
+        pValues.Add(FitValue(pSendDate, 15))
         ' The caller must add any SET values to pValues before calling this, because these
         ' four parameters have to come last.
         Return " where s_name = ?   and p_code = ?   and fullfname = ?   and send_date = ?"
@@ -908,7 +908,6 @@ Public Class OdbcTableAccess
 
         Catch ex As Exception
             Dim ErrMsg1 As String = "データ件数の取得に失敗しました。 on  ClsODBC_ProductMaster._SelectCount" & vbCrLf & sqlmsg & vbCrLf & ex.ToString
-            ErrMsg1 = ""
             If IsNothing(prterr) = False Then
                 prterr = ErrMsg1
             Else
@@ -939,6 +938,7 @@ Public Class OdbcTableAccess
 
             'リーダーオープン
             ReadCommand = New OdbcCommand(LastReadSql, ReadDbConnection)
+            If TransactionActive AndAlso ReadDbConnection Is WriteDbConnection Then ReadCommand.Transaction = Transaction
             ReadReader = ReadCommand.ExecuteReader()
 
         Catch ex As Exception
@@ -974,7 +974,7 @@ Public Class OdbcTableAccess
 
         ' This returns -99000001 once the reader is closed, which happens after the last row,
         ' after an empty result or after an error.
-        If ReadReader.IsClosed = True Then Return -99000001
+        If ReadReader Is Nothing OrElse ReadReader.IsClosed = True Then Return -99000001
         Try
             '次データを読込む
             If ReadReader.Read Then
@@ -1152,8 +1152,8 @@ Public Class OdbcTableAccess
         If TransactionActive = True Then Return 0
         Dim rtn As Integer
         Try
-            ' Only WriteCommand is given the transaction; ReadCommand, created in
-            ' OpenDataReader, is not. All insert, update, delete, count and lookup methods use
+            ' WriteCommand is given the transaction here; ReadCommand, created in
+            ' OpenDataReader, gets it only when it shares the write connection. All insert, update, delete, count and lookup methods use
             ' WriteCommand, so they run inside the transaction.
             Transaction = WriteDbConnection.BeginTransaction
             WriteCommand.Transaction = Transaction
@@ -1476,10 +1476,11 @@ ErrSetData:
             prtErr = ""
         End If
 
+        Dim reader As OdbcDataReader = Nothing
         Try
             ' This runs on WriteCommand, so it runs inside an active transaction.
             PrepareWriteCommand(pSQL, Nothing)          'Ver30500  20111106
-            Dim reader As OdbcDataReader = WriteCommand.ExecuteReader()
+            reader = WriteCommand.ExecuteReader()
 
             'データがない
             If reader.HasRows = False Then
@@ -1500,6 +1501,7 @@ ErrSetData:
             rtn = j
 
         Catch ex As Exception
+            If reader IsNot Nothing AndAlso Not reader.IsClosed Then reader.Close()
             ' When prtErr is Nothing the message goes to a box; any string, even "", receives
             ' the text instead.
             If Not (prtErr Is Nothing) Then
@@ -1768,7 +1770,7 @@ ErrSetData:
         rtn = 0
         Dim rtnstr As String = ""
 
-        If IsNothing(pBaseRecord) Then
+        If pBaseRecord.SName Is Nothing Then
             MessageBox.Show("アップデート前に、データをゲットして下さい。 on dav012._UpdateSQL", "",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
@@ -2039,10 +2041,11 @@ ErrSetData:
     Private Function ReadRecordParams(ByVal pSQL As String, ByVal pValues As List(Of Object), ByRef pRecord As StoredRecord) As Integer
         Dim rtn As Integer
 
+        Dim drr As OdbcDataReader = Nothing
         Try
             PrepareWriteCommand(pSQL, pValues)             'ver30500  20111107
 
-            Dim drr As OdbcDataReader = WriteCommand.ExecuteReader()
+            drr = WriteCommand.ExecuteReader()
             'データがない
             If drr.HasRows = False Then
                 drr.Close()
@@ -2066,6 +2069,7 @@ ErrSetData:
             rtn = 1
 
         Catch ex As Exception
+            If drr IsNot Nothing AndAlso Not drr.IsClosed Then drr.Close()
             MsgBox("_GetDataSQL の実行に失敗しました。 on ClsODBC_dav012._GetDataSQL" & vbCrLf & pSQL & vbCrLf & ex.ToString)
             rtn = ErrorGenericCode      '_GetDataSQL の実行失敗
         End Try
@@ -2284,6 +2288,7 @@ ErrSetData:
             prstrErr = ""
         End If
 
+        pDBObj = Nothing
         Try
             pDBObj = New OdbcConnection(pstrConnect)
             pDBObj.ConnectionString = pstrConnect
@@ -2291,10 +2296,10 @@ ErrSetData:
             OpenConnection = 1
 
         Catch ex As Exception
-            ' On failure the ByRef variable still refers to the disposed connection, so
-            ' callers must check the return value rather than the variable.
+            ' On failure the ByRef variable is reset to Nothing.
             If pDBObj Is Nothing = False Then
                 pDBObj.Dispose()
+                pDBObj = Nothing
             End If
             If prstrErr Is Nothing = False Then
                 prstrErr = "DBのオープンに失敗しました。on ClsODBC_dav012.DBOpen" & vbCrLf & SqlText.MaskConnectionString(pstrConnect) & vbCrLf & ex.Message
