@@ -200,6 +200,7 @@ Module RemoteFileOps
       Else
         MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
       End If
+      store.Dispose(False)
       Return 0
     End If
 
@@ -214,6 +215,7 @@ Module RemoteFileOps
       Else
         MessageBox.Show(err_m, "", MessageBoxButtons.OK, MessageBoxIcon.Error)
       End If
+      store.Dispose(False)
       Return -1
     End If
 
@@ -248,6 +250,7 @@ Module RemoteFileOps
 
       '試行ログファイル書込み
       num = TransferLogQueries.InsertTransferLog(-1, rec.FullFileName, time, file_size, err_m, "")
+      store.Dispose(False)
       Return -1
     End If
 
