@@ -218,7 +218,7 @@ Module SettingsReport
         wstr = wstr & "コマンドプロンプトの画面を開いて、次のCopyコマンドを実行すれば、結合できます。" & vbNewLine
         ' Binary concatenation only works when the parts are joined in s001, s002, ... order. Any
         ' other order gives a zip that will not open.
-        wstr = wstr & "copy /b ○○.doc.zip -s001+○○.doc.zip-s002+...+○○.doc.zip-s00n   ○○.doc.zip" & vbNewLine
+        wstr = wstr & "copy /b ○○.doc.zip-s001+○○.doc.zip-s002+...+○○.doc.zip-s00n   ○○.doc.zip" & vbNewLine
         wstr = wstr & "" & vbNewLine
         wstr = wstr & "--------------------------------------------------" & vbNewLine
         wstr = wstr & "５．Zip解凍ツールを使って、解凍、解読します。" & vbNewLine
