@@ -206,6 +206,7 @@ Module StorageSync
                             "", System.Windows.Forms.MessageBoxButtons.OK, _
                             System.Windows.Forms.MessageBoxIcon.Error)
 
+                Return -1
             End Try
         End If
 
