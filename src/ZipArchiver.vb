@@ -499,9 +499,9 @@ Public Class ZipArchiver
                 If Me.pg_SonotaBar IsNot Nothing Then
                     AddHandler m_zip1.ExtractProgress, AddressOf Me.zip_ExtractProgress
                 End If
-                ' The password is trimmed before use, and a blank one is not set.
+                ' A blank password is not set.
                 If Not strPassword.Trim = "" Then
-                    m_zip1.Password = strPassword.Trim  '※パスワード必要
+                    m_zip1.Password = strPassword  '※パスワード必要
                 End If
                 m_zip1.ExtractExistingFile = ExtractExistingFileAction.OverwriteSilently
                 If False = BlFileFG Then
@@ -619,7 +619,7 @@ Public Class ZipArchiver
         'ファイル情報格納
         For next2 = 0 To ol_File.Length - 1
             poFileText &= ol_File(next2).FileName & ","
-            poFileText &= ol_File(next2).ModifiedTime.ToString("yyyy/MM/dd hh:mm:ss") & ","
+            poFileText &= ol_File(next2).ModifiedTime.ToString("yyyy/MM/dd HH:mm:ss") & ","
             poFileText &= ol_File(next2).UncompressedSize.ToString() & ","
             poFileText &= ol_File(next2).CompressedSize.ToString() & ","
             ' "#.#" writes nothing for a ratio of 0 and one decimal otherwise; 45.67 gives "45.7".

@@ -171,19 +171,23 @@ Public Class EngineTests
     End Sub
 
     <Test>
-    Public Sub ArchiveModes_CopyAndArchiveApi_RoundTrip()
+    Public Sub ArchiveModes_RoundTrip()
         StartupModule.Ini.Settings.Servers(0).SplitSizeMb = 0
-        For Each mode In {0, 1, 3}
-            Dim errors As Integer
-            Dim original = TestHost.MakeFile("modes/m" & mode & ".txt", 20000, mode)
-            Dim folder As String = RemoteFolderOf(Path.GetDirectoryName(original))
-            StartupModule.Ini.Settings.CompareBarcodeFlag = mode
-            TestHost.Connect(0)
-            Assert.That(BackupModule.UploadFile(0, TestHost.DavUrl, original, "0001", 1, "", "lot", errors, ""), [Is].EqualTo(1), "mode " & mode)
-            Dim sent As Byte() = TestHost.DavGet("/" & TestHost.RemoteRoot & folder & "/m" & mode & ".txt" & FileTransferModule.GetExtensionByMode(mode))
-            Assert.That(sent.SequenceEqual(File.ReadAllBytes(original)), [Is].EqualTo(mode = 0), "mode " & mode)
-            Assert.That(Restore(folder, "m" & mode & ".txt"), [Is].EqualTo(File.ReadAllBytes(original)), "mode " & mode)
-        Next
+        ' A data password with a space at its end packs and unpacks alike, with no error box.
+        StartupModule.Ini.Settings.UserPassword = TestHost.DataPassword & " "
+        Using New DialogAnswerer()
+            For Each mode In {0, 1, 2, 3}
+                Dim errors As Integer
+                Dim original = TestHost.MakeFile("modes/m" & mode & ".txt", 20000, mode)
+                Dim folder As String = RemoteFolderOf(Path.GetDirectoryName(original))
+                StartupModule.Ini.Settings.CompareBarcodeFlag = mode
+                TestHost.Connect(0)
+                Assert.That(BackupModule.UploadFile(0, TestHost.DavUrl, original, "0001", 1, "", "lot", errors, ""), [Is].EqualTo(1), "mode " & mode)
+                Dim sent As Byte() = TestHost.DavGet("/" & TestHost.RemoteRoot & folder & "/m" & mode & ".txt" & FileTransferModule.GetExtensionByMode(mode))
+                Assert.That(sent.SequenceEqual(File.ReadAllBytes(original)), [Is].EqualTo(mode = 0), "mode " & mode)
+                Assert.That(Restore(folder, "m" & mode & ".txt"), [Is].EqualTo(File.ReadAllBytes(original)), "mode " & mode)
+            Next
+        End Using
     End Sub
 
     ''' <summary>
