@@ -6,9 +6,9 @@ Imports System.Data.Odbc
 ''' </summary>
 Public Module FolderSyncService
 
-    Private string_ As New BackupSettings
-    Private file As New FileCollector
-    Private date_ As New PathBuilder
+    Private backupSettings As New BackupSettings
+    Private fileCollector As New FileCollector
+    Private pathBuilder As New PathBuilder
 
     ' *******************************************************************************
     '    機能： WebServer と比較し、Web側にDataがない場合インサート。
@@ -37,12 +37,12 @@ Public Module FolderSyncService
             Dim sSql As String
             ' The server key of BasePath is the s_name key. It must match S_name_C in
             ' SyncFileEntry or the walk inserts rows this delete never touches.
-            sSql = "Delete from dav010 where s_name = '" & Replace(date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath), "'", "''") & "' "
+            sSql = "Delete from dav010 where s_name = '" & Replace(pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath), "'", "''") & "' "
             L_Update = Local.ExecuteSql(sSql)
         End If
 
         ' グローバル変数に現在の s_name を設定する。
-        StartupModule.Ini.Settings.ReservedText1 = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
+        StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
         StartupModule.Ini.Settings.ReservedText3 = "9999"
         StartupModule.Ini.Settings.ReservedNumber1 = 9
 
@@ -53,11 +53,11 @@ Public Module FolderSyncService
         WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
         AppGlobals.WebClient.LogFilePath = AppGlobals.UploadLogFile
 
-        string_.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
+        backupSettings.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
 
         ' The log day is taken once here and passed down. Every folder and row of this run
         ' then carries the same day, even if LogDay would return another value later.
-        L_Update = SyncFolderTree(Index, Local, Folder, Nothing, LB2, 0, string_.bmfGetTimeStamp())
+        L_Update = SyncFolderTree(Index, Local, Folder, Nothing, LB2, 0, backupSettings.bmfGetTimeStamp())
 
         ' The store is closed whatever the walk returned.
         Local.Dispose(False)
@@ -98,7 +98,7 @@ Public Module FolderSyncService
         If sLogDay.Trim() <> "" Then
             StartupModule.Ini.Settings.ReservedText2 = sLogDay.Trim()
         Else
-            StartupModule.Ini.Settings.ReservedText2 = string_.bmfGetTimeStamp()
+            StartupModule.Ini.Settings.ReservedText2 = backupSettings.bmfGetTimeStamp()
         End If
 
         ' *****************************************
@@ -121,7 +121,7 @@ Public Module FolderSyncService
         '              *********************
         '              ** Client DB Insert **
         '              *********************
-        string_.SetLabelText("ファイルリストDB書込み中", LB2)
+        backupSettings.SetLabelText("ファイルリストDB書込み中", LB2)
 
         L_Update = 0
 
@@ -236,7 +236,7 @@ Public Module FolderSyncService
 
         ' The row key is site, kind code and local path. SyncFolderTreeByDate derives the path
         ' the same way; both must change together, or its deletes miss the rows written here.
-        Dim S_name_C As String = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
+        Dim S_name_C As String = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
 
         Fullfname_C = ""
         Kind_Cnt = ""
@@ -244,7 +244,7 @@ Public Module FolderSyncService
 
         ' A blank log day is replaced by LogDay.
         If sLogDay.Trim() = "" Then
-            sLogDay = string_.bmfGetTimeStamp()
+            sLogDay = backupSettings.bmfGetTimeStamp()
         End If
 
         ' *******************
@@ -255,14 +255,14 @@ Public Module FolderSyncService
         ' In archive mode the .zip and .Fx endings are removed, in that order, so the key
         ' names the file without them.
         If StartupModule.Ini.Settings.CompareBarcodeFlag <> 0 Then
-            Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".zip")
-            Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".Fx")
+            Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".zip")
+            Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".Fx")
         End If
 
         ' The server folder is mapped under the site's LocalRoot.
         Dim Folder_C As String = AppGlobals.WebClient.ToLocalPath(Local.RootRelativePath, "/" & StartupModule.Ini.Settings.Servers(Index).BackupSuffix)
 
-        Fullfname_C = file.NormalizePath(Folder_C & "\" & Fullfname_C)
+        Fullfname_C = fileCollector.NormalizePath(Folder_C & "\" & Fullfname_C)
 
         ' The kind code comes from the folder path. "~!db" is checked last, so a path holding
         ' both markers gets 0102.
@@ -353,7 +353,7 @@ Public Module FolderSyncService
                 RecLocal.IsEnabled = "0"
             End If
 
-            RecLocal.LastUpdate = CInt(string_.bntGetSecondsNo(DateTime.Now))
+            RecLocal.LastUpdate = CInt(backupSettings.bntGetSecondsNo(DateTime.Now))
 
             If RecLocal.WebFileName.Substring(0, 1) <> "/" Then
                 RecLocal.WebFileName = "/" & RecLocal.WebFileName
@@ -397,7 +397,7 @@ Public Module FolderSyncService
         Dim L_Update As Integer = 0
 
         ' グローバル変数に現在の s_name を設定する。
-        StartupModule.Ini.Settings.ReservedText1 = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
+        StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
         StartupModule.Ini.Settings.ReservedText3 = "9999"
         StartupModule.Ini.Settings.ReservedNumber1 = 9
 
@@ -406,10 +406,10 @@ Public Module FolderSyncService
         WebSettingsHelper.ConfigureWebSettings(AppGlobals.WebClient)
         AppGlobals.WebClient.LogFilePath = AppGlobals.UploadLogFile
 
-        string_.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
+        backupSettings.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
 
         ' The log day is taken once and passed down, as in SyncFolderEntry.
-        L_Update = SyncFolderTreeByDate(Index, Local, Folder, LogDay, BackUp_Day, Nothing, LB2, 0, string_.bmfGetTimeStamp())
+        L_Update = SyncFolderTreeByDate(Index, Local, Folder, LogDay, BackUp_Day, Nothing, LB2, 0, backupSettings.bmfGetTimeStamp())
 
         Local.Dispose(False)
 
@@ -442,7 +442,7 @@ Public Module FolderSyncService
         If sLogDay.Trim() <> "" Then
             StartupModule.Ini.Settings.ReservedText2 = sLogDay.Trim()
         Else
-            StartupModule.Ini.Settings.ReservedText2 = string_.bmfGetTimeStamp()
+            StartupModule.Ini.Settings.ReservedText2 = backupSettings.bmfGetTimeStamp()
         End If
 
         'Web Server の Dir(folder) 情報を取得する。
@@ -511,7 +511,7 @@ Public Module FolderSyncService
             If Rec(L_Cnt).PartCount > 0 AndAlso (Rec(L_Cnt).PartCount > LogDay Or Rec(L_Cnt).ModifiedAt < BackUp_Day) Then
 
                 ' DeleteFile takes FullPath with the site's BaseUrl prefix removed.
-                sDelFile = string_.RemovePrefix(Rec(L_Cnt).FullPath, StartupModule.Ini.Settings.Servers(Index).BasePath)
+                sDelFile = backupSettings.RemovePrefix(Rec(L_Cnt).FullPath, StartupModule.Ini.Settings.Servers(Index).BasePath)
 
                 ' The server file is removed before its row. A failed server delete leaves the
                 ' row, and a failed row delete leaves a row whose file is gone.
@@ -534,18 +534,18 @@ Public Module FolderSyncService
 
                     ' 条件に該当するデータがあれば、データを削除する
                     If Part_Cnt > 0 Then
-                        S_name_C = date_.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
+                        S_name_C = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(Index).BasePath)
 
                         Fullfname_C = AppGlobals.WebClient.ToLocalPath(Rec(L_Cnt).BaseName, "")
 
                         If StartupModule.Ini.Settings.CompareBarcodeFlag <> 0 Then
-                            Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".zip")
-                            Fullfname_C = string_.RemoveSuffix(Fullfname_C, ".Fx")
+                            Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".zip")
+                            Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".Fx")
                         End If
 
                         Folder_C = AppGlobals.WebClient.ToLocalPath(Rec(L_Cnt).RootRelativePath, "/" & StartupModule.Ini.Settings.Servers(Index).BackupSuffix)
 
-                        Fullfname_C = file.NormalizePath(Folder_C & "\" & Fullfname_C)
+                        Fullfname_C = fileCollector.NormalizePath(Folder_C & "\" & Fullfname_C)
 
                         ' The path is built as in SyncFileEntry. The delete matches site and
                         ' path only, so rows of every kind code with that path go.

@@ -11,9 +11,9 @@ Partial Public Class MainForm2
 
     Private _backupSettings As New BackupSettings
     Private _fileCollector As New FileCollector
-    Private _connectionManager As New DbCommandRunner
-    Private _helpDocument As New PathBuilder
-    Private _databaseSettings As New PasswordValidator
+    Private _commandRunner As New DbCommandRunner
+    Private _pathBuilder As New PathBuilder
+    Private _passwordValidator As New PasswordValidator
 
 
     ''' <summary>

@@ -216,8 +216,8 @@ Partial Public Class MainForm2
             StartupModule.Ini.LoadSettings()
 
             MessageBox.Show("設定移行ファイル、読込完了" & vbCrLf & "一旦終了します。" & vbCrLf & vbCrLf & "件数=" & CStr(ImpCsNum) & vbCrLf, "", MessageBoxButtons.OK, MessageBoxIcon.Information, MessageBoxDefaultButton.Button2)
-            _connectionManager.CloseConnection(AppGlobals.MainConnection, Nothing)                             'SYSDBｸﾛｰｽﾞ
-            _connectionManager.CloseConnection(AppGlobals.LogConnection, Nothing)
+            _commandRunner.CloseConnection(AppGlobals.MainConnection, Nothing)                             'SYSDBｸﾛｰｽﾞ
+            _commandRunner.CloseConnection(AppGlobals.LogConnection, Nothing)
 
             End
         End If

@@ -444,7 +444,7 @@ Partial Public Class MainForm2
         _statusBarLabel.Text = "フォルダ 作成開始。。"
         _statusBarLabel.Refresh()
 
-        basePath = _helpDocument.CollapseSeparators(_urlTextBox.Text.Trim + "/" + _baseFolderTextBox.Text.Trim + "/", "/")
+        basePath = _pathBuilder.CollapseSeparators(_urlTextBox.Text.Trim + "/" + _baseFolderTextBox.Text.Trim + "/", "/")
 
         If _makeFolderTextBox.Text.Trim <> "" Then
             folderName = _makeFolderTextBox.Text.Trim()
@@ -514,7 +514,7 @@ Partial Public Class MainForm2
         _statusBarLabel.Text = "フォルダ 削除開始。。"
         _statusBarLabel.Refresh()
 
-        basePath = _helpDocument.CollapseSeparators(_urlTextBox.Text.Trim + "/" + _baseFolderTextBox.Text.Trim + "/", "/")
+        basePath = _pathBuilder.CollapseSeparators(_urlTextBox.Text.Trim + "/" + _baseFolderTextBox.Text.Trim + "/", "/")
 
         If _makeFolderTextBox.Text.Trim <> "" Then
             folderName = _makeFolderTextBox.Text.Trim()
@@ -599,7 +599,7 @@ Partial Public Class MainForm2
         Dim answer As Integer, result As Integer, sql As String
         Dim serverName As String
 
-        serverName = _helpDocument.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(index).BasePath)
+        serverName = _pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(index).BasePath)
 
         result = 0
 

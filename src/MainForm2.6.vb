@@ -349,7 +349,7 @@ Partial Public Class MainForm2
 			Exit Sub
 		End If
 		
-		ReStFolder = _helpDocument.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(i).BasePath)
+		ReStFolder = _pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(i).BasePath)
 		
 		' Existing records under the storage folder are deleted before the re-sync. The returned
 		' count is replaced by the sync result below.
