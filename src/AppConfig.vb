@@ -170,7 +170,7 @@ Public Class AppConfig
             End If
             .WeightTime = Val(ReadValueOrDefault("sys", "WeightTime", "0"))
             .ProcessDisplay = ReadValueOrDefault("sys", "ProsessDisp", "0")
-            .CompareBarcodeFlag = Val(ReadValueOrDefault("sys", "CmpBcodeFG", (3).ToString()))
+            .ArchiveMode = Val(ReadValueOrDefault("sys", "CmpBcodeFG", (3).ToString()))
             .FtpSysLogFlag = ReadValueOrDefault("sys", "FTPsysLogFG", "0")
             .WorkFolderDeleteFlag = ReadValueOrDefault("sys", "WkFolderDellFG", "1")
             .CopyEndMessage = ParseDigitFlag(ReadValueOrDefault("sys", "CopyEndMsg", "1"))
@@ -358,7 +358,7 @@ Public Class AppConfig
             回数 = WriteSectionValue("sys", "CopPassWd", ConfigSerializer.EncryptString128Bit(StartupModule.CryptKey, .CopPassword.Trim), "CopPassWd")
             回数 = WriteSectionValue("sys", "WeightTime", .WeightTime.ToString, "WeightTime")
             回数 = WriteSectionValue("sys", "ProsessDisp", .ProcessDisplay.Trim, "ProsessDisp")
-            回数 = WriteSectionValue("sys", "CmpBcodeFG", .CompareBarcodeFlag.ToString, "CmpBcodeFG")
+            回数 = WriteSectionValue("sys", "CmpBcodeFG", .ArchiveMode.ToString, "CmpBcodeFG")
             回数 = WriteSectionValue("sys", "FTPsysLogFG", .FtpSysLogFlag.Trim, "FTPsysLogFG")
             回数 = WriteSectionValue("sys", "WkFolderDellFG", .WorkFolderDeleteFlag.Trim, "WkFolderDellFG")
             回数 = WriteSectionValue("sys", "CopyEndMsg", FormatBool(.CopyEndMessage), "CopyEndMsg")
@@ -577,7 +577,7 @@ Public Class AppConfig
         Public CopPassword As String
         Public WeightTime As Integer
         Public ProcessDisplay As String
-        Public CompareBarcodeFlag As Integer
+        Public ArchiveMode As Integer
         Public FtpSysLogFlag As String
         Public WorkFolderDeleteFlag As String
         Public CopyEndMessage As Boolean

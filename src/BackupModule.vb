@@ -596,7 +596,7 @@ Module BackupModule
         Dim zipExt As String
         webEntry = Nothing
         zipExt = ""
-        zipExt = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+        zipExt = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.ArchiveMode)
 
         StartupModule.Log.WriteLog(0, "ファイルアップロード処理 開始 " & filepass, "")
         StartupModule.Log.WriteTrace("File Up開始 " & filepass)

@@ -93,7 +93,7 @@ Friend Module AccessBackup
     Public Function UploadAccessFile(ByVal FuncNo As Integer, ByVal AppCode As Integer, ByVal Local_DataBase_Dir As String, ByVal AccFileName As String, ByVal AccPassword As String, Optional ByRef LocalBackUp_Body As Object = Nothing, Optional ByRef Labelfile As System.Windows.Forms.Label = Nothing) As Integer
         Dim FileName As String = Path.GetFileName(AccFileName.Trim())
         Dim LocalFName As String = ObjCONV.NormalizePath(AppGlobals.TempFolder & "\" & FileName)
-        Dim extName As String = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+        Dim extName As String = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.ArchiveMode)
         Dim Local_ZipName As String = LocalFName & extName
         Dim WebDir As String = ObjDAVUnit.CollapseSeparators(Local_DataBase_Dir & "/" & AppCode.ToString(), "/")
         Dim WebPath As String = ObjDAVUnit.CollapseSeparators(WebDir & "/" & FileName.ToLower() & extName, "/")
@@ -311,7 +311,7 @@ Friend Module SqlServerBackup
         Dim BepHashValue As String
         Dim extName As String = ""
 
-        extName = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+        extName = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.ArchiveMode)
         Local_ZipName = LocalFName & extName
         BepHashValue = ObjDAVUnit.CollapseSeparators(Local_DataBase_Dir & "/" & AppCode.ToString(), "/")
 

@@ -2,7 +2,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Shared helpers for packing, unpacking, logging, special paths and the stored password.
-''' ClientInfo.ArchiveMode picks the format: 0 is a plain copy, 2 is zip, 3 is PackFiles at level
+''' Ini.Settings.ArchiveMode picks the format: 0 is a plain copy, 2 is zip, 3 is PackFiles at level
 ''' 5, and 1 or any other value is PackFiles at level 1.
 ''' </summary>
 Module FileTransferModule
@@ -76,7 +76,7 @@ Module FileTransferModule
     Dim archiver As ZipArchiver = New ZipArchiver
     Dim result As Integer = 0
 
-    Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
+    Select Case StartupModule.Ini.Settings.ArchiveMode
       Case 0
         ' Mode 0 overwrites an existing target, and result stays 0.
         File.Copy(sourcePath, targetPath, True)
@@ -112,7 +112,7 @@ Module FileTransferModule
     Dim result As Integer = 0
     useCompress = IsCompressTarget(targetPath)
 
-    Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
+    Select Case StartupModule.Ini.Settings.ArchiveMode
       Case 0
         ' Copying a file onto itself fails. Paths equal apart from case and surrounding spaces
         ' are therefore left alone, and the method returns 0.

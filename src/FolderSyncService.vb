@@ -254,7 +254,7 @@ Public Module FolderSyncService
 
         ' In archive mode the .zip and .Fx endings are removed, in that order, so the key
         ' names the file without them.
-        If StartupModule.Ini.Settings.CompareBarcodeFlag <> 0 Then
+        If StartupModule.Ini.Settings.ArchiveMode <> 0 Then
             Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".zip")
             Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".Fx")
         End If
@@ -538,7 +538,7 @@ Public Module FolderSyncService
 
                         Fullfname_C = AppGlobals.WebClient.ToLocalPath(Rec(L_Cnt).BaseName, "")
 
-                        If StartupModule.Ini.Settings.CompareBarcodeFlag <> 0 Then
+                        If StartupModule.Ini.Settings.ArchiveMode <> 0 Then
                             Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".zip")
                             Fullfname_C = backupSettings.RemoveSuffix(Fullfname_C, ".Fx")
                         End If

@@ -183,7 +183,7 @@ Partial Public Class MainForm
         LblStatusBar.Text = ""
         ' An algorithm value of 2 or more needs DotNetZip. Without it only a warning is shown and
         ' start-up continues.
-        If (StartupModule.Ini.Settings.CompareBarcodeFlag >= 2) Then
+        If (StartupModule.Ini.Settings.ArchiveMode >= 2) Then
             LblStatusBar.Text = "圧縮には、DotNetZip を使用しています。"
             If AppGlobals.HasZipLibrary = False Then
                 MessageBox.Show("<< 警告 >>" & vbCrLf & vbCrLf & _

@@ -643,7 +643,7 @@ Partial Public Class MainForm2
 		_hbCopPassWdTextBox.PasswordChar = "*"c
 		_hbFilePassWordTextBox.PasswordChar = "*"c
 		' The BasicAuthentication setting is used directly as the combo index.
-		_hbBarcodeComboBox.SelectedIndex = StartupModule.Ini.Settings.CompareBarcodeFlag
+		_hbBarcodeComboBox.SelectedIndex = StartupModule.Ini.Settings.ArchiveMode
 		_hbUserPassWdTextBox.Text = StartupModule.Ini.Settings.UserPassword.Trim
 		_hbCopPassWdTextBox.Text = StartupModule.Ini.Settings.CopPassword.Trim
 		

@@ -585,7 +585,7 @@ Partial Public Class MainForm2
         clsWork.Settings.CopPassword = _backupPath
         clsWork.Settings.WeightTime = CInt(Val(_weightTimeTextBox.Text))
         clsWork.Settings.ProcessDisplay = StartupModule.Ini.FormatBool(_processDisplayCheckBox.Checked)
-        clsWork.Settings.CompareBarcodeFlag = _compressBarcodeComboBox.SelectedIndex
+        clsWork.Settings.ArchiveMode = _compressBarcodeComboBox.SelectedIndex
         clsWork.Settings.FtpSysLogFlag = StartupModule.Ini.FormatBool(_ftpSysLogCheckBox.Checked)
         clsWork.Settings.NoCompression = _noCompressionCheckBox.Checked
         clsWork.Settings.NoCompressExtensions = _noCompressExtensionTextBox.Text

@@ -226,7 +226,7 @@ Partial Public Class MainForm2
 
         _logFolderTextBox.Text = AppGlobals.LogFolder
         ' Modes 0 to 3 have a description, and any other value leaves the box empty.
-        Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
+        Select Case StartupModule.Ini.Settings.ArchiveMode
             Case 0 : _compressBarcodeTextBox.Text = "なし"
             Case 1 : _compressBarcodeTextBox.Text = "無限鍵暗号"
             Case 2 : _compressBarcodeTextBox.Text = "圧縮・暗号化には、DotNetZip  256bitAES Zip64(4G越え) を使用"
@@ -385,7 +385,7 @@ Partial Public Class MainForm2
         ' Supliment_ZIP_Mode is used directly as the index, so the entry appended just above must
         ' already be in place for mode 3. Each call appends it again, so this method should run
         ' once per load.
-        _compressBarcodeComboBox.SelectedIndex = config.Settings.CompareBarcodeFlag
+        _compressBarcodeComboBox.SelectedIndex = config.Settings.ArchiveMode
         _ftpSysLogCheckBox.Checked = StartupModule.Ini.ParseDigitFlag(config.Settings.FtpSysLogFlag.Trim)
         _noCompressionCheckBox.Checked = config.Settings.NoCompression
         _noCompressExtensionTextBox.Text = config.Settings.NoCompressExtensions

@@ -115,7 +115,7 @@ Module RemoteFileOps
     fileList = New RemoteFileInfo() {}
     ext = ""
     ' Example: "report.doc" in mode 2 only matches server names beginning "report.doc.zip".
-    ext = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+    ext = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.ArchiveMode)
 
     For i = 0 To entries.Length - 1
       ' Only entries whose Kind is 1 are considered.

@@ -67,7 +67,7 @@ Module SettingsReport
         End Select
 
         ' A value outside 0 to 3 leaves wstr2 empty, so only the raw number is printed.
-        Select Case StartupModule.Ini.Settings.CompareBarcodeFlag
+        Select Case StartupModule.Ini.Settings.ArchiveMode
             Case 0
                 wstr2 = " (しない)"
             Case 1
@@ -109,7 +109,7 @@ Module SettingsReport
         wstr = wstr & "プロキシ設定 = " & StartupModule.Ini.Settings.ProxyFlag & wstr1 & vbNewLine
 
         ' 暗号コード
-        wstr = wstr & "圧縮暗号化   = " & StartupModule.Ini.Settings.CompareBarcodeFlag & wstr2 & vbNewLine
+        wstr = wstr & "圧縮暗号化   = " & StartupModule.Ini.Settings.ArchiveMode & wstr2 & vbNewLine
         wstr = wstr & "" & vbNewLine
 
         ' 接続設定

@@ -541,7 +541,7 @@ ModeSelect:
             Log.WriteLine("CopPassWd     =" + MaskSecret(ConfigSerializer.DecryptString128Bit(CryptKey, Ini.Settings.CopPassword)))
             Log.WriteLine("WeightTime    =" & Ini.Settings.WeightTime & " 秒")
             Log.WriteLine("ProsessDisp   =" + Ini.Settings.ProcessDisplay)
-            Log.WriteLine("CmpBcodeFG    =" + Ini.Settings.CompareBarcodeFlag.ToString)
+            Log.WriteLine("CmpBcodeFG    =" + Ini.Settings.ArchiveMode.ToString)
             Log.WriteLine("DotNetZipFG   =" + AppGlobals.HasZipLibrary.ToString)
             Log.WriteLine("FTPsysLogFG   =" + Ini.Settings.FtpSysLogFlag)
             Log.WriteLine("WkFolderDellFG=" + Ini.Settings.WorkFolderDeleteFlag)

@@ -42,7 +42,7 @@ Module StorageSync
         If localFolder = "" Or fileName = "" Then Return 0
 
         Dim extension As String = ""
-        extension = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+        extension = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.ArchiveMode)
 
         Dim stWebXmlPath As String
         stWebXmlPath = AppGlobals.WebClient.CollapseSlashes(webFolder & "/" & fileName & extension, "/")

@@ -100,7 +100,7 @@ Public Class EngineTests
         File.WriteAllText(bat, "#!/bin/sh" & vbLf & "printf 'bak of %s' ""$1"" > '" & bak & "'" & vbLf)
         Process.Start("chmod", "+x """ & bat & """").WaitForExit()
         With StartupModule.Ini.Settings
-            .CompareBarcodeFlag = 2
+            .ArchiveMode = 2
             .SyncEnabled = True
             .Servers(0).SplitSizeMb = 1
             .Servers(0).RetryCount = 2
@@ -180,7 +180,7 @@ Public Class EngineTests
                 Dim errors As Integer
                 Dim original = TestHost.MakeFile("modes/m" & mode & ".txt", 20000, mode)
                 Dim folder As String = RemoteFolderOf(Path.GetDirectoryName(original))
-                StartupModule.Ini.Settings.CompareBarcodeFlag = mode
+                StartupModule.Ini.Settings.ArchiveMode = mode
                 TestHost.Connect(0)
                 Assert.That(BackupModule.UploadFile(0, TestHost.DavUrl, original, "0001", 1, "", "lot", errors, ""), [Is].EqualTo(1), "mode " & mode)
                 Dim sent As Byte() = TestHost.DavGet("/" & TestHost.RemoteRoot & folder & "/m" & mode & ".txt" & FileTransferModule.GetExtensionByMode(mode))
@@ -244,8 +244,8 @@ Public Class EngineTests
     ' ---- files dropped on the exe ----------------------------------------------------------
 
     ''' <summary>
-    ''' UploadWithRetry (cjw.vb:20) for one server, each queued dav011 row, oldest first, taken as
-    ''' UploadFileOrFolder takes it after its licence check (cjw.vb:156): a file or a folder, then the row removed.
+    ''' UploadWithRetry (FileUploader.vb:20) for one server, each queued dav011 row, oldest first, taken as
+    ''' UploadFileOrFolder takes it after its licence check (FileUploader.vb:156): a file or a folder, then the row removed.
     ''' </summary>
     Private Function DrainQueue(ByVal server As Integer, ByVal status As TrayStatusForm) As Integer
         Dim keys As New PathBuilder
@@ -302,7 +302,7 @@ Public Class EngineTests
         status.Close()
         status.Dispose()
 
-        Dim ext As String = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.CompareBarcodeFlag)
+        Dim ext As String = FileTransferModule.GetExtensionByMode(StartupModule.Ini.Settings.ArchiveMode)
         Dim names = RemoteNames()
         Assert.That(names, Has.Member(RemoteFolderOf(Path.GetDirectoryName(dropped)) & "/one.txt" & ext & "-s001"))
         Assert.That(names, Has.Member(RemoteFolderOf(folder) & "/deep/in2.txt" & ext & "-s001").And.Member(RemoteFolderOf(folder) & "/in.txt" & ext & "-s001"))

@@ -143,7 +143,7 @@ Public Class MainWindowTests
         OpenWindow()
         CallPrivate("Form1_DragDrop", Window, New DragEventArgs(New DataObject(DataFormats.FileDrop, {dropped}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy))
         ' Its Timer1 tick uploads the queue through UploadWithRetry, whose per-item licence check
-        ' (cjw.vb:156) ends the process: the upload is run from behind that check.
+        ' (FileUploader.vb:156) ends the process: the upload is run from behind that check.
         Assert.That(Window.Timer1.Enabled, [Is].True)
         Window.Timer1.Stop()
         Assert.That(TestHost.RowCount(AppGlobals.LogConnection, "select count(*) from dav011 where fullfname = '" & dropped & "'"), [Is].EqualTo(1))

@@ -258,7 +258,7 @@ Public Class SettingsWindowTests
         Assert.AreEqual("ppw", s.ProxyPassword)
         Assert.AreEqual("localhost", s.ProxyBypass)
         Assert.AreEqual("http://127.0.0.1:3128", s.Servers(2).ProxyHost)
-        Assert.AreEqual(2, s.CompareBarcodeFlag)
+        Assert.AreEqual(2, s.ArchiveMode)
         Assert.AreEqual("ZIP,7Z,", s.NoCompressExtensions)
         Assert.AreEqual("Office", s.SystemTitle)
     End Sub
