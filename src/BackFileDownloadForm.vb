@@ -133,8 +133,8 @@ Public Class BackFileDownloadForm
             StatusBarLabel.Text = "ファイルダウンロード中。。" & LocalFileName
             StatusBarLabel.Refresh()
 
-            ' With TsvType 2 and an unmarked path, the file lands beside the original file.
-            ' Otherwise it goes to maebaraiFolder.
+            ' With DownloadDestination 2 and an unmarked path, the file lands beside the original file.
+            ' Otherwise it goes to DownloadFolder.
             If StartupModule.Ini.Settings.DownloadDestination = 2 And Not FileTransferModule.HasMarkedPath(_filePath) Then
                 LocalFolder = Path.GetDirectoryName(_filePath)
             Else

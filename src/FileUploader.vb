@@ -44,7 +44,7 @@ Module FileUploader
         stopRequested = False
         StartupModule.Log.WriteTrace("dav011_UpLoad in  " & CStr(clientNo))
 
-        ' The ClientInfo fields are set per run. cly "0001" is the same code used as p_code in
+        ' The Ini.Settings work fields are set per run. cly "0001" is the same code used as p_code in
         ' every dav011 query and in UploadFile.
         StartupModule.Ini.Settings.ReservedText1 = pathBuilder.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(clientNo).BasePath)
         StartupModule.Ini.Settings.ReservedText3 = "0001"

@@ -75,7 +75,7 @@ Module FolderActions
         '' 確認ダイアログ
         Dim lstrShori As String = ""
         ' Flag value 2 means restore to the original place; any other value restores under
-        ' gstrWin32_HONBAN, and the dialog states which.
+        ' DownloadFolder, and the dialog states which.
         If StartupModule.Ini.Settings.DownloadDestination = 2 Then
             lstrShori = "元の場所に戻す"
         Else
@@ -159,8 +159,8 @@ Module FolderActions
                     Exit While
                 End If
 
-                ' A path for which HasMarkedPath is true always goes under gstrWin32_HONBAN, even
-                ' in original-place mode. That target is gstrWin32_HONBAN plus the path
+                ' A path for which HasMarkedPath is true always goes under DownloadFolder, even
+                ' in original-place mode. That target is DownloadFolder plus the path
                 ' ResolveRemotePath returns for the record's folder.
                 If StartupModule.Ini.Settings.DownloadDestination = 2 And Not FileTransferModule.HasMarkedPath(lodbApplData.CurrentRecord.FullFileName) Then
                     '元の場所に戻す

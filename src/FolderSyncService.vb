@@ -56,7 +56,7 @@ Public Module FolderSyncService
         backupSettings.SetLabelText(StartupModule.Ini.Settings.ReservedText1, LB1)
 
         ' The log day is taken once here and passed down. Every folder and row of this run
-        ' then carries the same day, even if LogDay would return another value later.
+        ' then carries the same day, even if bmfGetTimeStamp would return another value later.
         L_Update = SyncFolderTree(Index, Local, Folder, Nothing, LB2, 0, backupSettings.bmfGetTimeStamp())
 
         ' The store is closed whatever the walk returned.
@@ -93,8 +93,8 @@ Public Module FolderSyncService
         ' is one more. It goes into Extra01 of inserted rows and into the error messages.
         Cnt += 1
 
-        ' A blank sLogDay falls back to a fresh LogDay, so a direct call still sets
-        ' CurrentLogDay.
+        ' A blank sLogDay falls back to a fresh bmfGetTimeStamp, so a direct call still sets
+        ' ReservedText2.
         If sLogDay.Trim() <> "" Then
             StartupModule.Ini.Settings.ReservedText2 = sLogDay.Trim()
         Else
@@ -242,7 +242,7 @@ Public Module FolderSyncService
         Kind_Cnt = ""
         RC = 0
 
-        ' A blank log day is replaced by LogDay.
+        ' A blank log day is replaced by bmfGetTimeStamp.
         If sLogDay.Trim() = "" Then
             sLogDay = backupSettings.bmfGetTimeStamp()
         End If

@@ -1882,7 +1882,7 @@ ValError:
         End If
 
         If iRtn = 0 Then
-            Return -90000001
+            Return StaleRecordCode
         End If
 
         _isLoaded = False
@@ -1949,7 +1949,7 @@ ValError:
             Return iRtn
         End If
         If iRtn = 0 Then
-            Return -90000001
+            Return StaleRecordCode
         End If
 
         _isLoaded = False
@@ -2090,7 +2090,7 @@ ValError:
         End If
 
         If iRtn = 0 Then
-            Return -90000001
+            Return StaleRecordCode
         End If
 
         _isLoaded = False
@@ -2128,7 +2128,7 @@ ValError:
         If iRtn = 0 Then
             iRtn = SelectCount(sqlStr)
             If iRtn > 0 Then
-                Return -90000001
+                Return StaleRecordCode
             ElseIf iRtn = 0 Then
                 Return 1
             Else
@@ -2169,7 +2169,7 @@ ValError:
         If iRtn = 0 Then
             iRtn = SelectCount(sqlStr)
             If iRtn > 0 Then
-                Return -90000001
+                Return StaleRecordCode
             ElseIf iRtn = 0 Then
                 Return 1
             Else
@@ -2212,7 +2212,7 @@ ValError:
         If iRtn = 0 Then
             iRtn = SelectCount(sqlStr)
             If iRtn > 0 Then
-                Return -90000001
+                Return StaleRecordCode
             ElseIf iRtn = 0 Then
                 Return 1
             Else

@@ -33,7 +33,7 @@ Public Class OdbcTableAccess
     Public Const ErrorNoDataCode As Integer = -90000000          'ダミーエラー値
     Public Const ErrorNoSessionCode As Integer = -90000001       'ダミーエラー値
     ''' <summary>
-    ''' Update, Delete and UpdateChanges return this value (written there as -99000001) when no
+    ''' Update, Delete and UpdateChanges return this value when no
     ''' row has been read.
     ''' </summary>
     Public Const ErrorNotReadCode As Integer = -99000001         'Rtn-- 　アップデート前にデータ読込がされていない
@@ -406,11 +406,10 @@ Public Class OdbcTableAccess
     '-------------------------------------------------------------------
     Public Function Update() As Integer
         ' Update needs a row from ReadNext. Every insert, update or delete clears
-        ' RecordLoaded, so a second Update on the same row needs another ReadNext. -99000001
-        ' is the value of ErrorNotReadCode.
+        ' RecordLoaded, so a second Update on the same row needs another ReadNext.
         If RecordLoaded = False Then
             MsgBox("読み込み動作の前に、アップデートをしようとしています。 ClsODBC_dav012.Update")
-            Return -99000001
+            Return ErrorNotReadCode
         End If
 
         '変更項目がなければ何もしない
@@ -462,7 +461,7 @@ Public Class OdbcTableAccess
     Public Function Delete() As Integer
         If RecordLoaded = False Then
             MsgBox("読込操作を行なっていないので、削除できません。" & vbCrLf & "又は、既に、削除済みです。on ClsODBC_dav012.drDelete")
-            Return -99000001
+            Return ErrorNotReadCode
         End If
         Return DeleteCurrent()
     End Function
@@ -620,7 +619,7 @@ Public Class OdbcTableAccess
             MessageBox.Show("アップデート前に、データをゲットして下さい。 on dav012.UpdateSQL", "",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
-            Return -99000001
+            Return ErrorNotReadCode
         End If
         Dim rtn As Integer = ExecuteChangedUpdate(pValue, Saved)
         ' Saved becomes pValue only when at least one row changed.
@@ -950,7 +949,7 @@ Public Class OdbcTableAccess
         '読込中フラグのセット
         If ReadReader.HasRows = False Then
             ' With no rows the reader is closed here, so a following ReadNext returns
-            ' -99000001 rather than 0.
+            ' ErrorNotReadCode rather than 0.
             retErr = CloseDataReader()
             rtn = 0
             Return rtn
@@ -972,9 +971,9 @@ Public Class OdbcTableAccess
     Protected Function ReadNextRow() As Integer
         Dim retErr As Integer = 0
 
-        ' This returns -99000001 once the reader is closed, which happens after the last row,
+        ' This returns ErrorNotReadCode once the reader is closed, which happens after the last row,
         ' after an empty result or after an error.
-        If ReadReader Is Nothing OrElse ReadReader.IsClosed = True Then Return -99000001
+        If ReadReader Is Nothing OrElse ReadReader.IsClosed = True Then Return ErrorNotReadCode
         Try
             '次データを読込む
             If ReadReader.Read Then
@@ -1774,7 +1773,7 @@ ErrSetData:
             MessageBox.Show("アップデート前に、データをゲットして下さい。 on dav012._UpdateSQL", "",
                             MessageBoxButtons.OK,
                             MessageBoxIcon.Error)
-            Return -99000001
+            Return ErrorNotReadCode
         End If
 
         Dim values As New List(Of Object)

@@ -44,7 +44,7 @@ Module SettingsReport
 
     ''' <summary>
     ''' This builds the whole recovery sheet text, which SaveSettingsReport hands to FileUtil.eyd.
-    ''' Fields are printed straight from ClientInfo and FolderSlots, except Password 1, which goes
+    ''' Fields are printed straight from Ini.Settings and FolderSlots, except Password 1, which goes
     ''' through cwAgent.RemoveSuffix with AppGlobals.cyd first.
     ''' </summary>
     Private Function cwgetInfoFilePW() As String

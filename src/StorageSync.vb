@@ -213,7 +213,7 @@ Module StorageSync
         Try
             '-- 子フォルダーまで作成
             System.IO.Directory.CreateDirectory(System.IO.Path.GetDirectoryName(FullDst))
-            ' This runs only when cjw is False, before the copy replaces FullDst.
+            ' This runs only when DownloadOverwrite is False, before the copy replaces FullDst.
             If StartupModule.Ini.Settings.DownloadOverwrite = False Then
                 fileCollector.RotateBackups(FullDst, StartupModule.Ini.Settings.DownloadShiftCount)
             End If

@@ -32,7 +32,7 @@ Module WebFolderScanner
                               Optional ByRef fpoMsgLbl As Label = Nothing, Optional ByRef fpoMsgLbl1 As Label = Nothing) As Integer
         Dim lintret As Integer = 0
 
-        ' These values are written to the shared ClientInfo and stay set after the call returns.
+        ' These values are written to the shared Ini.Settings and stay set after the call returns.
         StartupModule.Ini.Settings.ReservedText1 = m_clsEncode.bzuMakeServerKey(StartupModule.Ini.Settings.Servers(plMsqOrder).BasePath)
         StartupModule.Ini.Settings.ReservedText3 = "9999"
         StartupModule.Ini.Settings.ReservedNumber1 = 9
