@@ -520,6 +520,10 @@ Module BackupModule
             nLocalSize += nSubSize
             nUpFileCount += nSubFileCount
             nErrCount += nSubErrCount
+            ' A stop seen in a subfolder ends this level too.
+            If nRtn = -99999 Then
+                Return nRtn
+            End If
 
         Next pDirInfo
 

@@ -128,8 +128,8 @@ Module FileTransferModule
       Case 3
         result = ArchiveApi.UnpackFile(Path.GetDirectoryName(targetPath), sourcePath, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, lab, Nothing, Nothing, Nothing)
       Case Else
-        ' Unknown modes pass targetPath itself rather than its folder.
-        result = ArchiveApi.UnpackFile(targetPath, sourcePath, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, lab, Nothing, Nothing, Nothing)
+        ' Unknown modes unpack like mode 1, as UploadFile packs them.
+        result = ArchiveApi.UnpackFile(Path.GetDirectoryName(targetPath), sourcePath, StartupModule.Ini.Settings.CopPassword, StartupModule.Ini.Settings.UserPassword, lab, Nothing, Nothing, Nothing)
     End Select
 
     archiver.Release(False)

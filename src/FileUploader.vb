@@ -169,6 +169,7 @@ Module FileUploader
                                fullPath & vbCrLf, "",
                                     System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
                 End If
+                Return (-99999)
             End If
 
             Return (-1)
@@ -259,8 +260,12 @@ Module FileUploader
         End If
 
         ' The queue row is deleted even after an error, so the next pass moves on to the next
-        ' item. To retry a failed item, the user has to drop it again.
+        ' item. To retry a failed item, the user has to drop it again. A row that cannot be
+        ' deleted would be picked again, so the loop ends.
         result = DeleteReservation(fileName, fullPath, messageLabel)
+        If result < 0 Then
+            Return (-99999)
+        End If
 
         ' Failure and a stop request both return -1. The caller tells them apart only through
         ' stopRequested.

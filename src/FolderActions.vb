@@ -198,9 +198,10 @@ Module FolderActions
             Process.Start("EXPLORER.EXE", """" & lopenFolderDIr.TrimEnd("\"c) & """")
 
         Catch lexcpErr As Exception
-            ' After an exception the reader is closed and the run still writes the end log line
-            ' and shows the summary with the counts reached so far.
+            ' After an exception the reader is closed and the exception goes on to the caller,
+            ' which shows it as a failed folder download.
             lintRCnt = lodbApplData.CloseReader()
+            Throw
         End Try
 
         ' Elapsed time covers the whole loop.
@@ -381,10 +382,12 @@ Module FolderActions
 
         Catch lexcpErr As Exception
             lintDelCnt = lodbApplData.CloseReader()
+            MessageBox.Show("＜＜ エラー ＞＞" & vbCrLf & vbCrLf & "フォルダ削除処理。" & vbCrLf & vbCrLf & lexcpErr.Message, _
+                            "", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            DeleteFolderLogical = -1
+            Exit Function
         End Try
 
-        ' This point is also reached after an exception, and the success message then shows the
-        ' rows done before it.
         m_cmnFunc.SetLabelText("フォルダ削除 成功", fpoMsgLbl)
         m_cmnFunc.SetLabelText("件数= " & lintdwlrecs, fpoMsgLbl1)   '総件数ボックスへセット
         MessageBox.Show("フォルダ  削除  完了" & vbCrLf & vbCrLf & "件数= " & lintdwlrecs, "", MessageBoxButtons.OK, MessageBoxIcon.Information)

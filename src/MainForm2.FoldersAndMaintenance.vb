@@ -136,10 +136,13 @@ Partial Public Class MainForm2
 		Next fileInfo
 		
 		' file_bCount is reset inside each recursive call, so adding it after each child counts
-		' that child's subtree only once.
+		' that child's subtree only once. A subfolder that cannot be read is left out.
 		For Each dirInfoNext In dirInfo.GetDirectories()
-			file_total = file_total + ScanFolderRecursive(dirInfoNext, file_bCount, strExclude, strMatch)
-			file_n = file_n + file_bCount
+			Try
+				file_total = file_total + ScanFolderRecursive(dirInfoNext, file_bCount, strExclude, strMatch)
+				file_n = file_n + file_bCount
+			Catch ex As UnauthorizedAccessException
+			End Try
 		Next dirInfoNext
 		
 		Return file_total

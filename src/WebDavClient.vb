@@ -1861,6 +1861,9 @@ Public Class WebDavClient
         ' 分割不要ファイル
         If _settings.SplitSizeMb <= 0 Then
             result = RotateBackups(remotePath, generation, Nothing, False)
+            If result < 0 Then
+                Return -1
+            End If
             Return UploadWithRetry(remotePath, localPath, Nothing, True)
         End If
 
@@ -1912,6 +1915,9 @@ Public Class WebDavClient
         For rotateIndex = 1 To maxPart
             remotePart = remotePath & "-s" & _textUtil.bjn("00000" & rotateIndex.ToString, 3)
             result = RotateBackups(remotePart, generation, Nothing, False)
+            If result < 0 Then
+                Return -1
+            End If
         Next
 
         For partIndex = 1 To partCount
@@ -3369,7 +3375,7 @@ Public Class WebDavClient
         End If
 
         '   重複ファイルがリネームされていないか確認
-        renamedName = _renamePrefix.Trim & NormalizeRemotePath(fileName, True)
+        renamedName = _renamePrefix.Trim & fileName
 
         For index = 0 To (entries.Length - 1)
 
@@ -3677,7 +3683,7 @@ Public Class WebDavClient
                     ' A bypass list is passed with bypassOnLocal True, so local addresses skip
                     ' the proxy.
                     If Not (_settings.ProxyBypassList Is Nothing) Then
-                        If _settings.ProxyBypassList.Length = 0 Then
+                        If _settings.ProxyBypassList.Length = 0 OrElse _settings.ProxyBypassList(0).Trim = "" Then
 
                             If _settings.ProxyBypassList.Length = 0 OrElse _settings.ProxyBypassList(0).Trim = "" Then
                                 proxy = New System.Net.WebProxy(_settings.ProxyHost)

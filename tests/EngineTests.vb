@@ -176,7 +176,7 @@ Public Class EngineTests
         ' A data password with a space at its end packs and unpacks alike, with no error box.
         StartupModule.Ini.Settings.UserPassword = TestHost.DataPassword & " "
         Using New DialogAnswerer()
-            For Each mode In {0, 1, 2, 3}
+            For Each mode In {0, 1, 2, 3, 4}
                 Dim errors As Integer
                 Dim original = TestHost.MakeFile("modes/m" & mode & ".txt", 20000, mode)
                 Dim folder As String = RemoteFolderOf(Path.GetDirectoryName(original))
@@ -220,6 +220,13 @@ Public Class EngineTests
         server.Wait()
         listener.Close()
         Assert.That({length, received}, [Is].EqualTo({100000L, 100000L}))
+
+        ' A copy that the server renamed with the rename prefix is reported, not taken for a file never sent.
+        StartupModule.Ini.Settings.Servers(0).BasePath = TestHost.DavUrl
+        StartupModule.Ini.Settings.Servers(0).RenamePrefix = "copy_"
+        TestHost.Connect(0)
+        Assert.That(AppGlobals.WebClient.UploadWithRetry("/copy_big.bin", original, Nothing, False), [Is].GreaterThanOrEqualTo(0))
+        Assert.That(TestHost.CallPrivate(AppGlobals.WebClient, "VerifyUploadedFile", "/big.bin", original), [Is].EqualTo(WebDavClient.ExecFailureCode))
     End Sub
 
     ' ---- /S --------------------------------------------------------------------------------
@@ -239,6 +246,12 @@ Public Class EngineTests
         Dim files, errors, folders As Integer
         Assert.That(BackupModule.RunFolderBackup(0, size, transfer, files, errors, "", folders, Nothing, Nothing, False, False), [Is].EqualTo(-99999))
         Assert.That(TestHost.DavFiles("/" & TestHost.RemoteRoot & "/"), [Is].Empty)
+
+        ' A stop seen in a subfolder ends the run as well.
+        TestHost.MakeFile("nest/sub/b.txt", 100, 2)
+        FolderSettings.FolderSlots(0).FolderPath = Path.Combine(TestHost.TestFolder, "nest")
+        FolderSettings.SaveAllFolders(AppGlobals.IniFilePath)
+        Assert.That(BackupModule.RunFolderBackup(0, size, transfer, files, errors, "", folders, Nothing, Nothing, False, False), [Is].EqualTo(-99999))
     End Sub
 
     ' ---- files dropped on the exe ----------------------------------------------------------

@@ -269,7 +269,7 @@ Public Class SettingsWindowTests
         Dim proxy As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
         Dim requestLine As String = ""
         proxy.Start()
-        Dim served = Threading.Tasks.Task.Run(
+        Dim serve As Action =
             Sub()
                 Using client = proxy.AcceptTcpClient(), stream = client.GetStream(), reader As New StreamReader(stream)
                     requestLine = reader.ReadLine()
@@ -278,12 +278,12 @@ Public Class SettingsWindowTests
                     Dim reply = Text.Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Type: text/html" & vbCrLf & vbCrLf & "<html>proxy page</html>")
                     stream.Write(reply, 0, reply.Length)
                 End Using
-            End Sub)
+            End Sub
+        Dim served = Threading.Tasks.Task.Run(serve)
         OpenWindow()
         _form._proxyComboBox.SelectedIndex = 2
         _form._proxyUrlTextBox.Text = "http://127.0.0.1:" & CType(proxy.LocalEndpoint, Net.IPEndPoint).Port
         Dim texts = Run("ApplyServerSelection")
-        proxy.Stop()
 
         StringAssert.StartsWith("GET http://www.yahoo.com/", requestLine)
         StringAssert.Contains("proxy page", File.ReadAllText(AppGlobals.WorkFolder + "ProxyTest.htm"))
@@ -291,6 +291,20 @@ Public Class SettingsWindowTests
         CollectionAssert.Contains(opened, "EXPLORER.EXE" & vbTab & AppGlobals.WorkFolder + "ProxyTest.htm")
         Assert.IsTrue(opened.Any(Function(line) line.StartsWith("notepad.exe" & vbTab)))
         Assert.IsFalse(texts.Any(Function(t) t.StartsWith("プロキシテスト エラー")))
+
+        ' Saved with an empty bypass list, the proxy carries the server requests as well.
+        served = Threading.Tasks.Task.Run(serve)
+        _form._compressBarcodeComboBox.SelectedIndex = 2
+        Run("OnSaveSettingsClick")
+        With StartupModule.Ini.Settings.Servers(0)
+            .BasePath = "http://dav.example"
+            .PauseSeconds = 1
+            .RetryWaitMs = 0
+        End With
+        TestHost.Connect(0)
+        AppGlobals.WebClient.DeleteDirectory("/gone", Nothing, False)
+        proxy.Stop()
+        StringAssert.StartsWith("DELETE http://dav.example/", requestLine)
     End Sub
 
     <Test>
